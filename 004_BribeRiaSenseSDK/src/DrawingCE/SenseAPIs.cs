@@ -1,0 +1,473 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+using Microsoft.Drawing;
+using BribeRia.SenseSDK.DrawingCE;
+using BribeRia.SenseSDK.API;
+
+namespace BribeRia.SenseSDK.DrawingCE
+{
+	/// <summary>
+	/// Sealed container that groups the pop-up boxes and the font and image drawing helpers under
+	/// one name.
+	/// </summary>
+	public sealed class SenseAPIs
+	{
+		public sealed class SenseAboutBox
+		{
+		}
+
+		public sealed class SenseCalendarBox
+		{
+		}
+
+		public sealed class SenseMessageBox
+		{
+		}
+
+
+        public sealed class SenseMenu
+        {
+            /// <summary>
+            /// The handler receives the Item string of the menu entry that was clicked.
+            /// </summary>
+            public delegate void ClickEventHandler(String ItemName);
+
+            public event ClickEventHandler OnClick
+            {
+                add { }
+                remove { }
+            }
+
+            public void Dispose()
+            {
+            }   
+
+            /// <summary>
+            /// Shows a SenseMenu.
+            /// </summary>
+            /// <param name="items">The menu items to show.</param>
+            public void Show(MenuItem[] items)
+            {
+            }
+
+            public struct MenuItem
+            {
+                /// <summary>
+                /// Text is what the menu shows; Item is the name passed to OnClick.
+                /// </summary>
+                public MenuItem(String Text, String Item, Boolean Selected, Boolean Enabled)
+                {
+                }
+            }
+        }
+
+		public sealed class SenseNumericBox
+		{
+		}
+
+		public sealed class SenseTimeBox
+		{
+		}
+
+        public sealed class SenseFont
+        {
+            /// <summary>
+            /// Positions for drawing a panel with a primary line and an optional secondary line;
+            /// HasPrimaryText and HasSecondaryText report which of the two are present.
+            /// </summary>
+            public struct PanelTextLayout
+            {
+                /// <summary>
+                /// Chains to this() so that every field of the struct is assigned before the body
+                /// runs, as C# requires of struct constructors.
+                /// </summary>
+                public PanelTextLayout(string primaryText, string secondaryText) : this()
+                {
+                }
+
+                public bool HasPrimaryText { get; }
+                public bool HasSecondaryText { get; }
+                public int PanelTextLeft { get; }
+                public int PanelTextWidth { get; }
+                public int PrimaryTextTop { get; }
+                public int SecondaryTextTop { get; }
+                public int SecondaryTextHeight { get; }
+            }
+
+            /// <summary>
+            /// The nested classes are grouped by surface: Calendar, Control, FSControl, MessageBox
+            /// and Panel each own the fonts their Draw methods use.
+            /// </summary>
+            public sealed class Calendar
+            {
+                static public Font DayFont { get; }
+                public sealed class Draw
+                {
+                    public static void DayText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
+                    {
+                    }
+                }
+            }
+
+            public sealed class Control
+            {
+                static public Font DefaultFont { get; }
+                static public Font HeaderFont { get; }
+                static public Font LabelFont { get; }
+                static public Font NumericFont { get; }
+                static public Font OnOffFont { get; }
+
+                /// <summary>
+                /// The Draw methods take the caller's Graphics and target rectangle and do not own
+                /// either.
+                /// </summary>
+                public sealed class Draw
+                {
+                    public static void ButtonText(Graphics g, string text, Rectangle rect, bool enabled, bool flat)
+                    {
+                    }
+
+                    public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
+                    {
+                    }
+
+                    public static void ComboDropdownText(Graphics g, string text, Rectangle rect, bool highlighted)
+                    {
+                    }
+
+                    public static void DefaultText(Graphics g, string text, Rectangle rect, bool enabled)
+                    {
+                    }
+
+                    /// <summary>
+                    /// Takes an available rectangle, not a fixed line box, so the text can use more
+                    /// than one line inside it.
+                    /// </summary>
+                    public static void MultilinedText(Graphics g, string text, Rectangle availRect, bool enabled)
+                    {
+                    }
+
+                    public static void HeaderText(Graphics g, string text, Rectangle rect)
+                    {
+                    }
+
+                    public static void LabelText(Graphics g, string text, Rectangle rect, HorizontalAlignment textAlign, bool enabled)
+                    {
+                    }
+
+                    public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
+                    {
+                    }
+
+                    /// <summary>
+                    /// Takes no text argument: the on or off state alone chooses what is drawn.
+                    /// </summary>
+                    public static void OnOffText(Graphics g, Rectangle availRect, bool on, bool enabled)
+                    {
+                    }
+
+                    /// <summary>
+                    /// Designer variants leave out the enabled flag, since at design time the
+                    /// control is always shown in its normal state.
+                    /// </summary>
+                    public sealed class Designer
+                    {
+                        public static void OnOffText(Graphics g, Rectangle availRect, bool on)
+                        {
+                        }
+                    }
+                }
+            }
+
+            public sealed class FSControl
+            {
+                static public Font NumericFont { get; }
+                static public Font TimeFont { get; }
+                static public Font TimeColonFont { get; }
+                static public Font TimeAmPmFont { get; }
+
+                public sealed class Draw
+                {
+                    public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
+                    {
+                    }
+
+                    /// <summary>
+                    /// The time is passed as two separate parts plus an AM/PM value, each part with
+                    /// its own highlight flag so either one can be shown as selected.
+                    /// </summary>
+                    public static void TimeText(Graphics g, bool flat, string first, string second, Time.AM_PM amPm, Rectangle rect, bool firstHighlighted, bool secondHighlighted)
+                    {
+                    }
+                }
+            }
+
+            public sealed class MessageBox
+            {
+                static public Font ButtonFont { get; }
+
+                public sealed class Draw
+                {
+                    public static void ButtonText(Graphics g, string text, Rectangle rect, bool enabled, bool highlighted)
+                    {
+                    }
+
+                    public static void CaptionText(Graphics g, string text, Rectangle rect)
+                    {
+                    }
+                }
+            }
+
+            public sealed class Panel
+            {
+                static public Font DividerFont { get; }
+                static public Font MenuFont { get; }
+                static public Font PrimaryFont { get; }
+                static public Font ScrollFont { get; }
+                static public Font ScrollFontLarge { get; }
+                static public Font SecondaryFont { get; }
+
+                public sealed class Draw
+                {
+                    public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
+                    {
+                    }
+
+                    public static void DividerText(Graphics g, string text, Rectangle rect)
+                    {
+                    }
+
+                    /// <summary>
+                    /// Takes a StringAlignment, whereas Control.Draw.LabelText takes a
+                    /// HorizontalAlignment, so callers must pass the matching type for each
+                    /// surface.
+                    /// </summary>
+                    public static void LabelText(Graphics g, string text, StringAlignment textAlign, Rectangle rect, bool enabled)
+                    {
+                    }
+
+                    public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
+                    {
+                    }
+
+                    public static void OnOffText(Graphics g, Rectangle availRect, bool on, bool enabled)
+                    {
+                    }
+
+                    public static void MenuText(Graphics g, PanelTextLayout layout)
+                    {
+                    }
+
+                    public static void PanelText(Graphics g, PanelTextLayout layout)
+                    {
+                    }
+
+                    public static void ScrollText(Graphics g, string text, Rectangle rect, bool enabled)
+                    {
+                    }
+
+                    /// <summary>
+                    /// Placed by a y position and the panel width, not by a rectangle, so the
+                    /// caller chooses the vertical spot and the width bounds it.
+                    /// </summary>
+                    public static void TimeDesignator(Graphics g, string timeDesignator, int yPos, int panelWidth)
+                    {
+                    }
+                }
+            }
+        }
+
+		public sealed class SenseImage
+		{
+			/// <summary>
+			/// Releases an IImage; no reference to it should be kept after this call.
+			/// </summary>
+			public static void ReleaseIImage(IImage image)
+			{
+			}
+
+			public static void DrawTransparentImage(Graphics g, Image image, Rectangle rect)
+			{
+			}
+
+			public sealed class Control
+			{
+				public sealed class Draw
+				{
+					public static void ComboDropdownImage(Graphics g, Rectangle rect)
+					{
+					}
+
+					/// <summary>
+					/// Takes the screen size, not a rectangle, so the header is laid out against
+					/// the full screen.
+					/// </summary>
+					public static void HeaderImage(Graphics g, int screenWidth, int screenHeight)
+					{
+					}
+
+					/// <summary>
+					/// The left flag chooses which side of the control the image is drawn for.
+					/// </summary>
+					public static void NumericImage(Graphics g, Rectangle rect, bool enabled, bool highlighted, bool left)
+					{
+					}
+
+					public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool highlighted, bool enabled)
+					{
+					}
+
+					public static void ScrollImage(Graphics g)
+					{
+					}
+
+					public static void ScrollImageShadow(Graphics g)
+					{
+					}
+
+					public static void ScrollIndicator(Graphics g, Rectangle rect)
+					{
+					}
+
+					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
+					{
+					}
+
+					public sealed class Designer
+					{
+						public static void ButtonImage(Graphics g, Rectangle rect)
+						{
+						}
+
+						public static void CheckboxImage(Graphics g, bool highlighted, bool value)
+						{
+						}
+
+						public static void ComboImage(Graphics g, Rectangle rect)
+						{
+						}
+
+						public static void HeaderImage(Graphics g, Rectangle rect)
+						{
+						}
+
+						public static void NumericImage(Graphics g, Rectangle rect, bool left)
+						{
+						}
+
+						public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool left)
+						{
+						}
+
+						public static void RadioImage(Graphics g, bool highlighted, bool selected)
+						{
+						}
+
+						public static void ScrollImage(Graphics g)
+						{
+						}
+
+						public static void ScrollImageShadow(Graphics g)
+						{
+						}
+
+						public static void TextboxImage(Graphics g, Rectangle rect)
+						{
+						}
+
+						/// <summary>
+						/// currValue sets where the trackbar is drawn in the designer preview.
+						/// </summary>
+						public static void TrackbarImage(Graphics g, Rectangle rect, bool left, int currValue)
+						{
+						}
+					}
+				}
+			}
+
+			public sealed class FSControl
+			{
+				public sealed class Draw
+				{
+					public static void NumericImage(Graphics g, Rectangle rect, bool highlighted, bool enabled, bool left)
+					{
+					}
+
+					/// <summary>
+					/// First and second parts each carry a highlighted flag and a hot flag, so each
+					/// can show its own pressed or focused state.
+					/// </summary>
+					public static void TimeImage(Graphics g, Rectangle rect, bool firstHighlighted, bool firstHot, bool secondHighlighted, bool secondHot, bool enabled, bool left, Time.AM_PM amPm)
+					{
+					}
+
+					public sealed class Designer
+					{
+						public static void NumericImage(Graphics g, Rectangle rect, bool left)
+						{
+						}
+
+						public static void TimeImage(Graphics g, Rectangle rect, bool firstHot, bool secondHot, Time.AM_PM amPm)
+						{
+						}
+					}
+				}
+			}
+
+			public sealed class Panel
+			{
+				public sealed class Draw
+				{
+					public static void DividerImage(Graphics g, int y, int panelWidth)
+					{
+					}
+
+					public static void NumericImageState(Graphics g, Rectangle rect, bool left, bool enabled)
+					{
+					}
+
+					public static void ScrollImage(Graphics g, Rectangle rect)
+					{
+					}
+
+					public static void TimePanelNumbers(Graphics g, Rectangle rect, Time time)
+					{
+					}
+
+					public static void SelectedImage(Graphics g, Rectangle rect)
+					{
+					}
+
+					public static void SeparatorImage(Graphics g, int y, int panelWidth)
+					{
+					}
+
+					public static void SeparatorImage(Graphics g, Rectangle rect)
+					{
+					}
+
+					/// <summary>
+					/// Image and IImage overloads draw a thumbnail at targetSize inside panelRect.
+					/// </summary>
+					public static void ThumbnailImage(Graphics g, Image image, Size targetSize, Rectangle panelRect)
+					{
+					}
+
+					public static void ThumbnailIImage(Graphics g, IImage image, Size targetSize, Rectangle panelRect)
+					{
+					}
+
+					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
+					{
+					}
+				}
+
+				public sealed class Resolve
+				{
+				}
+			}
+		}
+	}
+}
