@@ -58,11 +58,13 @@ Public Class LED
 	End Enum
 
 	'This one is needed to call C API
+	<StructLayout(LayoutKind.Sequential)> _
 	Private Class NLED_COUNT_INFO
 		Public cLeds As Integer
 	End Class
 
 	'This one is needed to call C API
+	<StructLayout(LayoutKind.Sequential)> _
 	Private Class NLED_SETTINGS_INFO
 		''' <summary>
 		''' Field order and widths must match the C struct; being a class, it is passed as a

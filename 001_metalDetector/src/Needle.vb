@@ -11,7 +11,7 @@ Public Class Needle
 	Public Sub New(ByVal imgname As String, ByVal StartAngle As Single, ByVal MaxAngle As Single, ByVal loc As drawing.Point)
 		' Bitmap is opened only to size the control to the image; the texture is loaded
 		' separately.
-		Dim bmp As New System.Drawing.Bitmap(imgname)
+		Dim bmp As New System.Drawing.Bitmap(New System.IO.StreamReader(imgname).BaseStream)
 		Me.Size = bmp.Size
 		bmp.Dispose()
 

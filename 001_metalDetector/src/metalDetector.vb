@@ -108,7 +108,7 @@ Public Class metalDetector
     End Sub
 
 
-    Public Shared app_path As String = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+    Public Shared app_path As String = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location)
 
     Public Sub New()
         ' Required for Windows Form Designer support
