@@ -21,13 +21,22 @@ typedef uint16_t WCHAR;
 #define SEN0_HANDLE ((void *)0x5E0)
 #define INVALID_HANDLE_VALUE ((void *)-1)
 
-static int wide_equals(const WCHAR *wide, const char *text)
+/* Strings come as UTF-16 from DllImport with CharSet.Unicode, but as 8-bit text from Visual
+ * Basic's Declare Unicode under Mono: a zero second byte tells the two apart. */
+static int name_equals(const void *name, const char *text)
 {
-    while (*text && *wide == (WCHAR)(unsigned char)*text) {
-        wide++;
-        text++;
+    const unsigned char *bytes = name;
+    const WCHAR *wide = name;
+    if (!name)
+        return 0;
+    if (bytes[0] && !bytes[1]) {
+        while (*text && *wide == (WCHAR)(unsigned char)*text) {
+            wide++;
+            text++;
+        }
+        return *wide == 0 && *text == 0;
     }
-    return *wide == 0 && *text == 0;
+    return strcmp((const char *)bytes, text) == 0;
 }
 
 int PlaySound(const unsigned char *sound, void *module, int flags)
@@ -66,17 +75,17 @@ int NLedSetDevice(uint32_t id, const uint32_t *settings)
     return 1;
 }
 
-void *CreateFile(const WCHAR *name, int access, int share, void *security, int disposition,
+void *CreateFile(const void *name, int access, int share, void *security, int disposition,
                  int flags, void *template_file)
 {
     (void)access; (void)share; (void)security; (void)disposition; (void)flags; (void)template_file;
-    return (name && wide_equals(name, "SEN0:")) ? SEN0_HANDLE : INVALID_HANDLE_VALUE;
+    return name_equals(name, "SEN0:") ? SEN0_HANDLE : INVALID_HANDLE_VALUE;
 }
 
-int RegisterService(const WCHAR *type, int index, const WCHAR *library, int info)
+int RegisterService(const void *type, int index, const void *library, int info)
 {
     (void)index; (void)library; (void)info;
-    return (type && wide_equals(type, "SEN")) ? 1 : 0;
+    return name_equals(type, "SEN");
 }
 
 /* The compass readings: short x, y, z, angle, d, then a 64-bit field. */
