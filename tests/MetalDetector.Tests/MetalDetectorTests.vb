@@ -74,11 +74,11 @@ Public Class MetalDetectorTests
         Tick()
         ' (700 + 400 - 500) / 11 with the red slider at 0.
         Assert.Equal(55, Gauge("ndl_main"))
-        Dim weakPeriod As Integer = Field("SoundSleep")
+        ' 100 - 50 * Log10(55) passes of the sound loop between clicks.
+        Assert.Equal(13, Field("SoundSleep"))
         Tick()
         Assert.Equal(100, Gauge("ndl_main"))
         Assert.Equal(0, Field("SoundSleep"))
-        Assert.True(weakPeriod > 0)
     End Sub
 
     <Fact>
