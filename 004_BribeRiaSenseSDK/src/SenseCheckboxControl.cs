@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.ComponentModel;
 using BribeRia.SenseSDK;
-using BribeRia.SenseSDK.Win32;
 using BribeRia.SenseSDK.DrawingCE;
 
 namespace BribeRia.SenseSDK

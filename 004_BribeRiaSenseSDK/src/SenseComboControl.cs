@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Microsoft.CompactFramework.Design;
 
 using BribeRia.SenseSDK.DrawingCE;
-using BribeRia.SenseSDK.Core;
 
 namespace BribeRia.SenseSDK
 {

@@ -6,10 +6,8 @@ using System.Windows.Forms;
 
 using Microsoft.CompactFramework.Design;
 
-using BribeRia.SenseSDK.Core;
 using BribeRia.SenseSDK.DrawingCE;
 
-using Microsoft.WindowsMobile.Status;
 
 namespace BribeRia.SenseSDK
 {

@@ -2,12 +2,12 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Forms;
 
 using Microsoft.CompactFramework.Design;
 
 using BribeRia.SenseSDK.DrawingCE;
-using BribeRia.SenseSDK.Core;
 
 namespace BribeRia.SenseSDK
 {
@@ -61,51 +61,24 @@ namespace BribeRia.SenseSDK
 	} //SenseLabelControl
 
 
-    public partial class SensePanelComboItem
+    public partial class SensePanelComboItem : SensePanelItemBase
     {
         /// <summary>
         /// An entry of a list control; it gets its input and drawing calls from the parent list as
         /// plain methods, since it is not itself a Control.
         /// </summary>
-        public SensePanelComboItem() { }
+        public SensePanelComboItem() : this(null) { }
 
-        public SensePanelComboItem(String name) { }
-
-        /// <summary>
-        /// Child entries use the list control's ISenseListItem type, so one entry can hold others.
-        /// </summary>
-        public List<SenseListControl.ISenseListItem> Children
+        public SensePanelComboItem(String name) : base(name)
         {
-            set { }
+            Items = new BindingList<Item>();
+            Items.ListChanged += (sender, e) => Invalidate();
         }
 
-        /// <summary>
-        /// The parent list assigns the area this entry occupies and draws into.
-        /// </summary>
-        public Rectangle ClientRectangle
-        {
-            set { }
-        }
+        string labelText;
+        int selectedIndex = -1;
 
-        public Boolean Enabled
-        {
-            set { }
-        }
-
-        public int Height
-        {
-            set { }
-        }
-
-        public Boolean HelpDropdownTransparency
-        {
-            set { }
-        }
-
-        public int Index
-        {
-            set { }
-        }
+        public Boolean HelpDropdownTransparency { get; set; }
 
         /// <summary>
         /// A BindingList, so adding or removing items raises list-changed notifications.
@@ -114,119 +87,131 @@ namespace BribeRia.SenseSDK
 
         public String LabelText
         {
-            set { }
+            get { return labelText; }
+            set { Set(ref labelText, value); }
         }
 
-        public string Name
-        {
-            set { }
-        }
-
+        /// <summary>
+        /// -1 when nothing is selected. A new index is reported through OnSelectedIndexChanged
+        /// and its value through OnSelectedValueChanged.
+        /// </summary>
         public int SelectedIndex
         {
-            set { }
+            get { return selectedIndex; }
+            set
+            {
+                if (value < -1 || value >= Items.Count || value == selectedIndex)
+                    return;
+                Set(ref selectedIndex, value);
+                OnSelectedIndexChanged?.Invoke(this, value);
+                OnSelectedValueChanged?.Invoke(this, SelectedValue);
+            }
         }
 
         public Item SelectedItem
         {
-            set { }
+            get { return selectedIndex >= 0 ? Items[selectedIndex] : null; }
+            set { SelectedIndex = Items.IndexOf(value); }
         }
 
         public String SelectedText
         {
-            set { }
+            get { return SelectedItem?.Text; }
+            set { SelectedItem = Items.FirstOrDefault(item => item.Text == value); }
         }
 
         public Object SelectedValue
         {
-            set { }
+            get { return SelectedItem?.Value; }
+            set { SelectedItem = Items.FirstOrDefault(item => Equals(item.Value, value)); }
         }
 
-        public Boolean ShowSeparator
-        {
-            set { }
-        }
+        public event SelectedIndexChangedEventHandler OnSelectedIndexChanged;
 
-        public Object Tag
-        {
-            set { }
-        }
+        public event SelectedValueChangedEventHandler OnSelectedValueChanged;
 
-        public Boolean Visible
+        /// <summary>
+        /// The toggle flag is passed along with the focus request: it opens the entries to pick.
+        /// </summary>
+        public void Focus(Boolean toggle)
         {
-            set { }
-        }
-
-        public int Width
-        {
-            set { }
+            if (toggle)
+                ShowDropdown();
         }
 
         /// <summary>
-        /// RequestAction and RequestParent let the entry call back to the list that hosts it.
+        /// A tap offers the entries to pick, as the list's next level.
         /// </summary>
-        public event SenseListControl.RequestActionHandler RequestAction
+        protected override void OnTap(int x, int y)
         {
-            add { }
-            remove { }
+            ShowDropdown();
         }
 
-        public event SelectedIndexChangedEventHandler OnSelectedIndexChanged
+        void ShowDropdown()
         {
-            add { }
-            remove { }
+            foreach (SenseListControl.ISenseListItem child in Children)
+                child.Dispose();
+            Children.Clear();
+            for (int i = 0; i < Items.Count; i++)
+                Children.Add(new DropdownEntry(this, i));
+            RequestShowChildren();
         }
 
-        public event SelectedValueChangedEventHandler OnSelectedValueChanged
+        protected override void Render(Graphics g, Rectangle rect)
         {
-            add { }
-            remove { }
+            int margin = Resolution.LRMargin;
+            var arrow = new Rectangle(rect.Right - ButtonWidth, rect.Top, ButtonWidth, rect.Height);
+            var text = Rectangle.FromLTRB(rect.Left + margin, rect.Top, arrow.Left, rect.Bottom);
+            if (!String.IsNullOrEmpty(labelText))
+            {
+                int half = rect.Height / 2;
+                SenseAPIs.SenseFont.Panel.Draw.SecondaryText(g, labelText, new Rectangle(text.X, text.Y, text.Width, half));
+                text = Rectangle.FromLTRB(text.Left, text.Top + half, text.Right, text.Bottom);
+            }
+            SenseAPIs.SenseFont.Panel.Draw.ComboText(g, SelectedText, text, false, Enabled);
+            SenseAPIs.SenseImage.Control.Draw.ComboDropdownImage(g, arrow);
         }
-
-        public event SenseListControl.RequestParentHandler RequestParent
-        {
-            add { }
-            remove { }
-        }
-
-        public void Dispose() { }
-
-        /// <summary>
-        /// The toggle flag is passed along with the focus request.
-        /// </summary>
-        public void Focus(Boolean toggle) { }
-
-        public void OnHandleCreated() { }
-
-        public void OnHandleDisposed() { }
-
-        public void OnGotFocus(int x, int y) { }
-
-        public void OnLostFocus(int x, int y) { }
-
-        /// <summary>
-        /// highlightItem is passed by ref so the entry can tell its caller whether to show the
-        /// press highlight.
-        /// </summary>
-        public void OnMouseDown(int x, int y, ref Boolean highlightItem) { }
-
-        public void OnMouseUp(int x, int y) { }
-
-        public void OnMouseMove(int x, int y) { }
-
-        /// <summary>
-        /// Draws onto a Graphics the parent supplies; the entry holds no surface of its own.
-        /// </summary>
-        public void OnRender(Graphics g) { }
-
-        public void OnResize() { }
 
         public delegate void SelectedIndexChangedEventHandler(Object sender, int index);
 
         public delegate void SelectedValueChangedEventHandler(Object sender, Object value);
 
+        /// <summary>
+        /// One entry of the open combo: a tap selects it and goes back to the combo's level.
+        /// </summary>
+        sealed class DropdownEntry : SensePanelItemBase
+        {
+            readonly SensePanelComboItem combo;
+            readonly int index;
+
+            internal DropdownEntry(SensePanelComboItem combo, int index) : base(null)
+            {
+                this.combo = combo;
+                this.index = index;
+                ButtonAnimation = true;
+            }
+
+            protected override void OnTap(int x, int y)
+            {
+                combo.SelectedIndex = index;
+                RequestShowParent();
+            }
+
+            protected override void Render(Graphics g, Rectangle rect)
+            {
+                bool selected = index == combo.SelectedIndex;
+                if (selected)
+                    SenseAPIs.SenseImage.Panel.Draw.SelectedImage(g, rect);
+                SenseAPIs.SenseFont.Panel.Draw.ComboText(g, combo.Items[index].Text, Rectangle.Inflate(rect, -Resolution.LRMargin, 0), selected, true);
+            }
+        }
+
         public partial class Item
         {
+            Object _tag;
+            String _text;
+            Object _value;
+
             public Item() { }
 
             /// <summary>
@@ -258,17 +243,20 @@ namespace BribeRia.SenseSDK
 
             public Object Tag
             {
-                set { }
+                get { return _tag; }
+                set { _tag = value; }
             }
 
             public String Text
             {
-                set { }
+                get { return _text; }
+                set { _text = value; }
             }
 
             public Object Value
             {
-                set { }
+                get { return _value; }
+                set { _value = value; }
             }
         }
     }

@@ -1,11 +1,15 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
+using System.Drawing.Drawing2D;
+using System.Drawing.Imaging;
 using System.Windows.Forms;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 using BribeRia.SenseSDK.DrawingCE;
+using Microsoft.Drawing;
 
 namespace BribeRia.SenseSDK
 {
@@ -78,35 +82,80 @@ namespace BribeRia.SenseSDK
 
         #region Public
 
+        public SenseListControl()
+        {
+            base.BackColor = SenseColors.List_Background;
+            animation.Interval = 40;
+            animation.Tick += OnAnimationTick;
+        }
+
         #region Properties
+
+        /// <summary>
+        /// One level of the list: its items, the focused one and how far it was scrolled.
+        /// </summary>
+        sealed class Level
+        {
+            internal List<ISenseListItem> Items;
+            internal ISenseListItem Focused;
+            internal int ScrollOffset;
+        }
+
+        // The level shown; the levels above it while an item's children are shown.
+        List<ISenseListItem> items = new List<ISenseListItem>();
+        readonly Stack<Level> parents = new Stack<Level>();
+        ISenseListItem focused, pressed;
+        // How far the content is scrolled up, in pixels; outside 0..MaxScroll while it springs back.
+        int scrollOffset, contentHeight, updating;
+        // The press and drag: where it began, the last finger position and time, the speed in
+        // pixels per millisecond.
+        Point pressPoint;
+        int lastY, lastTime;
+        float speed;
+        bool mouseDown, dragging, indicatorShown, showScrollIndicator = true;
+        int minimumMovement = 15;
+        float velocity = 0.9f, springback = 0.9f;
+        readonly Timer animation = new Timer();
+        Bitmap listImage;
 
         /// <summary>
         /// The designer serializes this, but it is kept out of the property grid.
         /// </summary>
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public int Count { get { return 0; } }
+        public int Count { get { return items.Count; } }
 
         /// <summary>
         /// Two indexers, by position and by Name. Name lookup relies on items carrying distinct
         /// names.
         /// </summary>
-        public SenseListControl.ISenseListItem this[int index] { get { return null; } }
+        public SenseListControl.ISenseListItem this[int index] { get { return items[index]; } }
 
-        public SenseListControl.ISenseListItem this[string name] { get { return null; } }
+        public SenseListControl.ISenseListItem this[string name] { get { return items.FirstOrDefault(item => item.Name == name); } }
 
         /// <summary>
         /// Write-only; assigning moves focus to the given item.
         /// </summary>
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public SenseListControl.ISenseListItem FocusedItem { set { } }
+        public SenseListControl.ISenseListItem FocusedItem
+        {
+            set
+            {
+                SetFocus(value, 0, 0);
+                if (value != null)
+                    ScrollIntoView(value);
+            }
+        }
 
-        public int MinimumMovement { set { } }
+        /// <summary>
+        /// How far, in pixels, a finger must move before a press becomes a drag.
+        /// </summary>
+        public int MinimumMovement { set { minimumMovement = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public SenseListControl.ISenseListItem ParentFocusedItem { get { return null; } }
+        public SenseListControl.ISenseListItem ParentFocusedItem { get { return parents.Count > 0 ? parents.Peek().Focused : null; } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
@@ -115,7 +164,7 @@ namespace BribeRia.SenseSDK
         [DefaultValue(true)]
         [AmbientValue(true)]
         [Category("Appearance")]
-        public bool ShowScrollIndicator { set { } }
+        public bool ShowScrollIndicator { set { showScrollIndicator = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
@@ -127,29 +176,46 @@ namespace BribeRia.SenseSDK
 
         /// <summary>
         /// Only setters are exposed for this and the following tuning values, so callers can change
-        /// them but never read them back.
+        /// them but never read them back. Springback is the share of an overscroll taken back at
+        /// each animation step.
         /// </summary>
-        public float Springback { set { } }
+        public float Springback { set { springback = value; } }
 
-        public int ThreadSleep { set { } }
+        /// <summary>
+        /// The milliseconds between two steps of the scroll animation.
+        /// </summary>
+        public int ThreadSleep { set { animation.Interval = Math.Max(1, value); } }
 
         
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public int TopIndex { set { } }
+        public int TopIndex
+        {
+            set
+            {
+                if (value >= 0 && value < items.Count)
+                {
+                    scrollOffset = Math.Min(MaxScroll, TopOf(items[value]));
+                    Relayout();
+                }
+            }
+        }
 
+        /// <summary>
+        /// The share of its speed a flung list keeps at each animation step.
+        /// </summary>
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public float Velocity { set { } }
+        public float Velocity { set { velocity = value; } }
 
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public Bitmap ListImage { get { return null; } }
+        public Bitmap ListImage { get { return listImage; } }
 
 
         /// <summary>
@@ -157,13 +223,13 @@ namespace BribeRia.SenseSDK
         /// reference reaches the base Control member, not these.
         /// </summary>
         [Browsable(false)]
-        public new virtual Color BackColor { set { } }
+        public new virtual Color BackColor { set { base.BackColor = value; } }
         [Browsable(false)]
-        public new virtual Font Font { set { } }
+        public new virtual Font Font { set { base.Font = value; } }
         [Browsable(false)]
-        public new virtual Color ForeColor { set { } }
+        public new virtual Color ForeColor { set { base.ForeColor = value; } }
         [Browsable(false)]
-        public new virtual string Text { set { } }
+        public new virtual string Text { set { base.Text = value; } }
         #endregion
 
         #region Methods
@@ -172,48 +238,99 @@ namespace BribeRia.SenseSDK
         /// The item types in this file have the same members as ISenseListItem but do not declare
         /// the interface, so the compiler accepts them here only through a type that does.
         /// </summary>
-        public void AddItem(ISenseListItem item) { }
+        public void AddItem(ISenseListItem item)
+        {
+            items.Add(item);
+            Attach(item);
+            Relayout();
+        }
 
         /// <summary>
         /// Removes an object from the ListView
         /// </summary>
         /// <param name="item">An object of the type ISenseListItem</param>
-        public void RemoveItem(ISenseListItem item) { }
+        public void RemoveItem(ISenseListItem item)
+        {
+            if (!items.Remove(item))
+                return;
+            Detach(item);
+            if (focused == item)
+                focused = null;
+            if (pressed == item)
+                pressed = null;
+            Relayout();
+        }
 
         /// <summary>
         /// Removes the item from the given index of the list view control
         /// </summary>
         /// <param name="index">Index of the item to be removed</param>
-        public void RemoveItem(int index) { }
+        public void RemoveItem(int index)
+        {
+            RemoveItem(items[index]);
+        }
 
         /// <summary>
         /// Removes an item from the list view control; if item present.
         /// </summary>
         /// <param name="itemName">Name of the item to be removed.</param>
-        public void RemoveItem(string itemName) { }
+        public void RemoveItem(string itemName)
+        {
+            ISenseListItem item = this[itemName];
+            if (item != null)
+                RemoveItem(item);
+        }
 
         /// <summary>
-        /// Clears all the items from the List
+        /// Clears all the items from the List, going back to its first level; the items are not
+        /// disposed.
         /// </summary>
-        public void Clear() { }
+        public void Clear()
+        {
+            ReturnToFirstLevel();
+            foreach (ISenseListItem item in items)
+                Detach(item);
+            items.Clear();
+            focused = pressed = null;
+            scrollOffset = 0;
+            Relayout();
+        }
 
         /// <summary>
         /// Call this function to perform a large number of updates, before
         /// calling EndUpdate
         /// </summary>
-        public void BeginUpdate() { }
+        public void BeginUpdate()
+        {
+            updating++;
+        }
 
         /// <summary>
         /// Call afterwards, to end the updates started with BeginUpdate
         /// </summary>
-        public void EndUpdate() { }
+        public void EndUpdate()
+        {
+            if (updating > 0)
+                updating--;
+            Relayout();
+        }
 
         /// <summary>
         /// Takes the specified item and scrolls the list view control
         /// so that it is visible.
         /// </summary>
         /// <param name="item">The item to scroll into view</param>
-        public void ScrollIntoView(ISenseListItem item) { }
+        public void ScrollIntoView(ISenseListItem item)
+        {
+            if (!items.Contains(item) || !item.Visible)
+                return;
+            int top = TopOf(item);
+            if (top < scrollOffset)
+                scrollOffset = top;
+            else if (top + item.Height > scrollOffset + ClientSize.Height)
+                scrollOffset = Math.Min(top, top + item.Height - ClientSize.Height);
+            Relayout();
+        }
 
 
         /// <summary>
@@ -221,18 +338,48 @@ namespace BribeRia.SenseSDK
         /// </summary>
         /// <param name="yMovement">Number of pixels to scroll; positive value for scroll downs
         /// negative value to scroll up.</param>
-        public void ScrollList(int yMovement) { }
+        public void ScrollList(int yMovement)
+        {
+            scrollOffset = Math.Max(0, Math.Min(MaxScroll, scrollOffset + yMovement));
+            Relayout();
+        }
 
         /// <summary>
         /// Opens the children of the focused item. Subscribers to OnBeforeShowItemChildren may
         /// cancel this through its ref parameter.
         /// </summary>
-        public void ShowChildren() { }
+        public void ShowChildren()
+        {
+            ISenseListItem item = focused;
+            if (item == null || item.Children == null)
+                return;
+            bool cancel = false;
+            OnBeforeShowItemChildren?.Invoke(item, ref cancel);
+            if (cancel || item.Children.Count == 0)
+                return;
+            foreach (ISenseListItem shown in items)
+                Detach(shown);
+            parents.Push(new Level { Items = items, Focused = item, ScrollOffset = scrollOffset });
+            items = item.Children;
+            foreach (ISenseListItem child in items)
+                Attach(child);
+            focused = pressed = null;
+            scrollOffset = 0;
+            Relayout();
+            OnShowItemChildren?.Invoke(item);
+        }
 
         /// <summary>
         /// Returns from a child level to the level holding ParentFocusedItem.
         /// </summary>
-        public void ShowParent() { }
+        public void ShowParent()
+        {
+            if (parents.Count == 0)
+                return;
+            ISenseListItem parent = PopLevel();
+            Relayout();
+            OnHideItemChildren?.Invoke(parent);
+        }
         #endregion
 
         #region Events
@@ -254,20 +401,274 @@ namespace BribeRia.SenseSDK
 
         #region Methods
 
-        protected override void Dispose(bool disposing) { }
+        /// <summary>
+        /// Disposes the items of the first level, and with them their children.
+        /// </summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                animation.Dispose();
+                ReturnToFirstLevel();
+                foreach (ISenseListItem item in items)
+                    item.Dispose();
+                items.Clear();
+                listImage?.Dispose();
+                listImage = null;
+            }
+            base.Dispose(disposing);
+        }
 
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseMove(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        /// <summary>
+        /// A press stops the scrolling, focuses the item under it and reaches that item.
+        /// </summary>
+        protected override void OnMouseDown(MouseEventArgs e)
+        {
+            base.OnMouseDown(e);
+            animation.Stop();
+            mouseDown = true;
+            dragging = false;
+            pressPoint = e.Location;
+            lastY = e.Y;
+            lastTime = Environment.TickCount;
+            speed = 0;
+            pressed = ItemAt(e.Y);
+            if (pressed == null)
+                return;
+            SetFocus(pressed, e.X, e.Y);
+            bool invalidate = false;
+            pressed.OnMouseDown(e.X, e.Y, ref invalidate);
+            if (invalidate)
+                Invalidate();
+        }
 
-        protected override void OnPaint(PaintEventArgs e) { }
+        /// <summary>
+        /// Past MinimumMovement up or down, the press becomes a drag that scrolls the list and no
+        /// longer reaches the item: it is released away from it.
+        /// </summary>
+        protected override void OnMouseMove(MouseEventArgs e)
+        {
+            base.OnMouseMove(e);
+            if (!mouseDown)
+                return;
+            if (!dragging && Math.Abs(e.Y - pressPoint.Y) > minimumMovement)
+            {
+                dragging = true;
+                indicatorShown = true;
+                pressed?.OnMouseUp(int.MinValue, int.MinValue);
+                pressed = null;
+            }
+            if (!dragging)
+            {
+                pressed?.OnMouseMove(e.X, e.Y);
+                return;
+            }
+            int now = Environment.TickCount;
+            int moved = lastY - e.Y;
+            speed = (float)moved / Math.Max(1, now - lastTime);
+            lastY = e.Y;
+            lastTime = now;
+            scrollOffset += moved;
+            Relayout();
+        }
+
+        /// <summary>
+        /// The end of a drag lets the list run on with the finger's speed and spring back into
+        /// its bounds; the end of a press reaches the pressed item.
+        /// </summary>
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            base.OnMouseUp(e);
+            mouseDown = false;
+            if (dragging)
+            {
+                dragging = false;
+                animation.Start();
+                return;
+            }
+            ISenseListItem item = pressed;
+            pressed = null;
+            item?.OnMouseUp(e.X, e.Y);
+            if (!IsDisposed)
+                Invalidate();
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            if (updating > 0 || ClientSize.Width <= 0 || ClientSize.Height <= 0)
+                return;
+            if (listImage == null || listImage.Size != ClientSize)
+            {
+                listImage?.Dispose();
+                listImage = new Bitmap(ClientSize.Width, ClientSize.Height);
+            }
+            using (Graphics g = Graphics.FromImage(listImage))
+            {
+                g.Clear(base.BackColor);
+                Rectangle client = ClientRectangle;
+                foreach (ISenseListItem item in items)
+                    if (item.Visible && item.ClientRectangle.IntersectsWith(client))
+                        item.OnRender(g);
+                int height = ClientSize.Height;
+                if (indicatorShown && showScrollIndicator && contentHeight > height)
+                {
+                    int length = Math.Max(Resolution.Scale(20), height * height / contentHeight);
+                    int top = (int)((long)(height - length) * Math.Max(0, Math.Min(MaxScroll, scrollOffset)) / MaxScroll);
+                    int width = Resolution.Scale(4);
+                    SenseAPIs.SenseImage.Control.Draw.ScrollIndicator(g, new Rectangle(ClientSize.Width - 2 * width, top, width, length));
+                }
+            }
+            e.Graphics.DrawImageUnscaled(listImage, 0, 0);
+        }
+
+        // OnPaint covers the whole control.
         protected override void OnPaintBackground(PaintEventArgs e) { }
 
-        protected override void OnParentChanged(EventArgs e) { }
+        protected override void OnParentChanged(EventArgs e)
+        {
+            base.OnParentChanged(e);
+            Relayout();
+        }
 
-        protected override void OnResize(EventArgs e) { }
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            Relayout();
+        }
 
         #endregion
+
+        #endregion
+
+        #region Private
+
+        int MaxScroll => Math.Max(0, contentHeight - ClientSize.Height);
+
+        void Attach(ISenseListItem item)
+        {
+            item.RequestAction += OnItemRequestAction;
+            item.RequestParent += OnItemRequestParent;
+            item.OnHandleCreated();
+        }
+
+        void Detach(ISenseListItem item)
+        {
+            item.RequestAction -= OnItemRequestAction;
+            item.RequestParent -= OnItemRequestParent;
+            item.OnHandleDisposed();
+        }
+
+        /// <summary>
+        /// Places the visible items one under the other, at their height and the list's width,
+        /// from the scroll position; repaints unless an update is under way.
+        /// </summary>
+        void Relayout()
+        {
+            int y = -scrollOffset, index = 0, width = ClientSize.Width;
+            foreach (ISenseListItem item in items)
+            {
+                item.Index = index++;
+                item.Width = width;
+                if (!item.Visible)
+                    continue;
+                item.ClientRectangle = new Rectangle(0, y, width, item.Height);
+                y += item.Height;
+            }
+            contentHeight = y + scrollOffset;
+            if (updating == 0)
+                Invalidate();
+        }
+
+        int TopOf(ISenseListItem item)
+        {
+            int top = 0;
+            foreach (ISenseListItem other in items)
+            {
+                if (other == item)
+                    break;
+                if (other.Visible)
+                    top += other.Height;
+            }
+            return top;
+        }
+
+        ISenseListItem ItemAt(int y)
+        {
+            return items.FirstOrDefault(item => item.Visible && y >= item.ClientRectangle.Top && y < item.ClientRectangle.Bottom);
+        }
+
+        void SetFocus(ISenseListItem item, int x, int y)
+        {
+            if (focused == item)
+                return;
+            focused?.OnLostFocus(x, y);
+            focused = item;
+            item?.OnGotFocus(x, y);
+            OnItemFocused?.Invoke(item);
+            Invalidate();
+        }
+
+        ISenseListItem PopLevel()
+        {
+            foreach (ISenseListItem item in items)
+                Detach(item);
+            Level level = parents.Pop();
+            items = level.Items;
+            focused = level.Focused;
+            scrollOffset = level.ScrollOffset;
+            pressed = null;
+            foreach (ISenseListItem item in items)
+                Attach(item);
+            return level.Focused;
+        }
+
+        void ReturnToFirstLevel()
+        {
+            while (parents.Count > 0)
+                PopLevel();
+        }
+
+        /// <summary>
+        /// One step of the scroll animation: an overscroll shrinks by Springback, else a flung
+        /// list moves on and slows down by Velocity, until it stands still.
+        /// </summary>
+        void OnAnimationTick(object sender, EventArgs e)
+        {
+            int max = MaxScroll;
+            if (scrollOffset < 0 || scrollOffset > max)
+            {
+                int bound = scrollOffset < 0 ? 0 : max;
+                scrollOffset = bound + (int)((scrollOffset - bound) * (1 - springback));
+                speed = 0;
+            }
+            else if (Math.Abs(speed * animation.Interval) >= 1)
+            {
+                scrollOffset += (int)(speed * animation.Interval);
+                speed *= velocity;
+            }
+            else
+            {
+                animation.Stop();
+                indicatorShown = false;
+            }
+            Relayout();
+        }
+
+        void OnItemRequestAction(ISenseListItem item, RequestActionEventArgs e)
+        {
+            if (e.Action == RequestActionType.ShowChildren)
+            {
+                SetFocus(item, 0, 0);
+                ShowChildren();
+            }
+            else
+                Relayout();
+        }
+
+        void OnItemRequestParent(ISenseListItem item)
+        {
+            ShowParent();
+        }
 
         #endregion
     }
@@ -627,13 +1028,16 @@ namespace BribeRia.SenseSDK
     /// <summary>
     /// A slider row for the list. OnValueChanged reports an int value.
     /// </summary>
-    public class SensePanelTrackbarItem
+    public class SensePanelTrackbarItem : SensePanelItemBase
     {
 
         #region Constructors
 
-        public SensePanelTrackbarItem() { }
-        public SensePanelTrackbarItem(string text) { }
+        public SensePanelTrackbarItem() : this(null) { }
+        public SensePanelTrackbarItem(string text) : base(null)
+        {
+            this.text = text;
+        }
         #endregion
 
         #region Events
@@ -644,60 +1048,114 @@ namespace BribeRia.SenseSDK
         public delegate void ValueEventHandler(object sender, int value);
 
         public event ValueEventHandler OnValueChanged;
-
-        public event SenseListControl.RequestActionHandler RequestAction;
-
-        public event SenseListControl.RequestParentHandler RequestParent;
         #endregion
 
         #region Public
 
         #region Properties
 
-        public int Width { set { } }
+        string text;
+        int value;
+        int animationTarget;
+        Timer animation;
 
-        public int Height { set { } }
+        public string Text { get { return text; } set { Set(ref text, value); } }
 
-        public Rectangle ClientRectangle { set { } }
-
-        public bool Visible { set { } }
-
-        public bool Enabled { set { } }
-
-        public int Index { set { } }
-
-        public string Name { set { } }
-
-        public object Tag { set { } }
-
-        public List<SenseListControl.ISenseListItem> Children { set { } }
-
-        public string Text { set { } }
-
-        public int Value { set { } }
-
-        public bool ButtonAnimation { set { } }
-        public bool ProcessEntireButton { set { } }
-        public bool ShowSeparator { set { } }
+        /// <summary>
+        /// Kept within 0..100; a new value is reported through OnValueChanged.
+        /// </summary>
+        public int Value
+        {
+            get { return value; }
+            set
+            {
+                int clamped = Math.Max(0, Math.Min(100, value));
+                if (clamped == this.value)
+                    return;
+                Set(ref this.value, clamped);
+                OnValueChanged?.Invoke(this, clamped);
+            }
+        }
 
         #endregion
 
         #region Methods
 
-        public void Dispose() { }
+        public override void Dispose()
+        {
+            animation?.Dispose();
+            base.Dispose();
+        }
+
         /// <summary>
         /// Moves the slider to the value over time instead of jumping there at once.
         /// </summary>
-        public void AnimateValueTo(int value) { }
-        public void OnHandleCreated() { }
-        public void OnHandleDisposed() { }
-        public void OnGotFocus(int x, int y) { }
-        public void OnLostFocus(int x, int y) { }
-        public void OnMouseDown(int x, int y, ref bool invalidate) { }
-        public void OnMouseUp(int x, int y) { }
-        public void OnMouseMove(int x, int y) { }
-        public void OnRender(Graphics g) { }
-        public void OnResize() { }
+        public void AnimateValueTo(int value)
+        {
+            animationTarget = Math.Max(0, Math.Min(100, value));
+            if (animation == null)
+            {
+                animation = new Timer { Interval = 30 };
+                animation.Tick += (sender, e) =>
+                {
+                    int step = Math.Sign(animationTarget - this.value) * Math.Min(5, Math.Abs(animationTarget - this.value));
+                    Value = this.value + step;
+                    if (this.value == animationTarget)
+                        animation.Stop();
+                };
+            }
+            animation.Start();
+        }
+
+        /// <summary>
+        /// While enabled, a press or a drag on the bar moves the value under the finger.
+        /// </summary>
+        public override void OnMouseDown(int x, int y, ref bool invalidate)
+        {
+            base.OnMouseDown(x, y, ref invalidate);
+            if (Pressed)
+                Value = ValueAt(x);
+        }
+
+        public override void OnMouseMove(int x, int y)
+        {
+            if (Pressed && Enabled)
+                Value = ValueAt(x);
+        }
+
+        protected override void OnTap(int x, int y)
+        {
+            OnClick?.Invoke(this);
+        }
+
+        protected override void Render(Graphics g, Rectangle rect)
+        {
+            int half = rect.Height / 2;
+            SenseAPIs.SenseFont.Panel.Draw.LabelText(g, text, StringAlignment.Near, Rectangle.FromLTRB(rect.Left + Resolution.LRMargin, rect.Top, rect.Right, rect.Top + half), Enabled);
+            Rectangle bar = BarRectangle(rect);
+            SenseAPIs.SenseImage.Panel.Draw.TrackbarImageBase(g, bar, Pressed);
+            int filled = bar.Width * value / 100;
+            if (filled > 0)
+                g.FillGradientRectangle(new Rectangle(bar.Left, bar.Top + bar.Height * 3 / 8, filled, bar.Height / 4), Color.FromArgb(156, 211, 43), Color.FromArgb(94, 158, 15), FillDirection.TopToBottom);
+            int knob = bar.Height / 2;
+            if (Enabled)
+                g.DrawRoundedRectangle(Color.DimGray, Color.White, new Rectangle(bar.Left + filled - knob / 2, bar.Top + bar.Height / 4, knob, knob), new Size(knob, knob));
+        }
+
+        /// <summary>
+        /// The bar fills the lower half of the row, within the margins.
+        /// </summary>
+        static Rectangle BarRectangle(Rectangle rect)
+        {
+            int margin = Resolution.LRMargin * 2;
+            return new Rectangle(rect.Left + margin, rect.Top + rect.Height / 2, rect.Width - 2 * margin, rect.Height / 2);
+        }
+
+        int ValueAt(int x)
+        {
+            Rectangle bar = BarRectangle(ClientRectangle);
+            return bar.Width <= 0 ? 0 : (x - bar.Left) * 100 / bar.Width;
+        }
 
         #endregion
 
@@ -738,6 +1196,8 @@ namespace BribeRia.SenseSDK.DrawingCE
     public abstract class SenseColors
     {
         public SenseColors() { }
+
+        public static Color List_Background { get; } = Color.White;
     }
 }
 namespace BribeRia.SenseSDK.Localization
@@ -786,51 +1246,153 @@ namespace Microsoft.Drawing
         /// <summary>
         /// alpha is a byte, so 0 draws fully transparent and 255 fully opaque.
         /// </summary>
-        public static void DrawAlpha(System.Drawing.Graphics gDst, System.Drawing.Bitmap imgSrc, byte alpha, int x, int y) { }
+        public static void DrawAlpha(System.Drawing.Graphics gDst, System.Drawing.Bitmap imgSrc, byte alpha, int x, int y)
+        {
+            gDst.DrawAlpha(imgSrc, alpha, x, y);
+        }
     }
 }
 namespace Microsoft.Drawing
 {
-    public abstract class GraphicsExtension
+    public static class GraphicsExtension
     {
         #region Methods
 
-        public static void DrawAlpha(System.Drawing.Graphics gDst, System.Drawing.Bitmap imgSrc, byte alpha, int x, int y) { }
+        public static void DrawAlpha(this System.Drawing.Graphics gDst, System.Drawing.Bitmap imgSrc, byte alpha, int x, int y)
+        {
+            using (var attributes = new ImageAttributes())
+            {
+                attributes.SetColorMatrix(new ColorMatrix { Matrix33 = alpha / 255f });
+                gDst.DrawImage(imgSrc, new Rectangle(x, y, imgSrc.Width, imgSrc.Height), 0, 0, imgSrc.Width, imgSrc.Height, GraphicsUnit.Pixel, attributes);
+            }
+        }
 
-        public static void DrawImageAlphaChannel(System.Drawing.Graphics gDst, IImage image, int x, int y) { }
+        public static void DrawImageAlphaChannel(this System.Drawing.Graphics gDst, IImage image, int x, int y)
+        {
+            Size size;
+            image.GetPhysicalDimension(out size);
+            gDst.DrawImageAlphaChannel(image, new Rectangle(new Point(x, y), size));
+        }
 
-        public static void DrawImageAlphaChannel(System.Drawing.Graphics gDst, IImage image, Rectangle rect) { }
+        public static void DrawImageAlphaChannel(this System.Drawing.Graphics gDst, IImage image, Rectangle rect)
+        {
+            IntPtr hdc = gDst.GetHdc();
+            try
+            {
+                image.Draw(hdc, ref rect, IntPtr.Zero);
+            }
+            finally
+            {
+                gDst.ReleaseHdc(hdc);
+            }
+        }
 
-        public static void DrawGradientRoundedRectangleAlpha(System.Drawing.Graphics gDst, Rectangle rect, Color shadowLight, Color shadowStart, Color shadowEnd, Size corners, byte alpha) { }
+        public static void DrawGradientRoundedRectangleAlpha(this System.Drawing.Graphics gDst, Rectangle rect, Color shadowLight, Color shadowStart, Color shadowEnd, Size corners, byte alpha)
+        {
+            gDst.DrawGradientRoundedRectangle(rect, Color.FromArgb(alpha, shadowLight), Color.FromArgb(alpha, shadowStart), Color.FromArgb(alpha, shadowEnd), corners);
+        }
 
-        public static void DrawImageTransparent(System.Drawing.Graphics gDst, System.Drawing.Image image, Rectangle rect) { }
+        /// <summary>
+        /// The colour of the image's top left pixel is the transparent one.
+        /// </summary>
+        public static void DrawImageTransparent(this System.Drawing.Graphics gDst, System.Drawing.Image image, Rectangle rect)
+        {
+            Bitmap bitmap = image as Bitmap;
+            if (bitmap == null)
+                gDst.DrawImage(image, rect);
+            else
+                gDst.DrawImageTransparent(image, rect, bitmap.GetPixel(0, 0));
+        }
 
         /// <summary>
         /// Pixels of transparentColor are skipped. The shorter overload takes no color argument.
         /// </summary>
-        public static void DrawImageTransparent(System.Drawing.Graphics gDst, System.Drawing.Image image, Rectangle rect, Color transparentColor) { }
+        public static void DrawImageTransparent(this System.Drawing.Graphics gDst, System.Drawing.Image image, Rectangle rect, Color transparentColor)
+        {
+            using (var attributes = new ImageAttributes())
+            {
+                attributes.SetColorKey(transparentColor, transparentColor);
+                gDst.DrawImage(image, rect, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, attributes);
+            }
+        }
 
-        public static void FillGradientRectangle(System.Drawing.Graphics gDst, Rectangle rect, Color colorStart, Color colorFinish, FillDirection direction) { }
+        public static void FillGradientRectangle(this System.Drawing.Graphics gDst, Rectangle rect, Color colorStart, Color colorFinish, FillDirection direction)
+        {
+            if (rect.Width <= 0 || rect.Height <= 0)
+                return;
+            var mode = direction == FillDirection.LeftToRight ? LinearGradientMode.Horizontal : LinearGradientMode.Vertical;
+            using (var brush = new LinearGradientBrush(rect, colorStart, colorFinish, mode))
+                gDst.FillRectangle(brush, rect);
+        }
 
-        public static void DrawGradientRoundedRectangle(System.Drawing.Graphics gDst, Rectangle rect, Color shadowLight,
-            Color shadowStart, Color shadowEnd, Size corners) { }
+        /// <summary>
+        /// Fills the rounded rectangle with a top to bottom gradient and outlines it in shadowLight.
+        /// </summary>
+        public static void DrawGradientRoundedRectangle(this System.Drawing.Graphics gDst, Rectangle rect, Color shadowLight,
+            Color shadowStart, Color shadowEnd, Size corners)
+        {
+            if (rect.Width <= 0 || rect.Height <= 0)
+                return;
+            using (GraphicsPath path = RoundedPath(rect, corners))
+            using (var brush = new LinearGradientBrush(rect, shadowStart, shadowEnd, LinearGradientMode.Vertical))
+            using (var pen = new Pen(shadowLight))
+            {
+                gDst.FillPath(brush, path);
+                gDst.DrawPath(pen, path);
+            }
+        }
 
-        public static void DrawRoundedRectangle(System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners) { }
+        public static void DrawRoundedRectangle(this System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners)
+        {
+            using (var p = new Pen(pen))
+                gDst.DrawRoundedRect(p, bgColor, rect, corners);
+        }
 
         /// <summary>
         /// The name is spelled "Rectandle"; callers must use that exact spelling.
         /// </summary>
-        public static void DrawRectandleAlpha(System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, byte alpha) { }
+        public static void DrawRectandleAlpha(this System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, byte alpha)
+        {
+            gDst.DrawRoundedRectangleAlpha(pen, bgColor, rect, Size.Empty, alpha);
+        }
 
-        public static void DrawRoundedRectangleAlpha(System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners, byte alpha) { }
+        public static void DrawRoundedRectangleAlpha(this System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners, byte alpha)
+        {
+            using (var p = new Pen(Color.FromArgb(alpha, pen)))
+                gDst.DrawRoundedRect(p, Color.FromArgb(alpha, bgColor), rect, corners);
+        }
 
-        public static void DrawRoundedRect(System.Drawing.Graphics g, System.Drawing.Pen p, Color bgColor, Rectangle r, Size s) { }
+        public static void DrawRoundedRect(this System.Drawing.Graphics g, System.Drawing.Pen p, Color bgColor, Rectangle r, Size s)
+        {
+            using (GraphicsPath path = RoundedPath(r, s))
+            using (var brush = new SolidBrush(bgColor))
+            {
+                g.FillPath(brush, path);
+                g.DrawPath(p, path);
+            }
+        }
 
+        /// <summary>
+        /// The outline of rect with corners of the given width and height; square corners for an
+        /// empty size.
+        /// </summary>
+        static GraphicsPath RoundedPath(Rectangle r, Size corners)
+        {
+            var path = new GraphicsPath();
+            int w = Math.Min(corners.Width, r.Width), h = Math.Min(corners.Height, r.Height);
+            if (w <= 0 || h <= 0)
+            {
+                path.AddRectangle(r);
+                return path;
+            }
+            path.AddArc(r.Left, r.Top, w, h, 180, 90);
+            path.AddArc(r.Right - w, r.Top, w, h, 270, 90);
+            path.AddArc(r.Right - w, r.Bottom - h, w, h, 0, 90);
+            path.AddArc(r.Left, r.Bottom - h, w, h, 90, 90);
+            path.CloseFigure();
+            return path;
+        }
 
-        #endregion
-
-        #region Constructors
-        public GraphicsExtension() { }
         #endregion
     }
 }

@@ -3,13 +3,14 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using Microsoft.Drawing;
+using BribeRia.SenseSDK.DrawingCE;
 
 namespace BribeRia.SenseSDK
 {
     /// <summary>
     /// This item is driven by its owner through the On methods, like the other panel items.
     /// </summary>
-    public class SensePanelCheckboxItem
+    public class SensePanelCheckboxItem : SensePanelStatusItem
     {
         public delegate void ClickEventHandler(object item);
         /// <summary>
@@ -17,45 +18,42 @@ namespace BribeRia.SenseSDK
         /// both must be attached through their own delegate types.
         /// </summary>
         public delegate void StatusEventHandler(object item, ItemStatus status);
-        public bool ButtonAnimation { set { } }
-        public List<SenseListControl.ISenseListItem> Children { set { } }
-        public Rectangle ClientRectangle { set { } }
-        public bool Enabled { set { } }
-        public int Height { set { } }
-        public int Index { set { } }
-        public IImage IThumbnail { set { } }
-        public string Name { set { } }
-        public bool ProcessEntireButton { set { } }
-        public string PrimaryText { set { } }
-        public string SecondaryText { set { } }
-        public bool ShowSeparator { set { } }
+        IImage iThumbnail;
+        Image thumbnail;
+        public IImage IThumbnail { get { return iThumbnail; } set { Set(ref iThumbnail, value); } }
+        public Image Thumbnail { get { return thumbnail; } set { Set(ref thumbnail, value); } }
+        public SensePanelCheckboxItem() : this(null) { }
+        public SensePanelCheckboxItem(string name) : base(name) { }
+        public event ClickEventHandler OnClick;
         /// <summary>
         /// Status is the state that OnStatusChanged passes to handlers.
         /// </summary>
-        public ItemStatus Status { set { } }
-        public object Tag { set { } }
-        public Image Thumbnail { set { } }
-        public bool Visible { set { } }
-        public int Width { set { } }
-        public SensePanelCheckboxItem() { }
-        public SensePanelCheckboxItem(string name) { }
-        public event ClickEventHandler OnClick;
         public event StatusEventHandler OnStatusChanged;
-        public event SenseListControl.RequestActionHandler RequestAction;
-        public event SenseListControl.RequestParentHandler RequestParent;
-        public void Dispose() { }
-        public void OnHandleCreated() { }
-        public void OnHandleDisposed() { }
-        public void OnGotFocus(int x, int y) { }
-        public void OnLostFocus(int x, int y) { }
+
+        protected override void ReportStatus(ItemStatus status)
+        {
+            OnStatusChanged?.Invoke(this, status);
+        }
+
         /// <summary>
-        /// handled is passed by reference so the caller can learn whether this item consumed the
-        /// press.
+        /// A tap on the box, or anywhere with ProcessEntireButton, toggles the status; elsewhere
+        /// on the row it is a click.
         /// </summary>
-        public void OnMouseDown(int x, int y, ref bool handled) { }
-        public void OnMouseUp(int x, int y) { }
-        public void OnMouseMove(int x, int y) { }
-        public void OnRender(Graphics g) { }
-        public void OnResize() { }
+        protected override void OnTap(int x, int y)
+        {
+            if (!ToggleOnButton(x))
+                OnClick?.Invoke(this);
+        }
+
+        protected override void Render(Graphics g, Rectangle rect)
+        {
+            int side = Resolution.Scale(18);
+            var box = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
+            RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, box.Left, rect.Bottom), PrimaryText, SecondaryText, thumbnail, iThumbnail);
+            g.DrawRoundedRectangle(Enabled ? Color.DimGray : Color.LightGray, Color.White, box, new Size(side / 4, side / 4));
+            if (Status == ItemStatus.On)
+                using (var pen = new Pen(Enabled ? Color.FromArgb(94, 158, 15) : Color.Gray, Resolution.Scale(3)))
+                    g.DrawLines(pen, new[] { new Point(box.Left + side / 5, box.Top + side / 2), new Point(box.Left + side * 2 / 5, box.Bottom - side / 4), new Point(box.Right - side / 5, box.Top + side / 5) });
+        }
     }
 }

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Microsoft.CompactFramework.Design;
 
 using BribeRia.SenseSDK;
-using BribeRia.SenseSDK.Win32;
 using BribeRia.SenseSDK.DrawingCE;
 using Microsoft.Drawing;
 

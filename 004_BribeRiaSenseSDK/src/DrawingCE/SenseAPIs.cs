@@ -4,7 +4,6 @@ using System.Windows.Forms;
 
 using Microsoft.Drawing;
 using BribeRia.SenseSDK.DrawingCE;
-using BribeRia.SenseSDK.API;
 
 namespace BribeRia.SenseSDK.DrawingCE
 {
@@ -73,6 +72,18 @@ namespace BribeRia.SenseSDK.DrawingCE
 
         public sealed class SenseFont
         {
+            static readonly Color DisabledText = Color.DarkGray;
+
+            /// <summary>
+            /// One line of text, vertically centred in rect and cut with an ellipsis when too long.
+            /// </summary>
+            static void DrawText(Graphics g, string text, Font font, Color color, Rectangle rect, StringAlignment alignment)
+            {
+                using (var brush = new SolidBrush(color))
+                using (var format = new StringFormat(StringFormatFlags.NoWrap) { Alignment = alignment, LineAlignment = StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
+                    g.DrawString(text ?? "", font, brush, rect, format);
+            }
+
             /// <summary>
             /// Positions for drawing a panel with a primary line and an optional secondary line;
             /// HasPrimaryText and HasSecondaryText report which of the two are present.
@@ -113,11 +124,11 @@ namespace BribeRia.SenseSDK.DrawingCE
 
             public sealed class Control
             {
-                static public Font DefaultFont { get; }
-                static public Font HeaderFont { get; }
-                static public Font LabelFont { get; }
+                static public Font DefaultFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
+                static public Font HeaderFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Bold);
+                static public Font LabelFont { get; } = new Font(FontFamily.GenericSansSerif, 8f, FontStyle.Regular);
                 static public Font NumericFont { get; }
-                static public Font OnOffFont { get; }
+                static public Font OnOffFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Bold);
 
                 /// <summary>
                 /// The Draw methods take the caller's Graphics and target rectangle and do not own
@@ -127,10 +138,12 @@ namespace BribeRia.SenseSDK.DrawingCE
                 {
                     public static void ButtonText(Graphics g, string text, Rectangle rect, bool enabled, bool flat)
                     {
+                        DrawText(g, text, DefaultFont, enabled ? Color.Black : DisabledText, rect, StringAlignment.Center);
                     }
 
                     public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
                     {
+                        DrawText(g, text, DefaultFont, !enabled ? DisabledText : highlighted ? Color.White : Color.Black, rect, StringAlignment.Near);
                     }
 
                     public static void ComboDropdownText(Graphics g, string text, Rectangle rect, bool highlighted)
@@ -151,6 +164,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void HeaderText(Graphics g, string text, Rectangle rect)
                     {
+                        DrawText(g, text, HeaderFont, Color.White, Rectangle.FromLTRB(rect.Left + Resolution.LRMargin, rect.Top, rect.Right - Resolution.LRMargin, rect.Bottom), StringAlignment.Near);
                     }
 
                     public static void LabelText(Graphics g, string text, Rectangle rect, HorizontalAlignment textAlign, bool enabled)
@@ -166,6 +180,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// </summary>
                     public static void OnOffText(Graphics g, Rectangle availRect, bool on, bool enabled)
                     {
+                        DrawText(g, on ? "ON" : "OFF", Control.OnOffFont, enabled ? Color.White : DisabledText, availRect, StringAlignment.Center);
                     }
 
                     /// <summary>
@@ -198,7 +213,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// The time is passed as two separate parts plus an AM/PM value, each part with
                     /// its own highlight flag so either one can be shown as selected.
                     /// </summary>
-                    public static void TimeText(Graphics g, bool flat, string first, string second, Time.AM_PM amPm, Rectangle rect, bool firstHighlighted, bool secondHighlighted)
+                    public static void TimeText(Graphics g, bool flat, string first, string second, Meridiem amPm, Rectangle rect, bool firstHighlighted, bool secondHighlighted)
                     {
                     }
                 }
@@ -222,21 +237,23 @@ namespace BribeRia.SenseSDK.DrawingCE
 
             public sealed class Panel
             {
-                static public Font DividerFont { get; }
+                static public Font DividerFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Bold);
                 static public Font MenuFont { get; }
-                static public Font PrimaryFont { get; }
+                static public Font PrimaryFont { get; } = new Font(FontFamily.GenericSansSerif, 10f, FontStyle.Regular);
                 static public Font ScrollFont { get; }
                 static public Font ScrollFontLarge { get; }
-                static public Font SecondaryFont { get; }
+                static public Font SecondaryFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Regular);
 
                 public sealed class Draw
                 {
                     public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
                     {
+                        DrawText(g, text, PrimaryFont, !enabled ? DisabledText : highlighted ? Color.White : Color.Black, rect, StringAlignment.Near);
                     }
 
                     public static void DividerText(Graphics g, string text, Rectangle rect)
                     {
+                        DrawText(g, text, DividerFont, Color.White, Rectangle.FromLTRB(rect.Left + Resolution.LRMargin, rect.Top, rect.Right - Resolution.LRMargin, rect.Bottom), StringAlignment.Near);
                     }
 
                     /// <summary>
@@ -246,6 +263,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// </summary>
                     public static void LabelText(Graphics g, string text, StringAlignment textAlign, Rectangle rect, bool enabled)
                     {
+                        DrawText(g, text, PrimaryFont, enabled ? Color.Black : DisabledText, rect, textAlign);
                     }
 
                     public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
@@ -254,6 +272,15 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void OnOffText(Graphics g, Rectangle availRect, bool on, bool enabled)
                     {
+                        Control.Draw.OnOffText(g, availRect, on, enabled);
+                    }
+
+                    /// <summary>
+                    /// The smaller grey line under a panel's primary text.
+                    /// </summary>
+                    internal static void SecondaryText(Graphics g, string text, Rectangle rect)
+                    {
+                        DrawText(g, text, SecondaryFont, Color.Gray, rect, StringAlignment.Near);
                     }
 
                     public static void MenuText(Graphics g, PanelTextLayout layout)
@@ -286,10 +313,28 @@ namespace BribeRia.SenseSDK.DrawingCE
 			/// </summary>
 			public static void ReleaseIImage(IImage image)
 			{
+				(image as IDisposable)?.Dispose();
+			}
+
+			/// <summary>
+			/// A picture embedded in the library under the name, such as "about".
+			/// </summary>
+			public static IImage GetIImageFromResource(string name)
+			{
+				using (var stream = typeof(SenseAPIs).Assembly.GetManifestResourceStream("BribeRia.SenseSDK.Resources." + name + ".png"))
+					return ImagingFactory.CreateImageFromStream(stream);
+			}
+
+			public static Size GetIImageSize(IImage image)
+			{
+				var info = new ImageInfo();
+				image.GetImageInfo(ref info);
+				return new Size((int)info.Width, (int)info.Height);
 			}
 
 			public static void DrawTransparentImage(Graphics g, Image image, Rectangle rect)
 			{
+				g.DrawImageTransparent(image, rect);
 			}
 
 			public sealed class Control
@@ -298,6 +343,9 @@ namespace BribeRia.SenseSDK.DrawingCE
 				{
 					public static void ComboDropdownImage(Graphics g, Rectangle rect)
 					{
+						int side = Math.Min(rect.Width, rect.Height) / 3;
+						int cx = rect.Left + rect.Width / 2, cy = rect.Top + rect.Height / 2;
+						g.FillPolygon(Brushes.Gray, new[] { new Point(cx - side, cy - side / 2), new Point(cx + side, cy - side / 2), new Point(cx, cy + side / 2) });
 					}
 
 					/// <summary>
@@ -306,6 +354,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// </summary>
 					public static void HeaderImage(Graphics g, int screenWidth, int screenHeight)
 					{
+						g.FillGradientRectangle(new Rectangle(0, 0, screenWidth, screenHeight), Color.FromArgb(80, 80, 80), Color.Black, FillDirection.TopToBottom);
 					}
 
 					/// <summary>
@@ -317,6 +366,9 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool highlighted, bool enabled)
 					{
+						Color start = !enabled ? Color.LightGray : on ? Color.FromArgb(156, 211, 43) : Color.FromArgb(150, 150, 150);
+						Color end = !enabled ? Color.Silver : on ? Color.FromArgb(94, 158, 15) : Color.FromArgb(90, 90, 90);
+						g.DrawGradientRoundedRectangle(rect, highlighted ? Color.White : Color.DimGray, start, end, new Size(rect.Height / 2, rect.Height / 2));
 					}
 
 					public static void ScrollImage(Graphics g)
@@ -329,6 +381,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void ScrollIndicator(Graphics g, Rectangle rect)
 					{
+						g.DrawRoundedRectangleAlpha(Color.DimGray, Color.Gray, rect, new Size(rect.Width, rect.Width), 160);
 					}
 
 					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
@@ -399,7 +452,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// First and second parts each carry a highlighted flag and a hot flag, so each
 					/// can show its own pressed or focused state.
 					/// </summary>
-					public static void TimeImage(Graphics g, Rectangle rect, bool firstHighlighted, bool firstHot, bool secondHighlighted, bool secondHot, bool enabled, bool left, Time.AM_PM amPm)
+					public static void TimeImage(Graphics g, Rectangle rect, bool firstHighlighted, bool firstHot, bool secondHighlighted, bool secondHot, bool enabled, bool left, Meridiem amPm)
 					{
 					}
 
@@ -409,7 +462,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 						{
 						}
 
-						public static void TimeImage(Graphics g, Rectangle rect, bool firstHot, bool secondHot, Time.AM_PM amPm)
+						public static void TimeImage(Graphics g, Rectangle rect, bool firstHot, bool secondHot, Meridiem amPm)
 						{
 						}
 					}
@@ -422,6 +475,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 				{
 					public static void DividerImage(Graphics g, int y, int panelWidth)
 					{
+						g.FillGradientRectangle(new Rectangle(0, y, panelWidth, Resolution.Scale(SensePanelDividerItem.DividerHeight)), Color.FromArgb(120, 120, 120), Color.FromArgb(70, 70, 70), FillDirection.TopToBottom);
 					}
 
 					public static void NumericImageState(Graphics g, Rectangle rect, bool left, bool enabled)
@@ -438,6 +492,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void SelectedImage(Graphics g, Rectangle rect)
 					{
+						g.FillGradientRectangle(rect, Color.FromArgb(156, 211, 43), Color.FromArgb(94, 158, 15), FillDirection.TopToBottom);
 					}
 
 					public static void SeparatorImage(Graphics g, int y, int panelWidth)
@@ -446,6 +501,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void SeparatorImage(Graphics g, Rectangle rect)
 					{
+						g.DrawLine(Pens.LightGray, rect.Left, rect.Bottom - 1, rect.Right, rect.Bottom - 1);
 					}
 
 					/// <summary>
@@ -453,14 +509,27 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// </summary>
 					public static void ThumbnailImage(Graphics g, Image image, Size targetSize, Rectangle panelRect)
 					{
+						g.DrawImageTransparent(image, ThumbnailRect(targetSize, panelRect));
 					}
 
 					public static void ThumbnailIImage(Graphics g, IImage image, Size targetSize, Rectangle panelRect)
 					{
+						g.DrawImageAlphaChannel(image, ThumbnailRect(targetSize, panelRect));
 					}
 
 					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
 					{
+						int h = Math.Max(2, rect.Height / 4);
+						var track = new Rectangle(rect.Left, rect.Top + (rect.Height - h) / 2, rect.Width, h);
+						g.DrawRoundedRectangle(highlighted ? Color.FromArgb(94, 158, 15) : Color.Gray, Color.Gainsboro, track, new Size(h, h));
+					}
+
+					/// <summary>
+					/// A thumbnail of targetSize at the left of the panel, centred vertically.
+					/// </summary>
+					static Rectangle ThumbnailRect(Size targetSize, Rectangle panelRect)
+					{
+						return new Rectangle(new Point(panelRect.Left + Resolution.LRMargin, panelRect.Top + (panelRect.Height - targetSize.Height) / 2), targetSize);
 					}
 				}
 

@@ -8,7 +8,7 @@ namespace Microsoft.Drawing
     /// For ComImport interfaces, member order must match the native vtable. Reordering or inserting
     /// members calls the wrong native slots.
     /// </summary>
-    [ComImport]
+    // No COM here, so not a ComImport.
     public interface IBitmapImage
     {
         UInt32 GetSize(ref Size size);
@@ -22,10 +22,10 @@ namespace Microsoft.Drawing
     /// <summary>
     /// Member order here is bound to the native vtable in the same way.
     /// </summary>
-    [ComImport]
+    // No COM here: implemented by the library itself (ImagingFactory), so not a ComImport.
     public interface IImage
     {
-        UInt32 GetPhysicalDimension(ref Size size);
+        UInt32 GetPhysicalDimension(out Size size);
         UInt32 GetImageInfo(ref ImageInfo imageInfo);
         UInt32 SetImageFlags(UInt32 flags);
         UInt32 Draw(IntPtr hdc, ref Rectangle bounds, IntPtr imgAttributes);

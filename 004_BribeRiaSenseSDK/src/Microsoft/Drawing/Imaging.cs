@@ -1,0 +1,168 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Drawing
+{
+    /// <summary>
+    /// Imaging pixel formats; the values are those of GDI+'s PixelFormat.
+    /// </summary>
+    public enum PixelFormatID
+    {
+        PixelFormat24bppRGB = 0x00021808,
+        PixelFormat32bppRGB = 0x00022009,
+        PixelFormat32bppARGB = 0x0026200A
+    }
+
+    [StructLayout(LayoutKind.Sequential)]
+    public struct BitmapData
+    {
+        public uint Width;
+        public uint Height;
+        public int Stride;
+        public PixelFormatID PixelFormat;
+        public IntPtr Scan0;
+        public IntPtr Reserved;
+    }
+
+    [StructLayout(LayoutKind.Sequential)]
+    public struct ImageInfo
+    {
+        public Guid RawDataFormat;
+        public PixelFormatID PixelFormat;
+        public uint Width;
+        public uint Height;
+        public uint TileWidth;
+        public uint TileHeight;
+        public double Xdpi;
+        public double Ydpi;
+        public uint Flags;
+    }
+
+    /// <summary>
+    /// What the factory does with the caller's buffer once the image is made.
+    /// </summary>
+    public enum BufferDisposalFlag
+    {
+        BufferDisposalFlagNone
+    }
+
+    public enum FillDirection
+    {
+        LeftToRight,
+        TopToBottom
+    }
+
+    [StructLayout(LayoutKind.Sequential)]
+    public struct BlendFunction
+    {
+        public byte BlendOp;
+        public byte BlendFlags;
+        public byte SourceConstantAlpha;
+        public byte AlphaFormat;
+    }
+
+    public enum TernaryRasterOperations : uint
+    {
+        SRCCOPY = 0x00CC0020
+    }
+
+    /// <summary>
+    /// Makes IImages from encoded pictures (PNG, JPEG, GIF, BMP), decoded and drawn with
+    /// System.Drawing.
+    /// </summary>
+    public sealed class ImagingFactory
+    {
+        static readonly ImagingFactory imaging = new ImagingFactory();
+
+        public static ImagingFactory GetImaging()
+        {
+            return imaging;
+        }
+
+        /// <summary>
+        /// Decodes the first size bytes of buffer; the buffer is copied, so the caller keeps it.
+        /// Returns 0 (S_OK), or throws when the data is no picture.
+        /// </summary>
+        public uint CreateImageFromBuffer(byte[] buffer, uint size, BufferDisposalFlag disposalFlag, out IImage image)
+        {
+            using (var stream = new MemoryStream(buffer, 0, (int)size))
+                image = CreateImageFromStream(stream);
+            return 0;
+        }
+
+        internal static IImage CreateImageFromStream(Stream stream)
+        {
+            using (var decoded = new Bitmap(stream))
+                return new BitmapImage(new Bitmap(decoded));
+        }
+    }
+
+    /// <summary>
+    /// An IImage over a decoded bitmap. Sizes are reported in pixels.
+    /// </summary>
+    internal sealed class BitmapImage : IImage, IDisposable
+    {
+        readonly Bitmap bitmap;
+        uint flags;
+
+        internal BitmapImage(Bitmap bitmap)
+        {
+            this.bitmap = bitmap;
+        }
+
+        public uint GetPhysicalDimension(out Size size)
+        {
+            size = bitmap.Size;
+            return 0;
+        }
+
+        public uint GetImageInfo(ref ImageInfo imageInfo)
+        {
+            imageInfo.RawDataFormat = bitmap.RawFormat.Guid;
+            imageInfo.PixelFormat = (PixelFormatID)(int)bitmap.PixelFormat;
+            imageInfo.Width = (uint)bitmap.Width;
+            imageInfo.Height = (uint)bitmap.Height;
+            imageInfo.TileWidth = imageInfo.Width;
+            imageInfo.TileHeight = 1;
+            imageInfo.Xdpi = bitmap.HorizontalResolution;
+            imageInfo.Ydpi = bitmap.VerticalResolution;
+            imageInfo.Flags = flags;
+            return 0;
+        }
+
+        public uint SetImageFlags(uint flags)
+        {
+            this.flags = flags;
+            return 0;
+        }
+
+        /// <summary>
+        /// Draws the picture, with its alpha channel, scaled into bounds on the device context.
+        /// </summary>
+        public uint Draw(IntPtr hdc, ref Rectangle bounds, IntPtr imgAttributes)
+        {
+            using (Graphics g = Graphics.FromHdc(hdc))
+                g.DrawImage(bitmap, bounds);
+            return 0;
+        }
+
+        // Image sinks are not supported: E_NOTIMPL.
+        public uint PushIntoSink()
+        {
+            return 0x80004001;
+        }
+
+        public uint GetThumbnail(uint width, uint height, ref IImage thumbnail)
+        {
+            thumbnail = new BitmapImage(new Bitmap(bitmap, (int)width, (int)height));
+            return 0;
+        }
+
+        public void Dispose()
+        {
+            bitmap.Dispose();
+        }
+    }
+}
