@@ -117,6 +117,7 @@ namespace BribeRia.SenseSDK
         float velocity = 0.9f, springback = 0.9f;
         readonly Timer animation = new Timer();
         Bitmap listImage;
+        TextBox editor;
 
         /// <summary>
         /// The designer serializes this, but it is kept out of the property grid.
@@ -357,6 +358,7 @@ namespace BribeRia.SenseSDK
             OnBeforeShowItemChildren?.Invoke(item, ref cancel);
             if (cancel || item.Children.Count == 0)
                 return;
+            EndEdit();
             foreach (ISenseListItem shown in items)
                 Detach(shown);
             parents.Push(new Level { Items = items, Focused = item, ScrollOffset = scrollOffset });
@@ -425,6 +427,7 @@ namespace BribeRia.SenseSDK
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e);
+            EndEdit();
             animation.Stop();
             mouseDown = true;
             dragging = false;
@@ -610,6 +613,7 @@ namespace BribeRia.SenseSDK
 
         ISenseListItem PopLevel()
         {
+            EndEdit();
             foreach (ISenseListItem item in items)
                 Detach(item);
             Level level = parents.Pop();
@@ -661,8 +665,39 @@ namespace BribeRia.SenseSDK
                 SetFocus(item, 0, 0);
                 ShowChildren();
             }
+            else if (e.Action == RequestActionType.Edit)
+                BeginEdit((SensePanelTextboxItem)item);
             else
                 Relayout();
+        }
+
+        /// <summary>
+        /// Puts a text box over the item's text; what is typed goes to the item when the box loses
+        /// the focus, the list moves, or Enter ends a single line.
+        /// </summary>
+        void BeginEdit(SensePanelTextboxItem item)
+        {
+            EndEdit();
+            editor = new TextBox { Text = item.Text, Multiline = item.Multiline, WordWrap = item.WordWrap, Bounds = item.TextArea, Tag = item };
+            editor.LostFocus += (sender, e) => EndEdit();
+            editor.KeyDown += (sender, e) =>
+            {
+                if (e.KeyCode == Keys.Enter && !editor.Multiline)
+                    EndEdit();
+            };
+            Controls.Add(editor);
+            editor.Focus();
+        }
+
+        void EndEdit()
+        {
+            TextBox box = editor;
+            if (box == null)
+                return;
+            editor = null;
+            ((SensePanelTextboxItem)box.Tag).Text = box.Text;
+            Controls.Remove(box);
+            box.Dispose();
         }
 
         void OnItemRequestParent(ISenseListItem item)

@@ -183,6 +183,11 @@ namespace BribeRia.SenseSDK
             RequestAction?.Invoke(this, new RequestActionEventArgs(RequestActionType.ShowChildren));
         }
 
+        internal void RequestEdit()
+        {
+            RequestAction?.Invoke(this, new RequestActionEventArgs(RequestActionType.Edit));
+        }
+
         protected void RequestShowParent()
         {
             RequestParent?.Invoke(this);

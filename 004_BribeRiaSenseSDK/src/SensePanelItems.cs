@@ -126,9 +126,32 @@ namespace BribeRia.SenseSDK
         public int LabelWidth { get { return labelWidth; } set { Set(ref labelWidth, value); } }
 
         public string Text { get { return text; } set { Set(ref text, value); } }
+
+        /// <summary>
+        /// Unless read-only, a tap lets the user type the text in place.
+        /// </summary>
         public bool ReadOnly { get; set; }
         public bool Multiline { get { return multiline; } set { Set(ref multiline, value); } }
         public bool WordWrap { get { return wordWrap; } set { Set(ref wordWrap, value); } }
+
+        /// <summary>
+        /// Where the text goes, right of the label.
+        /// </summary>
+        internal Rectangle TextArea
+        {
+            get
+            {
+                int margin = Resolution.LRMargin;
+                var area = Rectangle.Inflate(ClientRectangle, -margin, -margin / 2);
+                return Rectangle.FromLTRB(area.Left + area.Width * labelWidth / 100 + margin, area.Top, area.Right, area.Bottom);
+            }
+        }
+
+        protected override void OnTap(int x, int y)
+        {
+            if (!ReadOnly)
+                RequestEdit();
+        }
 
         protected override void Render(Graphics g, Rectangle rect)
         {
@@ -137,7 +160,7 @@ namespace BribeRia.SenseSDK
             int labelRight = area.Left + area.Width * labelWidth / 100;
             var label = Rectangle.FromLTRB(area.Left, area.Top, labelRight, multiline ? area.Top + Resolution.Scale(20) : area.Bottom);
             SenseAPIs.SenseFont.Panel.Draw.LabelText(g, labelText, StringAlignment.Near, label, Enabled);
-            var textArea = Rectangle.FromLTRB(labelRight + margin, area.Top, area.Right, area.Bottom);
+            Rectangle textArea = TextArea;
             StringFormatFlags flags = multiline ? (wordWrap ? 0 : StringFormatFlags.NoWrap) : StringFormatFlags.NoWrap;
             using (var brush = new SolidBrush(Enabled ? Color.Black : Color.DarkGray))
             using (var format = new StringFormat(flags) { LineAlignment = multiline ? StringAlignment.Near : StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })

@@ -33,7 +33,9 @@ namespace BribeRia.SenseSDK
         /// <summary>The item's look changed: repaint it.</summary>
         Invalidate,
         /// <summary>Focus the item and show its Children.</summary>
-        ShowChildren
+        ShowChildren,
+        /// <summary>Let the user type the text of a textbox item in place.</summary>
+        Edit
     }
 
     public class RequestActionEventArgs : EventArgs

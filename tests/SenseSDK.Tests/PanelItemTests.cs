@@ -137,6 +137,27 @@ namespace SenseSDK.Tests
         }
 
         [Fact]
+        public void Textbox_TakesTypedTextUnlessReadOnly()
+        {
+            var list = new TestList();
+            var locked = new SensePanelTextboxItem("l") { LabelText = "Log", ReadOnly = true, Text = "kept" };
+            var name = new SensePanelTextboxItem("n") { LabelText = "Name", LabelWidth = 30, Text = "old" };
+            list.AddItem(locked);
+            list.AddItem(name);
+            list.Tap(locked, OnButton);
+            Assert.Empty(list.Controls);
+            list.Tap(name, OnButton);
+            var editor = (System.Windows.Forms.TextBox)list.Controls[0];
+            Assert.Equal("old", editor.Text);
+            Assert.True(name.ClientRectangle.Contains(editor.Bounds));
+            editor.Text = "new";
+            list.Tap(locked, OnText);
+            Assert.Equal("new", name.Text);
+            Assert.Equal("kept", locked.Text);
+            Assert.Empty(list.Controls);
+        }
+
+        [Fact]
         public void ButtonAndDivider_ClickOnlyWhenEnabledAndDrawTheirLooks()
         {
             var list = new TestList();
