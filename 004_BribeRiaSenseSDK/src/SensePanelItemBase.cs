@@ -80,7 +80,6 @@ namespace BribeRia.SenseSDK
         }
 
         protected bool Pressed { get; private set; }
-        protected bool Focused { get; private set; }
 
         public virtual void Dispose()
         {
@@ -136,14 +135,13 @@ namespace BribeRia.SenseSDK
         {
         }
 
+        // Focus shows no look of its own: a tap shows the pressed one.
         public void OnGotFocus(int x, int y)
         {
-            Focused = true;
         }
 
         public void OnLostFocus(int x, int y)
         {
-            Focused = false;
         }
 
         /// <summary>
@@ -221,10 +219,7 @@ namespace BribeRia.SenseSDK
             SenseAPIs.SenseFont.Panel.Draw.SecondaryText(g, secondary, new Rectangle(area.X, area.Y + half, area.Width, area.Height - half));
         }
     }
-}
 
-namespace BribeRia.SenseSDK
-{
     /// <summary>
     /// An item with a primary and a secondary line and an on or off status, toggled by a tap on
     /// its button.
