@@ -1171,7 +1171,7 @@ namespace BribeRia.SenseSDK
             SenseAPIs.SenseImage.Panel.Draw.TrackbarImageBase(g, bar, Pressed);
             int filled = bar.Width * value / 100;
             if (filled > 0)
-                g.FillGradientRectangle(new Rectangle(bar.Left, bar.Top + bar.Height * 3 / 8, filled, bar.Height / 4), Color.FromArgb(156, 211, 43), Color.FromArgb(94, 158, 15), FillDirection.TopToBottom);
+                g.FillGradientRectangle(new Rectangle(bar.Left, bar.Top + bar.Height * 3 / 8, filled, bar.Height / 4), SenseColors.Selection_Light, SenseColors.Selection_Dark, FillDirection.TopToBottom);
             int knob = bar.Height / 2;
             if (Enabled)
                 g.DrawRoundedRectangle(Color.DimGray, Color.White, new Rectangle(bar.Left + filled - knob / 2, bar.Top + bar.Height / 4, knob, knob), new Size(knob, knob));
@@ -1233,6 +1233,10 @@ namespace BribeRia.SenseSDK.DrawingCE
         public SenseColors() { }
 
         public static Color List_Background { get; } = Color.White;
+
+        // The green of a pressed or selected row, from its top to its bottom.
+        internal static readonly Color Selection_Light = Color.FromArgb(156, 211, 43);
+        internal static readonly Color Selection_Dark = Color.FromArgb(94, 158, 15);
     }
 }
 namespace BribeRia.SenseSDK.Localization

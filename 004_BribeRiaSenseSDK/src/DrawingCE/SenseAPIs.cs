@@ -126,7 +126,7 @@ namespace BribeRia.SenseSDK.DrawingCE
             {
                 static public Font DefaultFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
                 static public Font HeaderFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Bold);
-                static public Font LabelFont { get; } = new Font(FontFamily.GenericSansSerif, 8f, FontStyle.Regular);
+                static public Font LabelFont { get; }
                 static public Font NumericFont { get; }
                 static public Font OnOffFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Bold);
 
@@ -143,7 +143,6 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
                     {
-                        DrawText(g, text, DefaultFont, !enabled ? DisabledText : highlighted ? Color.White : Color.Black, rect, StringAlignment.Near);
                     }
 
                     public static void ComboDropdownText(Graphics g, string text, Rectangle rect, bool highlighted)
@@ -366,8 +365,8 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool highlighted, bool enabled)
 					{
-						Color start = !enabled ? Color.LightGray : on ? Color.FromArgb(156, 211, 43) : Color.FromArgb(150, 150, 150);
-						Color end = !enabled ? Color.Silver : on ? Color.FromArgb(94, 158, 15) : Color.FromArgb(90, 90, 90);
+						Color start = !enabled ? Color.LightGray : on ? SenseColors.Selection_Light : Color.FromArgb(150, 150, 150);
+						Color end = !enabled ? Color.Silver : on ? SenseColors.Selection_Dark : Color.FromArgb(90, 90, 90);
 						g.DrawGradientRoundedRectangle(rect, highlighted ? Color.White : Color.DimGray, start, end, new Size(rect.Height / 2, rect.Height / 2));
 					}
 
@@ -492,7 +491,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void SelectedImage(Graphics g, Rectangle rect)
 					{
-						g.FillGradientRectangle(rect, Color.FromArgb(156, 211, 43), Color.FromArgb(94, 158, 15), FillDirection.TopToBottom);
+						g.FillGradientRectangle(rect, SenseColors.Selection_Light, SenseColors.Selection_Dark, FillDirection.TopToBottom);
 					}
 
 					public static void SeparatorImage(Graphics g, int y, int panelWidth)
@@ -521,7 +520,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 					{
 						int h = Math.Max(2, rect.Height / 4);
 						var track = new Rectangle(rect.Left, rect.Top + (rect.Height - h) / 2, rect.Width, h);
-						g.DrawRoundedRectangle(highlighted ? Color.FromArgb(94, 158, 15) : Color.Gray, Color.Gainsboro, track, new Size(h, h));
+						g.DrawRoundedRectangle(highlighted ? SenseColors.Selection_Dark : Color.Gray, Color.Gainsboro, track, new Size(h, h));
 					}
 
 					/// <summary>
