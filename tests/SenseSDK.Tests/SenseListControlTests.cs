@@ -70,13 +70,16 @@ namespace SenseSDK.Tests
         }
 
         [Fact]
-        public void Paint_DrawsEachItemOverTheListBackground()
+        public void Paint_DrawsEachItemOverTheListBackgroundOnceTheUpdateEnds()
         {
             var list = new TestList();
+            list.BeginUpdate();
             list.AddItem(new SensePanelDividerItem("d", "Title"));
             list.AddItem(new SensePanelButtonItem("b") { Text = "Go" });
             try
             {
+                Assert.Null(list.Paint());
+                list.EndUpdate();
                 Bitmap image = list.Paint();
                 Assert.True(image.GetPixel(2, 2).GetBrightness() < 0.5f);
                 Assert.Equal(SenseColors.List_Background.ToArgb(), image.GetPixel(120, 190).ToArgb());
