@@ -9,10 +9,7 @@ namespace Microsoft.CompactFramework.Design
     {
         public DesktopCompatibleAttribute(bool desktopCompatible)
         {
-            DesktopCompatible = desktopCompatible;
         }
-
-        public bool DesktopCompatible { get; }
     }
 
     [AttributeUsage(AttributeTargets.Class, AllowMultiple = true)]
@@ -20,13 +17,6 @@ namespace Microsoft.CompactFramework.Design
     {
         public ApplyDeviceDefaultsAttribute(object defaults, string propertyName, bool apply)
         {
-            Defaults = defaults;
-            PropertyName = propertyName;
-            Apply = apply;
         }
-
-        public object Defaults { get; }
-        public string PropertyName { get; }
-        public bool Apply { get; }
     }
 }

@@ -86,6 +86,8 @@ namespace Silvermoon.Controls
 
     public class Label : Control
     {
+        static readonly Font font = new Font(FontFamily.GenericSansSerif, 16f, FontStyle.Bold, GraphicsUnit.Pixel);
+
         public string Text { get; set; }
         public Color TextColor { get; set; }
         public Alignment Alignment { get; set; }
@@ -95,7 +97,6 @@ namespace Silvermoon.Controls
         {
             using (var brush = new SolidBrush(TextColor))
             using (var format = new StringFormat { Alignment = StringAlignment.Center, LineAlignment = StringAlignment.Center })
-            using (var font = new Font(FontFamily.GenericSansSerif, 16f, FontStyle.Bold, GraphicsUnit.Pixel))
                 g.DrawString(Text ?? "", font, brush, Bounds, format);
         }
     }
