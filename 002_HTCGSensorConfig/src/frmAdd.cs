@@ -7,8 +7,6 @@ using System.Diagnostics;
 using System.Runtime.InteropServices;
 using Microsoft.Win32;
 using OpenNETCF.ToolHelp;
-using OpenNETCF.Win32.Peripherals;
-using OpenNETCF.WindowsCE;
 
 namespace HTCGSensorConfig
 {

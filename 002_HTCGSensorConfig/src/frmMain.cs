@@ -8,9 +8,6 @@ using System.Runtime.InteropServices;
 using Microsoft.Win32;
 using System.IO;
 using System.Reflection;
-using OpenNETCF.ToolHelp;
-using OpenNETCF.Win32.Peripherals;
-using OpenNETCF.WindowsCE;
 
 namespace HTCGSensorConfig {
 	/// <summary>
@@ -60,7 +57,7 @@ namespace HTCGSensorConfig {
 				string ret = @"Software\HTC\HTCSENSOR\GSensor\Whitelist";
 				try
 				{
-					TextReader tr = File.OpenText(String.Format(@"{0}\Config.txt", System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)));
+					TextReader tr = File.OpenText(String.Format(@"{0}\Config.txt", System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)));
 					ret = tr.ReadLine();
 				}
 				catch{}

@@ -1351,7 +1351,9 @@ namespace Microsoft.Drawing
             using (var attributes = new ImageAttributes())
             {
                 attributes.SetColorKey(transparentColor, transparentColor);
-                gDst.DrawImage(image, rect, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, attributes);
+                // libgdiplus stretches through the corner-points form only.
+                Point[] corners = { new Point(rect.Left, rect.Top), new Point(rect.Right, rect.Top), new Point(rect.Left, rect.Bottom) };
+                gDst.DrawImage(image, corners, new Rectangle(0, 0, image.Width, image.Height), GraphicsUnit.Pixel, attributes);
             }
         }
 

@@ -4,7 +4,9 @@
  * spellings the code imports). Sound, LEDs and the HTC compass driver are devices: sound and
  * LED calls write one line to stderr saying what would sound or light; the compass driver
  * ("SEN0:") reads its readings from the file named by the environment variable
- * SEN0_COMPASS_FILE, one "x y z" line per read, back to the first line at the end.
+ * SEN0_COMPASS_FILE, one "x y z" line per read, back to the first line at the end. Power
+ * states are a device too: SetSystemPowerState says on stderr what it would do. Window class
+ * names: see GetClassName.
  */
 #include <stdint.h>
 #include <stdio.h>
@@ -146,5 +148,23 @@ int DeviceIoControl(void *device, int code, void *in, int in_size, void *out, in
         fprintf(stderr, "coredll DeviceIoControl: SEN0 DIO_QUIT\n");
         return 1;
     }
+    return 0;
+}
+
+int SetSystemPowerState(const void *state, int flags, int options)
+{
+    (void)state;
+    fprintf(stderr, "coredll SetSystemPowerState: would %s (state 0x%x, options 0x%x)\n",
+            (flags & 0x00800000) ? "reset the device" : "change the power state", flags, options);
+    return 0;
+}
+
+/* Windows under Mono's X11 driver carry no window class name (no WM_CLASS either), so the
+ * name is empty for every window: 0 characters. */
+int GetClassName(void *window, char *name, int size)
+{
+    (void)window;
+    if (name && size > 0)
+        name[0] = 0;
     return 0;
 }
