@@ -16,44 +16,65 @@ namespace BribeRia.SenseSDK
 	[DesktopCompatible(true)]
 	public class SenseButtonControl : Control
 	{
-		new public Boolean Enabled { set { } }
+		readonly SenseTouch touch;
+
+		/// <summary>
+		/// Click is raised by the tap itself, so a press that slides off the button clicks nothing.
+		/// </summary>
+		public SenseButtonControl()
+		{
+			touch = new SenseTouch(this);
+			SetStyle(ControlStyles.StandardClick, false);
+		}
+		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
 
-		new public String Text { set { } }
+		new public String Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color BackColor { set { } }
+		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { set { } }
+		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { set { } }
+		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { set { } }
+		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
 
 		/// <summary>
 		/// Calls the base method so Resize handlers still run.
 		/// </summary>
 		protected override void OnResize(EventArgs e) { base.OnResize(e); }
 
-		protected override void OnPaintBackground(PaintEventArgs e) { }
+		protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
 
-		protected override void OnPaint(PaintEventArgs e) { }
+		protected override void OnPaint(PaintEventArgs e)
+		{
+			var rect = new Rectangle(0, 0, Width - 1, Height - 1);
+			SenseAPIs.SenseImage.Control.Draw.ButtonImage(e.Graphics, rect, touch.Pressed, base.Enabled, base.Focused);
+			SenseAPIs.SenseFont.Control.Draw.ButtonText(e.Graphics, base.Text, rect, base.Enabled, false);
+		}
 
 		/// <summary>
 		/// Press and release are split so the pressed look can be drawn between them.
 		/// </summary>
-		protected override void OnMouseDown(MouseEventArgs e) { }
+		protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
 
-		protected override void OnMouseUp(MouseEventArgs e) { }
+		protected override void OnMouseUp(MouseEventArgs e)
+		{
+			bool tapped = touch.Up(e);
+			base.OnMouseUp(e);
+			if (tapped)
+				OnClick(EventArgs.Empty);
+		}
 
 		/// <summary>
 		/// Focus changes are overridden so the focused look can be redrawn.
 		/// </summary>
-		protected override void OnGotFocus(EventArgs e) { }
+		protected override void OnGotFocus(EventArgs e) { Invalidate(); base.OnGotFocus(e); }
 
-		protected override void OnLostFocus(EventArgs e) { }
+		protected override void OnLostFocus(EventArgs e) { Invalidate(); base.OnLostFocus(e); }
 	} //SenseButtonControl
 }

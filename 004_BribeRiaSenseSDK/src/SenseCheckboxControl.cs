@@ -11,17 +11,25 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseCheckboxControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        ItemStatus status;
+
+        public SenseCheckboxControl()
+        {
+            touch = new SenseTouch(this);
+        }
+
         /// <summary>
         /// Same signature as the on/off control's StatusEventHandler, but a distinct type. A
         /// delegate instance of one cannot be assigned to the other.
         /// </summary>
         public delegate void StatusEventHandler(object item, ItemStatus status);
 
-        public bool Enabled { set { } }
+        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
         /// <summary>
         /// Unlike the on/off control, Text is not hidden here, so the designer shows it.
         /// </summary>
-        public string Text { set { } }
+        public string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
         /// <summary>
         /// Status is the designer-visible state that OnStatusChanged reports with.
@@ -31,22 +39,47 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public ItemStatus Status { set { } }
+        public ItemStatus Status
+        {
+            get { return status; }
+            set
+            {
+                if (status == value)
+                    return;
+                status = value;
+                Invalidate();
+                OnStatusChanged?.Invoke(this, value);
+            }
+        }
 
         [Browsable(false)]
-        public virtual Color BackColor { set { } }
+        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { set { } }
+        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { set { } }
+        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { set { } }
+        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
 
         public event StatusEventHandler OnStatusChanged;
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            touch.PaintMarked(e.Graphics, base.Text, box => SenseAPIs.SenseImage.Control.Draw.CheckboxImage(e.Graphics, box, status == ItemStatus.On, base.Enabled));
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+
+        /// <summary>
+        /// A tap toggles the status.
+        /// </summary>
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Status = status == ItemStatus.On ? ItemStatus.Off : ItemStatus.On;
+            base.OnMouseUp(e);
+        }
     }
 }

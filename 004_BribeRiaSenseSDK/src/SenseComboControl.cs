@@ -1,11 +1,13 @@
 using System;
 using System.Drawing;
 using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 
 using Microsoft.CompactFramework.Design;
 
 using BribeRia.SenseSDK.DrawingCE;
+using Microsoft.Drawing;
 
 namespace BribeRia.SenseSDK
 {
@@ -16,7 +18,18 @@ namespace BribeRia.SenseSDK
 	[ApplyDeviceDefaults(null, "Size", false)]
 	public class SenseComboControl : Control
 	{
-		new public Boolean Enabled { set { } }
+		readonly SenseTouch touch;
+		int selectedIndex = -1;
+		ListBox dropdown;
+		SelectedIndexChangedEventHandler selectedIndexChanged;
+		SelectedValueChangedEventHandler selectedValueChanged;
+
+		public SenseComboControl()
+		{
+			touch = new SenseTouch(this);
+		}
+
+		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
 		/// <summary>
 		/// Content serialization makes the designer write out each item, not replace the list
@@ -24,7 +37,7 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public BindingList<Item> Items { get; }
+		public BindingList<Item> Items { get; } = new BindingList<Item>();
 
 		/// <summary>
 		/// MaxDropdowns sets how many entries the drop-down list shows.
@@ -34,11 +47,23 @@ namespace BribeRia.SenseSDK
 		[Category("Appearance")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
-		public int MaxDropdowns { set { } }
+		public int MaxDropdowns { get; set; } = 5;
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		new public Int32 SelectedIndex { set { } }
+		new public Int32 SelectedIndex
+		{
+			get { return selectedIndex; }
+			set
+			{
+				if (value < -1 || value >= Items.Count || value == selectedIndex)
+					return;
+				selectedIndex = value;
+				Invalidate();
+				selectedIndexChanged?.Invoke(this, value);
+				selectedValueChanged?.Invoke(this, SelectedValue);
+			}
+		}
 
 		/// <summary>
 		/// A null default means a form with no selection generates no code for this property.
@@ -46,27 +71,27 @@ namespace BribeRia.SenseSDK
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[DefaultValue(typeof(Object), "null")]
-		public Item SelectedItem { set { } }
+		public Item SelectedItem { get { return selectedIndex < 0 ? null : Items[selectedIndex]; } set { SelectedIndex = Items.IndexOf(value); } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		new public String SelectedText { set { } }
+		new public String SelectedText { get { return SelectedItem?.Text; } set { SelectedItem = Items.FirstOrDefault(item => item.Text == value); } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Object SelectedValue { set { } }
+		public Object SelectedValue { get { return SelectedItem?.Value; } set { SelectedItem = Items.FirstOrDefault(item => Equals(item.Value, value)); } }
 
 		[Browsable(false)]
-		new public virtual Color BackColor { set { } }
+		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { set { } }
+		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { set { } }
+		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { set { } }
+		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
 
 
         
@@ -76,18 +101,18 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[Browsable(false)]
-		new public virtual String Text { set { } }
+		new public virtual String Text { get { return SelectedText; } set { SelectedText = value; } }
 
         public event SelectedIndexChangedEventHandler OnSelectedIndexChanged
         {
-            add { }
-            remove { }
+            add { selectedIndexChanged += value; }
+            remove { selectedIndexChanged -= value; }
         }
 
         public event SelectedValueChangedEventHandler OnSelectedValueChanged
         {
-            add { }
-            remove { }
+            add { selectedValueChanged += value; }
+            remove { selectedValueChanged -= value; }
         }
 
         /// <summary>
@@ -102,17 +127,60 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		protected override void OnResize(EventArgs e) { base.OnResize(e); }
 
-		protected override void OnPaintBackground(PaintEventArgs e) { }
+		protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
 
-		protected override void OnPaint(PaintEventArgs e) { }
+		/// <summary>
+		/// The selected entry's text in a rounded box, with the drop-down arrow at its right.
+		/// </summary>
+		protected override void OnPaint(PaintEventArgs e)
+		{
+			var rect = new Rectangle(0, 0, Width - 1, Height - 1);
+			var arrow = new Rectangle(rect.Right - rect.Height, rect.Top, rect.Height, rect.Height);
+			e.Graphics.DrawRoundedRectangle(Focused ? SenseColors.Selection_Dark : Color.DimGray, base.Enabled ? Color.White : Color.Gainsboro, rect, new Size(rect.Height / 4, rect.Height / 4));
+			SenseAPIs.SenseFont.Control.Draw.ComboText(e.Graphics, SelectedText, Rectangle.FromLTRB(rect.Left + Resolution.LRMargin, rect.Top, arrow.Left, rect.Bottom), touch.Pressed, base.Enabled);
+			SenseAPIs.SenseImage.Control.Draw.ComboDropdownImage(e.Graphics, arrow);
+		}
 
-		protected override void OnMouseDown(MouseEventArgs e) { }
+		protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
 
-		protected override void OnMouseUp(MouseEventArgs e) { }
+		protected override void OnMouseUp(MouseEventArgs e)
+		{
+			if (touch.Up(e))
+				ShowDropdown();
+			base.OnMouseUp(e);
+		}
 
-		protected override void OnGotFocus(EventArgs e) { }
+		protected override void OnGotFocus(EventArgs e) { Invalidate(); base.OnGotFocus(e); }
 
-		protected override void OnLostFocus(EventArgs e) { }
+		protected override void OnLostFocus(EventArgs e) { Invalidate(); base.OnLostFocus(e); }
+
+		/// <summary>
+		/// Offers the entries in a list under the control, at most MaxDropdowns rows high; picking
+		/// one selects it and closes the list.
+		/// </summary>
+		void ShowDropdown()
+		{
+			Form form = FindForm();
+			if (form == null || Items.Count == 0 || dropdown != null)
+				return;
+			dropdown = new ListBox { IntegralHeight = false };
+			foreach (Item item in Items)
+				dropdown.Items.Add(item.Text);
+			int rows = Math.Max(1, Math.Min(Items.Count, MaxDropdowns));
+			dropdown.Bounds = new Rectangle(form.PointToClient(PointToScreen(new Point(0, Height))), new Size(Width, rows * dropdown.ItemHeight + 4));
+			dropdown.SelectedIndex = selectedIndex;
+			dropdown.SelectedIndexChanged += (sender, e) =>
+			{
+				int picked = dropdown.SelectedIndex;
+				form.Controls.Remove(dropdown);
+				dropdown.Dispose();
+				dropdown = null;
+				SelectedIndex = picked;
+			};
+			form.Controls.Add(dropdown);
+			dropdown.BringToFront();
+			dropdown.Focus();
+		}
 
         /// <summary>
         /// An entry pairs the text it shows with a value the caller can read back through
@@ -123,13 +191,17 @@ namespace BribeRia.SenseSDK
 
             public Item() { }
 
-            public Item(String text, Object value) { }
+            public Item(String text, Object value)
+            {
+                Text = text;
+                Value = value;
+            }
 
-            public Object Tag { set { } }
+            public Object Tag { get; set; }
 
-            public String Text { set { } }
+            public String Text { get; set; }
 
-            public Object Value { set { } }
+            public Object Value { get; set; }
 
         } //Item
 	} //SenseComboControl

@@ -23,10 +23,10 @@ namespace BribeRia.SenseSDK
 		/// Enabled and Text hide the Control members with new; only calls made through this type
 		/// reach them.
 		/// </summary>
-		new public Boolean Enabled { set { } }
+		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
 
-		new public String Text { set { } }
+		new public String Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
 		/// <summary>
 		/// No DefaultValue, so the designer always serializes the alignment.
@@ -36,28 +36,33 @@ namespace BribeRia.SenseSDK
 		[Category("Appearance")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
-		new public HorizontalAlignment TextAlign { set { } }
+		new public HorizontalAlignment TextAlign { get { return textAlign; } set { textAlign = value; Invalidate(); } }
+
+		HorizontalAlignment textAlign;
 
 		[Browsable(false)]
-		new public virtual Color BackColor { set { } }
+		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { set { } }
+		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { set { } }
+		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { set { } }
+		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
 
 		/// <summary>
 		/// Calls the base method so Resize handlers still run.
 		/// </summary>
-		protected override void OnResize(EventArgs e) { base.OnResize(e); }
+		protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
 
-		protected override void OnPaintBackground(PaintEventArgs e) { }
+		protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
 
-		protected override void OnPaint(PaintEventArgs e) { }
+		protected override void OnPaint(PaintEventArgs e)
+		{
+			SenseAPIs.SenseFont.Control.Draw.LabelText(e.Graphics, base.Text, ClientRectangle, textAlign, base.Enabled);
+		}
 	} //SenseLabelControl
 
 

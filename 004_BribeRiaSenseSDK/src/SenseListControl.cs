@@ -551,6 +551,8 @@ namespace BribeRia.SenseSDK
         {
             item.RequestAction += OnItemRequestAction;
             item.RequestParent += OnItemRequestParent;
+            if (item is SensePanelRadioItem radio)
+                radio.Siblings = items;
             item.OnHandleCreated();
         }
 
@@ -710,69 +712,66 @@ namespace BribeRia.SenseSDK
     /// <summary>
     /// A radio row for the list. Rows sharing a GroupName are grouped together.
     /// </summary>
-    public class SensePanelRadioItem
+    public class SensePanelRadioItem : SensePanelStatusItem
     {
 
-        public SensePanelRadioItem() { }
-        public SensePanelRadioItem(string text) { }
+        public SensePanelRadioItem() : this(null) { }
+        public SensePanelRadioItem(string text) : base(null) { PrimaryText = text; }
 
         #region Properties
 
-        public int Width { set { } }
-        public int Height { set { } }
-
-        public Rectangle ClientRectangle { set { } }
-
-        public bool Visible { set { } }
-
-        public bool Enabled { set { } }
-
-        public int Index { set { } }
-
-        public string Name { set { } }
-
-        public object Tag { set { } }
-
-        public List<SenseListControl.ISenseListItem> Children { set { } }
-
-        public string PrimaryText { set { } }
-
-        public string SecondaryText { set { } }
-
-        /// <summary>
-        /// Assigning Status reports the new value through OnStatusChanged.
-        /// </summary>
-        public ItemStatus Status { set { } }
+        IImage iThumbnail;
+        Image thumbnail;
 
         /// <summary>
         /// Two thumbnail setters: IImage for imaging-API images and Image for ordinary GDI bitmaps.
         /// </summary>
-        public Microsoft.Drawing.IImage IThumbnail { set { } }
+        public Microsoft.Drawing.IImage IThumbnail { get { return iThumbnail; } set { Set(ref iThumbnail, value); } }
 
-        public Image Thumbnail { set { } }
+        public Image Thumbnail { get { return thumbnail; } set { Set(ref thumbnail, value); } }
 
-        public string GroupName { set { } }
+        public string GroupName { get; set; }
 
-        public bool ButtonAnimation { set { } }
-        public bool ProcessEntireButton { set { } }
-        public bool ShowSeparator { set { } }
-        public bool ReadOnly { set { } }
+        public bool ReadOnly { get; set; }
 
+        /// <summary>
+        /// The items that share this one's list level, where a checked radio unchecks the others
+        /// of its group; the list sets it when it adds the item.
+        /// </summary>
+        internal List<SenseListControl.ISenseListItem> Siblings;
 
         #endregion
 
         #region Methods
 
-        public void Dispose() { }
-        public void OnHandleCreated() { }
-        public void OnHandleDisposed() { }
-        public void OnGotFocus(int x, int y) { }
-        public void OnLostFocus(int x, int y) { }
-        public void OnMouseDown(int x, int y, ref bool invalidate) { }
-        public void OnMouseUp(int x, int y) { }
-        public void OnMouseMove(int x, int y) { }
-        public void OnRender(Graphics g) { }
-        public void OnResize() { }
+        /// <summary>
+        /// A tap on the radio, or anywhere with ProcessEntireButton, checks it; elsewhere on the
+        /// row it is a click.
+        /// </summary>
+        protected override void OnTap(int x, int y)
+        {
+            if (!ReadOnly && OnButton(x))
+                Status = ItemStatus.On;
+            else
+                OnClick?.Invoke(this);
+        }
+
+        protected override void ReportStatus(ItemStatus status)
+        {
+            if (status == ItemStatus.On && Siblings != null)
+                foreach (SensePanelRadioItem other in Siblings.OfType<SensePanelRadioItem>())
+                    if (other != this && other.GroupName == GroupName)
+                        other.Status = ItemStatus.Off;
+            OnStatusChanged?.Invoke(this, status);
+        }
+
+        protected override void Render(Graphics g, Rectangle rect)
+        {
+            int side = Resolution.Scale(18);
+            var radio = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
+            RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, radio.Left, rect.Bottom), PrimaryText, SecondaryText, thumbnail, iThumbnail);
+            SenseAPIs.SenseImage.Control.Draw.RadioImage(g, radio, Status == ItemStatus.On, Enabled);
+        }
 
         #endregion
 
@@ -790,10 +789,6 @@ namespace BribeRia.SenseSDK
         public delegate void StatusEventHandler(object sender, ItemStatus status);
         public event StatusEventHandler OnStatusChanged;
 
-        public event SenseListControl.RequestActionHandler RequestAction;
-
-        public event SenseListControl.RequestParentHandler RequestParent;
-
         #endregion
     }
     /// <summary>
@@ -803,6 +798,14 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseRadioControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        ItemStatus status;
+        string groupName = "";
+
+        public SenseRadioControl()
+        {
+            touch = new SenseTouch(this);
+        }
 
         #region Events
         public delegate void StatusEventHandler(object sender, ItemStatus status);
@@ -819,20 +822,35 @@ namespace BribeRia.SenseSDK
         [Browsable(true)]
         [DefaultValue("")]
         [Category("Appearance")]
-        public string GroupName { set { } }
+        public string GroupName { get { return groupName; } set { groupName = value ?? ""; } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public ItemStatus Status { set { } }
+        public ItemStatus Status
+        {
+            get { return status; }
+            set
+            {
+                if (status == value)
+                    return;
+                status = value;
+                Invalidate();
+                if (value == ItemStatus.On && Parent != null)
+                    foreach (SenseRadioControl other in Parent.Controls.OfType<SenseRadioControl>())
+                        if (other != this && other.groupName == groupName)
+                            other.Status = ItemStatus.Off;
+                OnStatusChanged?.Invoke(this, value);
+            }
+        }
 
         /// <summary>
         /// 'new' hides Control.Enabled, so setting it through a base Control reference skips this
         /// setter.
         /// </summary>
-        public new bool Enabled { set { } }
+        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
         #endregion
         #region Events
@@ -843,22 +861,36 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { set { } }
+        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { set { } }
+        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { set { } }
+        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { set { } }
-        public new string Text { set { } }
+        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public new string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
         #region Methods
 
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            touch.PaintMarked(e.Graphics, base.Text, circle => SenseAPIs.SenseImage.Control.Draw.RadioImage(e.Graphics, circle, status == ItemStatus.On, base.Enabled));
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+
+        /// <summary>
+        /// A tap checks the radio, and so unchecks the others of its group.
+        /// </summary>
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Status = ItemStatus.On;
+            base.OnMouseUp(e);
+        }
 
         #endregion
 
@@ -870,23 +902,41 @@ namespace BribeRia.SenseSDK
     /// </summary>
     public class Time
     {
-        public Time(int hr, int min) { }
-        public Time(int hr, int min, Meridiem amPm) { }
+        int hour, minute;
+        Meridiem amPm;
+        bool is24HrFormat;
+
+        public Time(int hr, int min)
+        {
+            hour = hr;
+            minute = min;
+            is24HrFormat = true;
+        }
+
+        public Time(int hr, int min, Meridiem amPm)
+        {
+            hour = hr;
+            minute = min;
+            this.amPm = amPm;
+        }
         /// <summary>
         /// Only the hour and minute of the DateTime are taken.
         /// </summary>
-        public Time(DateTime time) { }
+        public Time(DateTime time) : this(time.Hour, time.Minute) { }
 
         #region Properties
-        public int Hour { get { return 0; } }
+        public int Hour { get { return hour; } }
 
-        public int Minute { get { return 0; } }
+        public int Minute { get { return minute; } }
 
-        public Meridiem AmPm { get { return default(Meridiem); } }
+        /// <summary>
+        /// In 24-hour form, the half of the day the hour falls in.
+        /// </summary>
+        public Meridiem AmPm { get { return is24HrFormat ? (hour >= 12 ? Meridiem.PM : Meridiem.AM) : amPm; } }
 
-        public string AmPmString { get { return null; } }
+        public string AmPmString { get { return AmPm.ToString(); } }
 
-        public bool Is24HrFormat { get { return false; } }
+        public bool Is24HrFormat { get { return is24HrFormat; } }
 
         #endregion
 
@@ -895,9 +945,44 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// Conversions change this instance in place instead of returning a new Time.
         /// </summary>
-        public void ConvertTo12HrFormat() { }
+        public void ConvertTo12HrFormat()
+        {
+            if (!is24HrFormat)
+                return;
+            amPm = AmPm;
+            hour = hour % 12 == 0 ? 12 : hour % 12;
+            is24HrFormat = false;
+        }
 
-        public void ConvertTo24HrFormat() { }
+        public void ConvertTo24HrFormat()
+        {
+            if (is24HrFormat)
+                return;
+            hour = hour % 12 + (amPm == Meridiem.PM ? 12 : 0);
+            is24HrFormat = true;
+        }
+
+        /// <summary>
+        /// This time moved by the minutes, round the clock, in the same form.
+        /// </summary>
+        internal Time AddMinutes(int minutes)
+        {
+            var time = new Time(hour, minute, amPm) { is24HrFormat = is24HrFormat };
+            time.ConvertTo24HrFormat();
+            int total = ((time.hour * 60 + time.minute + minutes) % 1440 + 1440) % 1440;
+            time = new Time(total / 60, total % 60);
+            if (!is24HrFormat)
+                time.ConvertTo12HrFormat();
+            return time;
+        }
+
+        /// <summary>
+        /// "h:mm AM" in 12-hour form, "hh:mm" in 24-hour form.
+        /// </summary>
+        internal string Text
+        {
+            get { return is24HrFormat ? string.Format("{0:00}:{1:00}", hour, minute) : string.Format("{0}:{1:00} {2}", hour, minute, AmPmString); }
+        }
 
         #endregion
     }
@@ -905,6 +990,22 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseNumericFSControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        readonly SenseNumericRange range = new SenseNumericRange();
+
+        public SenseNumericFSControl()
+        {
+            touch = new SenseTouch(this);
+        }
+
+        void Change(int minimum, int maximum, int value)
+        {
+            bool changed = range.Set(minimum, maximum, value);
+            Invalidate();
+            if (changed)
+                OnValueChanged?.Invoke(this, range.Value);
+        }
+
 
         #region Events
         /// <summary>
@@ -924,7 +1025,7 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// Sets this control as enable, UI will be active.
         /// </summary>
-        public new bool Enabled { set { } }
+        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
 
 
@@ -937,21 +1038,21 @@ namespace BribeRia.SenseSDK
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Value { set { } }
+        public int Value { get { return range.Value; } set { Change(range.Minimum, range.Maximum, value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { set { } }
+        public int Minimum { get { return range.Minimum; } set { Change(value, range.Maximum, range.Value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { set { } }
+        public int Maximum { get { return range.Maximum; } set { Change(range.Minimum, value, range.Value); } }
 
         #endregion
 
@@ -962,24 +1063,29 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { set { } }
+        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { set { } }
+        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { set { } }
+        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { set { } }
+        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual string Text { set { } }
+        public new virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
 
         #region Methods
 
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+        protected override void OnPaint(PaintEventArgs e) { range.Paint(e.Graphics, new Rectangle(0, 0, Width - 1, Height - 1), base.Enabled, touch, true); }
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Value = range.Stepped(e.X, Width);
+            base.OnMouseUp(e);
+        }
 
         #endregion
         #endregion
@@ -988,6 +1094,13 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseTimeFSControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        Time value = new Time(DateTime.Now);
+
+        public SenseTimeFSControl()
+        {
+            touch = new SenseTouch(this);
+        }
 
         #region Events
         /// <summary>
@@ -1005,7 +1118,7 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// Sets this control as enable, UI will be active.
         /// </summary>
-        public new bool Enabled { set { } }
+        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
         /// <summary>
         /// The property is typed Time, but its designer default and ambient value are the string
@@ -1018,7 +1131,18 @@ namespace BribeRia.SenseSDK
         [DefaultValue("")]
         [AmbientValue("")]
         [Category("Appearance")]
-        public Time Value { set { } }
+        public Time Value
+        {
+            get { return value; }
+            set
+            {
+                if (value == null || value == this.value)
+                    return;
+                this.value = value;
+                Invalidate();
+                OnValueChanged?.Invoke(this, value);
+            }
+        }
 
         #endregion
         #region Events
@@ -1029,23 +1153,44 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { set { } }
+        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { set { } }
+        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { set { } }
+        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { set { } }
+        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual string Text { set { } }
+        public new virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
         #region Methods
 
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+
+        /// <summary>
+        /// The hour on the left half and the minutes (with AM or PM in 12-hour form) on the right;
+        /// the half under the finger is highlighted.
+        /// </summary>
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            bool hourPressed = touch.Pressed && touch.At.X < Width / 2;
+            string minutes = value.Minute.ToString("00") + (value.Is24HrFormat ? "" : " " + value.AmPmString);
+            SenseAPIs.SenseFont.FSControl.Draw.TimeText(e.Graphics, false, value.Is24HrFormat ? value.Hour.ToString("00") : value.Hour.ToString(), minutes, value.AmPm, ClientRectangle, hourPressed, touch.Pressed && !hourPressed);
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+
+        /// <summary>
+        /// A tap on the upper half of the hour or the minutes moves it on by one, on the lower half
+        /// back by one.
+        /// </summary>
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Value = value.AddMinutes((e.X < Width / 2 ? 60 : 1) * (e.Y < Height / 2 ? 1 : -1));
+            base.OnMouseUp(e);
+        }
 
         #endregion
         #endregion
@@ -1254,9 +1399,11 @@ namespace BribeRia.SenseSDK.Localization
     /// </summary>
     public sealed class ResourceManager
     {
-        public static ResourceManager Instance { get { return null; } }
+        static readonly ResourceManager instance = new ResourceManager();
 
-        public System.Globalization.CultureInfo Culture { set { } }
+        public static ResourceManager Instance { get { return instance; } }
+
+        public System.Globalization.CultureInfo Culture { get; set; } = System.Globalization.CultureInfo.CurrentUICulture;
 
         public ResourceManager() { }
     }

@@ -10,12 +10,28 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseNumericControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        readonly SenseNumericRange range = new SenseNumericRange();
+
+        public SenseNumericControl()
+        {
+            touch = new SenseTouch(this);
+        }
+
+        void Change(int minimum, int maximum, int value)
+        {
+            bool changed = range.Set(minimum, maximum, value);
+            Invalidate();
+            if (changed)
+                OnValueChanged?.Invoke(this, range.Value);
+        }
+
         /// <summary>
         /// Handlers receive the value as an int.
         /// </summary>
         public delegate void ValueChangedEventHandler(object item, int value);
 
-        public bool Enabled { set { } }
+        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
         /// <summary>
         /// Maximum, Minimum and Value have no DefaultValue, so the designer always writes all three
@@ -26,14 +42,14 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { set { } }
+        public int Maximum { get { return range.Maximum; } set { Change(range.Minimum, value, range.Value); } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [RefreshProperties(RefreshProperties.All)]
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { set { } }
+        public int Minimum { get { return range.Minimum; } set { Change(value, range.Maximum, range.Value); } }
 
         /// <summary>
         /// Value is an int like Maximum and Minimum.
@@ -43,30 +59,35 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public int Value { set { } }
+        public int Value { get { return range.Value; } set { Change(range.Minimum, range.Maximum, value); } }
 
         [Browsable(false)]
-        public virtual Color BackColor { set { } }
+        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { set { } }
+        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { set { } }
+        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { set { } }
+        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual string Text { set { } }
+        public virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
         /// <summary>
         /// The event passes the item and the value as an int.
         /// </summary>
         public event ValueChangedEventHandler OnValueChanged;
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+        protected override void OnPaint(PaintEventArgs e) { range.Paint(e.Graphics, new Rectangle(0, 0, Width - 1, Height - 1), base.Enabled, touch, false); }
         /// <summary>
         /// Touch input on the picker arrives as mouse down and mouse up.
         /// </summary>
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Value = range.Stepped(e.X, Width);
+            base.OnMouseUp(e);
+        }
     }
 }

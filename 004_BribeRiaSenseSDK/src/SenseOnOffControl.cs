@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
+using BribeRia.SenseSDK.DrawingCE;
 
 namespace BribeRia.SenseSDK
 {
@@ -9,6 +10,14 @@ namespace BribeRia.SenseSDK
     [Microsoft.CompactFramework.Design.ApplyDeviceDefaults(null, "Size", false)]
     public class SenseOnOffControl : System.Windows.Forms.Control
     {
+        readonly SenseTouch touch;
+        ItemStatus status;
+
+        public SenseOnOffControl()
+        {
+            touch = new SenseTouch(this);
+        }
+
         /// <summary>
         /// The delegate is nested in this class. It is a separate type from the other
         /// StatusEventHandler delegates even though the signature is the same.
@@ -19,37 +28,68 @@ namespace BribeRia.SenseSDK
         /// Enabled shares its name with Control.Enabled. Code typed as Control reaches the base
         /// member.
         /// </summary>
-        public bool Enabled { set { } }
+        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
 
         [Category("Appearance")]
         [Browsable(true)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public ItemStatus Status { set { } }
+        public ItemStatus Status
+        {
+            get { return status; }
+            set
+            {
+                if (status == value)
+                    return;
+                status = value;
+                Invalidate();
+                OnStatusChanged?.Invoke(this, value);
+            }
+        }
 
         [Browsable(false)]
-        public virtual Color BackColor { set { } }
+        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { set { } }
+        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { set { } }
+        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { set { } }
+        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
         /// <summary>
         /// Text is hidden from the grid along with the other inherited appearance properties.
         /// </summary>
         [Browsable(false)]
-        public virtual string Text { set { } }
+        public virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
 
         public event StatusEventHandler OnStatusChanged;
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+
+        /// <summary>
+        /// The text at the left and the switch, twice as wide as high, at the right.
+        /// </summary>
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            int width = Math.Min(Width - 1, (Height - 1) * 2);
+            var button = new Rectangle(Width - 1 - width, 0, width, Height - 1);
+            SenseAPIs.SenseFont.Control.Draw.LabelText(e.Graphics, base.Text, Rectangle.FromLTRB(0, 0, button.Left, Height), HorizontalAlignment.Left, base.Enabled);
+            SenseAPIs.SenseImage.Control.Draw.OnOffImage(e.Graphics, button, status == ItemStatus.On, touch.Pressed, base.Enabled);
+            SenseAPIs.SenseFont.Control.Draw.OnOffText(e.Graphics, button, status == ItemStatus.On, base.Enabled);
+        }
         /// <summary>
         /// Touch input arrives as mouse down and mouse up.
         /// </summary>
-        protected override void OnMouseDown(MouseEventArgs e) { }
-        protected override void OnMouseUp(MouseEventArgs e) { }
+        protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
+
+        /// <summary>
+        /// A tap toggles the status.
+        /// </summary>
+        protected override void OnMouseUp(MouseEventArgs e)
+        {
+            if (touch.Up(e))
+                Status = status == ItemStatus.On ? ItemStatus.Off : ItemStatus.On;
+            base.OnMouseUp(e);
+        }
     }
 }

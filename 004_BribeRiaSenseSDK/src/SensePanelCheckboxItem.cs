@@ -50,10 +50,7 @@ namespace BribeRia.SenseSDK
             int side = Resolution.Scale(18);
             var box = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, box.Left, rect.Bottom), PrimaryText, SecondaryText, thumbnail, iThumbnail);
-            g.DrawRoundedRectangle(Enabled ? Color.DimGray : Color.LightGray, Color.White, box, new Size(side / 4, side / 4));
-            if (Status == ItemStatus.On)
-                using (var pen = new Pen(Enabled ? SenseColors.Selection_Dark : Color.Gray, Resolution.Scale(3)))
-                    g.DrawLines(pen, new[] { new Point(box.Left + side / 5, box.Top + side / 2), new Point(box.Left + side * 2 / 5, box.Bottom - side / 4), new Point(box.Right - side / 5, box.Top + side / 5) });
+            SenseAPIs.SenseImage.Control.Draw.CheckboxImage(g, box, Status == ItemStatus.On, Enabled);
         }
     }
 }

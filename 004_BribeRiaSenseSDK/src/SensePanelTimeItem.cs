@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using Microsoft.Drawing;
+using BribeRia.SenseSDK.DrawingCE;
 
 namespace BribeRia.SenseSDK
 {
@@ -10,51 +11,73 @@ namespace BribeRia.SenseSDK
     /// This is not a Control either. Its owner must forward painting and input through the On
     /// methods.
     /// </summary>
-    public class SensePanelTimeItem
+    public class SensePanelTimeItem : SensePanelItemBase
     {
         public delegate void ClickEventHandler(object item);
         /// <summary>
         /// The handler gets the item and a Time value.
         /// </summary>
         public delegate void TimeChangedEventHandler(object item, Time time);
-        public bool AutoShowDialog { set { } }
-        public bool ButtonAnimation { set { } }
-        public List<SenseListControl.ISenseListItem> Children { set { } }
-        public Rectangle ClientRectangle { set { } }
-        public bool Enabled { set { } }
-        public int Height { set { } }
-        public int Index { set { } }
-        public string Name { set { } }
-        public IImage IThumbnail { set { } }
-        public string PrimaryText { set { } }
-        public string SecondaryText { set { } }
-        public bool ShowSeparator { set { } }
-        public object Tag { set { } }
-        public Image Thumbnail { set { } }
+        string primaryText, secondaryText;
+        IImage iThumbnail;
+        Image thumbnail;
+        Time time = new Time(DateTime.Now);
         /// <summary>
-        /// Time uses the SDK's Time type, not DateTime.
+        /// Whether a tap offers the full-screen time picker.
         /// </summary>
-        public Time Time { set { } }
-        public bool Visible { set { } }
-        public int Width { set { } }
-        public SensePanelTimeItem() { }
-        public SensePanelTimeItem(string name) { }
+        public bool AutoShowDialog { get; set; } = true;
+        public IImage IThumbnail { get { return iThumbnail; } set { Set(ref iThumbnail, value); } }
+        public string PrimaryText { get { return primaryText; } set { Set(ref primaryText, value); } }
+        public string SecondaryText { get { return secondaryText; } set { Set(ref secondaryText, value); } }
+        public Image Thumbnail { get { return thumbnail; } set { Set(ref thumbnail, value); } }
+        /// <summary>
+        /// Time uses the SDK's Time type, not DateTime. A new time is reported through OnTimeChanged.
+        /// </summary>
+        public Time Time
+        {
+            get { return time; }
+            set
+            {
+                if (value == null || value == time)
+                    return;
+                Set(ref time, value);
+                OnTimeChanged?.Invoke(this, value);
+            }
+        }
+        public SensePanelTimeItem() : this(null) { }
+        public SensePanelTimeItem(string name) : base(name) { }
         public event ClickEventHandler OnClick;
         public event TimeChangedEventHandler OnTimeChanged;
-        public event SenseListControl.RequestActionHandler RequestAction;
-        public event SenseListControl.RequestParentHandler RequestParent;
-        public void Dispose() { }
-        public void OnHandleCreated() { }
-        public void OnHandleDisposed() { }
-        public void OnGotFocus(int x, int y) { }
-        public void OnLostFocus(int x, int y) { }
+
         /// <summary>
-        /// handled is passed by reference so the caller can learn whether the item took the press.
+        /// A tap is a click; with AutoShowDialog it then offers the full-screen picker, whose time
+        /// the item takes when the picker is closed with Done.
         /// </summary>
-        public void OnMouseDown(int x, int y, ref bool handled) { }
-        public void OnMouseUp(int x, int y) { }
-        public void OnMouseMove(int x, int y) { }
-        public void OnRender(Graphics g) { }
-        public void OnResize() { }
+        protected override void OnTap(int x, int y)
+        {
+            OnClick?.Invoke(this);
+            if (!AutoShowDialog)
+                return;
+            using (var dialog = new Form { Text = primaryText, FormBorderStyle = FormBorderStyle.None, WindowState = FormWindowState.Maximized, BackColor = SenseColors.List_Background })
+            {
+                var picker = new SenseTimeFSControl { Value = time };
+                picker.Dock = DockStyle.Fill;
+                var done = new SenseButtonControl { Text = "Done", Height = Resolution.Scale(DefaultHeight) };
+                done.Dock = DockStyle.Bottom;
+                done.Click += (sender, e) => dialog.DialogResult = DialogResult.OK;
+                dialog.Controls.Add(picker);
+                dialog.Controls.Add(done);
+                if (dialog.ShowDialog() == DialogResult.OK)
+                    Time = picker.Value;
+            }
+        }
+
+        protected override void Render(Graphics g, Rectangle rect)
+        {
+            int width = Resolution.Scale(90);
+            var shown = Rectangle.FromLTRB(rect.Right - width, rect.Top, rect.Right - Resolution.LRMargin, rect.Bottom);
+            RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, shown.Left, rect.Bottom), primaryText, secondaryText, thumbnail, iThumbnail);
+            SenseAPIs.SenseFont.Panel.Draw.LabelText(g, time.Text, StringAlignment.Far, shown, Enabled);
+        }
     }
 }

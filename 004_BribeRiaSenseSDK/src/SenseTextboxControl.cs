@@ -20,14 +20,25 @@ namespace BribeRia.SenseSDK
     public class SenseTextboxControl : Control
     {
         /// <summary>
+        /// The inner text box that carries the text; its events reach this control's events through
+        /// the _tb_ handlers.
+        /// </summary>
+        protected readonly TextBox _tb = new TextBox();
+
+        public SenseTextboxControl()
+        {
+            SenseTouch.Host(this, _tb, _tb_KeyPress, _tb_KeyDown, _tb_KeyUp, _tb_GotFocus, _tb_LostFocus, _tb_Validating, _tb_Validated, _tb_TextChanged);
+        }
+
+        /// <summary>
         /// Browsable(false) only hides a member from the property grid. Code can still use it.
         /// </summary>
         [Browsable(false)]
-        public bool CanUndo { get; }
-        public bool Focused { get; }
+        public bool CanUndo { get { return _tb.CanUndo; } }
+        public bool Focused { get { return _tb.Focused; } }
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(false)]
-        public int TextLength { get; }
+        public int TextLength { get { return _tb.TextLength; } }
 
         /// <summary>
         /// All designer properties in this class carry RefreshProperties.All, so editing one in the
@@ -40,7 +51,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(typeof(char), "")]
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Category("Behavior")]
-        public char PasswordChar { set { } }
+        public char PasswordChar { get { return _tb.PasswordChar; } set { _tb.PasswordChar = value; } }
 
         /// <summary>
         /// These three are hidden from the grid but marked for content serialization, so they still
@@ -49,15 +60,15 @@ namespace BribeRia.SenseSDK
         /// </summary>
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Browsable(false)]
-        public string SelectedText { set { } }
+        public string SelectedText { get { return _tb.SelectedText; } set { _tb.SelectedText = value; } }
 
         [Browsable(false)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        public int SelectionLength { set { } }
+        public int SelectionLength { get { return _tb.SelectionLength; } set { _tb.SelectionLength = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Browsable(false)]
-        public int SelectionStart { set { } }
+        public int SelectionStart { get { return _tb.SelectionStart; } set { _tb.SelectionStart = value; } }
 
         /// <summary>
         /// Text overrides Control.Text so these designer attributes apply to it. DefaultValue
@@ -70,7 +81,7 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [AmbientValue("")]
         [Category("Appearance")]
-        public override string Text { set { } }
+        public override string Text { get { return _tb.Text; } set { _tb.Text = value; } }
 
         [DefaultValue(false)]
         [EditorBrowsable(EditorBrowsableState.Always)]
@@ -79,7 +90,7 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [AmbientValue(false)]
-        public bool AcceptsReturn { set { } }
+        public bool AcceptsReturn { get { return _tb.AcceptsReturn; } set { _tb.AcceptsReturn = value; } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Category("Appearance")]
@@ -88,7 +99,7 @@ namespace BribeRia.SenseSDK
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [AmbientValue(false)]
         [DefaultValue(false)]
-        public bool AcceptsTab { set { } }
+        public bool AcceptsTab { get { return _tb.AcceptsTab; } set { _tb.AcceptsTab = value; } }
 
         [DefaultValue(true)]
         [Category("Behavior")]
@@ -97,7 +108,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(true)]
         [Browsable(true)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public bool HideSelection { set { } }
+        public bool HideSelection { get { return _tb.HideSelection; } set { _tb.HideSelection = value; } }
 
         /// <summary>
         /// MaxLength has no DefaultValue, so the designer cannot tell a default from a set value
@@ -108,7 +119,7 @@ namespace BribeRia.SenseSDK
         [Category("Behavior")]
         [RefreshProperties(RefreshProperties.All)]
         [Browsable(true)]
-        public int MaxLength { set { } }
+        public int MaxLength { get { return _tb.MaxLength; } set { _tb.MaxLength = value; } }
 
         [Browsable(true)]
         [Category("Behavior")]
@@ -117,7 +128,7 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [AmbientValue(false)]
         [DefaultValue(false)]
-        public bool Multiline { set { } }
+        public bool Multiline { get { return _tb.Multiline; } set { _tb.Multiline = value; } }
 
         [Browsable(true)]
         [Category("Behavior")]
@@ -126,7 +137,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(false)]
         [DefaultValue(false)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public bool ReadOnly { set { } }
+        public bool ReadOnly { get { return _tb.ReadOnly; } set { _tb.ReadOnly = value; } }
 
         /// <summary>
         /// ScrollBars and TextAlign have no DefaultValue either, so the designer always serializes
@@ -137,14 +148,14 @@ namespace BribeRia.SenseSDK
         [Browsable(true)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
-        public ScrollBars ScrollBars { set { } }
+        public ScrollBars ScrollBars { get { return _tb.ScrollBars; } set { _tb.ScrollBars = value; } }
 
         [Category("Appearance")]
         [Browsable(true)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public HorizontalAlignment TextAlign { set { } }
+        public HorizontalAlignment TextAlign { get { return _tb.TextAlign; } set { _tb.TextAlign = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
@@ -153,26 +164,26 @@ namespace BribeRia.SenseSDK
         [AmbientValue(false)]
         [Browsable(true)]
         [DefaultValue(false)]
-        public bool WordWrap { set { } }
+        public bool WordWrap { get { return _tb.WordWrap; } set { _tb.WordWrap = value; } }
 
         /// <summary>
         /// The inherited appearance and layout properties are hidden from the grid. They are
         /// virtual so subclasses can override them.
         /// </summary>
         [Browsable(false)]
-        public virtual Color BackColor { set { } }
+        public virtual Color BackColor { get { return _tb.BackColor; } set { _tb.BackColor = value; } }
         [Browsable(false)]
-        public virtual DockStyle Dock { set { } }
+        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { set { } }
+        public virtual Font Font { get { return _tb.Font; } set { _tb.Font = value; } }
         [Browsable(false)]
-        public virtual Color ForeColor { set { } }
+        public virtual Color ForeColor { get { return _tb.ForeColor; } set { _tb.ForeColor = value; } }
         /// <summary>
         /// Enabled and Tag share names with Control members. Code typed as SenseTextboxControl
         /// reaches these, while code typed as Control reaches the base ones.
         /// </summary>
-        public bool Enabled { set { } }
-        public object Tag { set { } }
+        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public object Tag { get { return base.Tag; } set { base.Tag = value; Invalidate(); } }
 
         /// <summary>
         /// These events share names with Control's events. Subscribers get this class's events only
@@ -189,26 +200,26 @@ namespace BribeRia.SenseSDK
         /// Validating handlers can set CancelEventArgs.Cancel to veto the change.
         /// </summary>
         public event CancelEventHandler Validating;
-        public void ScrollToCaret() { }
-        public void Select(int start, int length) { }
-        public void SelectAll() { }
-        public void SetFocus() { }
+        public void ScrollToCaret() { _tb.ScrollToCaret(); }
+        public void Select(int start, int length) { _tb.Select(start, length); }
+        public void SelectAll() { _tb.SelectAll(); }
+        public void SetFocus() { _tb.Focus(); }
         public void ToString() { }
-        public void Undo() { }
-        protected override void OnResize(EventArgs e) { }
-        protected override void OnPaintBackground(PaintEventArgs e) { }
-        protected override void OnPaint(PaintEventArgs e) { }
+        public void Undo() { _tb.Undo(); }
+        protected override void OnResize(EventArgs e) { base.OnResize(e); }
+        protected override void OnPaintBackground(PaintEventArgs e) { base.OnPaintBackground(e); }
+        protected override void OnPaint(PaintEventArgs e) { base.OnPaint(e); }
         /// <summary>
         /// Protected, so subclasses can call or reuse them. Each takes the sender and argument
         /// types of the matching public event above.
         /// </summary>
-        protected void _tb_KeyPress(object sender, KeyPressEventArgs e) { }
-        protected void _tb_KeyDown(object sender, KeyEventArgs e) { }
-        protected void _tb_KeyUp(object sender, KeyEventArgs e) { }
-        protected void _tb_GotFocus(object sender, EventArgs e) { }
-        protected void _tb_LostFocus(object sender, EventArgs e) { }
-        protected void _tb_Validating(object sender, CancelEventArgs e) { }
-        protected void _tb_Validated(object sender, EventArgs e) { }
-        protected void _tb_TextChanged(object sender, EventArgs e) { }
+        protected void _tb_KeyPress(object sender, KeyPressEventArgs e) { KeyPress?.Invoke(this, e); }
+        protected void _tb_KeyDown(object sender, KeyEventArgs e) { KeyDown?.Invoke(this, e); }
+        protected void _tb_KeyUp(object sender, KeyEventArgs e) { KeyUp?.Invoke(this, e); }
+        protected void _tb_GotFocus(object sender, EventArgs e) { GotFocus?.Invoke(this, e); }
+        protected void _tb_LostFocus(object sender, EventArgs e) { LostFocus?.Invoke(this, e); }
+        protected void _tb_Validating(object sender, CancelEventArgs e) { Validating?.Invoke(this, e); }
+        protected void _tb_Validated(object sender, EventArgs e) { Validated?.Invoke(this, e); }
+        protected void _tb_TextChanged(object sender, EventArgs e) { TextChanged?.Invoke(this, e); }
     }
 }

@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 using Microsoft.Drawing;
@@ -33,14 +34,19 @@ namespace BribeRia.SenseSDK.DrawingCE
             /// </summary>
             public delegate void ClickEventHandler(String ItemName);
 
+            ClickEventHandler onClick;
+            ContextMenuStrip menu;
+
             public event ClickEventHandler OnClick
             {
-                add { }
-                remove { }
+                add { onClick += value; }
+                remove { onClick -= value; }
             }
 
             public void Dispose()
             {
+                menu?.Dispose();
+                menu = null;
             }   
 
             /// <summary>
@@ -49,15 +55,33 @@ namespace BribeRia.SenseSDK.DrawingCE
             /// <param name="items">The menu items to show.</param>
             public void Show(MenuItem[] items)
             {
+                Dispose();
+                menu = new ContextMenuStrip();
+                foreach (MenuItem item in items)
+                {
+                    string name = item.Item;
+                    var entry = new ToolStripMenuItem(item.Text, null, (sender, e) => onClick?.Invoke(name)) { Checked = item.Selected, Enabled = item.Enabled };
+                    menu.Items.Add(entry);
+                }
+                Form owner = Form.ActiveForm ?? Application.OpenForms.Cast<Form>().FirstOrDefault();
+                if (owner != null)
+                    menu.Show(owner, new Point(0, owner.ClientSize.Height));
             }
 
             public struct MenuItem
             {
+                internal readonly String Text, Item;
+                internal readonly Boolean Selected, Enabled;
+
                 /// <summary>
                 /// Text is what the menu shows; Item is the name passed to OnClick.
                 /// </summary>
                 public MenuItem(String Text, String Item, Boolean Selected, Boolean Enabled)
                 {
+                    this.Text = Text;
+                    this.Item = Item;
+                    this.Selected = Selected;
+                    this.Enabled = Enabled;
                 }
             }
         }
@@ -126,8 +150,8 @@ namespace BribeRia.SenseSDK.DrawingCE
             {
                 static public Font DefaultFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
                 static public Font HeaderFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Bold);
-                static public Font LabelFont { get; }
-                static public Font NumericFont { get; }
+                static public Font LabelFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
+                static public Font NumericFont { get; } = new Font(FontFamily.GenericSansSerif, 12f, FontStyle.Bold);
                 static public Font OnOffFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Bold);
 
                 /// <summary>
@@ -143,6 +167,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void ComboText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
                     {
+                        DrawText(g, text, DefaultFont, !enabled ? DisabledText : highlighted ? SenseColors.Selection_Dark : Color.Black, rect, StringAlignment.Near);
                     }
 
                     public static void ComboDropdownText(Graphics g, string text, Rectangle rect, bool highlighted)
@@ -168,10 +193,13 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void LabelText(Graphics g, string text, Rectangle rect, HorizontalAlignment textAlign, bool enabled)
                     {
+                        var alignment = textAlign == HorizontalAlignment.Center ? StringAlignment.Center : textAlign == HorizontalAlignment.Right ? StringAlignment.Far : StringAlignment.Near;
+                        DrawText(g, text, LabelFont, enabled ? Color.Black : DisabledText, rect, alignment);
                     }
 
                     public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
                     {
+                        DrawText(g, text, NumericFont, highlighted ? SenseColors.Selection_Dark : Color.Black, rect, StringAlignment.Center);
                     }
 
                     /// <summary>
@@ -197,8 +225,8 @@ namespace BribeRia.SenseSDK.DrawingCE
 
             public sealed class FSControl
             {
-                static public Font NumericFont { get; }
-                static public Font TimeFont { get; }
+                static public Font NumericFont { get; } = new Font(FontFamily.GenericSansSerif, 24f, FontStyle.Bold);
+                static public Font TimeFont { get; } = new Font(FontFamily.GenericSansSerif, 24f, FontStyle.Bold);
                 static public Font TimeColonFont { get; }
                 static public Font TimeAmPmFont { get; }
 
@@ -206,6 +234,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                 {
                     public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
                     {
+                        DrawText(g, text, NumericFont, highlighted ? SenseColors.Selection_Dark : Color.Black, rect, StringAlignment.Center);
                     }
 
                     /// <summary>
@@ -214,6 +243,10 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// </summary>
                     public static void TimeText(Graphics g, bool flat, string first, string second, Meridiem amPm, Rectangle rect, bool firstHighlighted, bool secondHighlighted)
                     {
+                        int half = rect.Width / 2;
+                        NumericText(g, first, new Rectangle(rect.Left, rect.Top, half, rect.Height), firstHighlighted);
+                        NumericText(g, second, new Rectangle(rect.Left + half, rect.Top, rect.Width - half, rect.Height), secondHighlighted);
+                        DrawText(g, ":", TimeFont, Color.Black, rect, StringAlignment.Center);
                     }
                 }
             }
@@ -361,6 +394,16 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// </summary>
 					public static void NumericImage(Graphics g, Rectangle rect, bool enabled, bool highlighted, bool left)
 					{
+						rect = Rectangle.Inflate(rect, -2, -2);
+						ButtonImage(g, rect, highlighted, enabled, false);
+						int arm = Math.Min(rect.Width, rect.Height) / 4;
+						int cx = rect.Left + rect.Width / 2, cy = rect.Top + rect.Height / 2;
+						using (var pen = new Pen(enabled ? Color.Black : Color.Gray, Math.Max(2, arm / 3)))
+						{
+							g.DrawLine(pen, cx - arm, cy, cx + arm, cy);
+							if (!left)
+								g.DrawLine(pen, cx, cy - arm, cx, cy + arm);
+						}
 					}
 
 					public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool highlighted, bool enabled)
@@ -385,6 +428,37 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
 					{
+					}
+
+					/// <summary>
+					/// A rounded face, green while pressed, grey when disabled.
+					/// </summary>
+					internal static void ButtonImage(Graphics g, Rectangle rect, bool pressed, bool enabled, bool focused)
+					{
+						Color start = !enabled ? Color.Gainsboro : pressed ? SenseColors.Selection_Light : Color.White;
+						Color end = !enabled ? Color.Silver : pressed ? SenseColors.Selection_Dark : Color.LightGray;
+						g.DrawGradientRoundedRectangle(rect, focused ? SenseColors.Selection_Dark : Color.DimGray, start, end, new Size(rect.Height / 4, rect.Height / 4));
+					}
+
+					internal static void CheckboxImage(Graphics g, Rectangle box, bool on, bool enabled)
+					{
+						int side = box.Width;
+						g.DrawRoundedRectangle(enabled ? Color.DimGray : Color.LightGray, Color.White, box, new Size(side / 4, side / 4));
+						if (on)
+							using (var pen = new Pen(enabled ? SenseColors.Selection_Dark : Color.Gray, Math.Max(2, side / 6)))
+								g.DrawLines(pen, new[] { new Point(box.Left + side / 5, box.Top + side / 2), new Point(box.Left + side * 2 / 5, box.Bottom - side / 4), new Point(box.Right - side / 5, box.Top + side / 5) });
+					}
+
+					internal static void RadioImage(Graphics g, Rectangle circle, bool on, bool enabled)
+					{
+						using (var pen = new Pen(enabled ? Color.DimGray : Color.LightGray))
+						{
+							g.FillEllipse(Brushes.White, circle);
+							g.DrawEllipse(pen, circle);
+						}
+						if (on)
+							using (var brush = new SolidBrush(enabled ? SenseColors.Selection_Dark : Color.Gray))
+								g.FillEllipse(brush, Rectangle.Inflate(circle, -circle.Width / 4, -circle.Height / 4));
 					}
 
 					public sealed class Designer
@@ -445,6 +519,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 				{
 					public static void NumericImage(Graphics g, Rectangle rect, bool highlighted, bool enabled, bool left)
 					{
+						Control.Draw.NumericImage(g, rect, enabled, highlighted, left);
 					}
 
 					/// <summary>
