@@ -20,7 +20,6 @@ using Microsoft.WindowsMobile.Configuration;
 using BribeRia.SenseSDK;
 using BribeRia.SenseSDK.DrawingCE;
 
-using CEShortcut;
 
 namespace UC_NET
 {
