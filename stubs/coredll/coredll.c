@@ -6,12 +6,19 @@
  * ("SEN0:") reads its readings from the file named by the environment variable
  * SEN0_COMPASS_FILE, one "x y z" line per read, back to the first line at the end. Power
  * states are a device too: SetSystemPowerState says on stderr what it would do. Window class
- * names: see GetClassName.
+ * names: see GetClassName. Shortcuts (SHCreateShortcut) are written as Windows CE shortcut
+ * files and file attributes read from the real files (nothing is in ROM here); the toolhelp.dll
+ * process list and the process calls act on this machine's processes (/proc). SendMessage,
+ * SystemIdleTimerReset and aygshell.dll's ExitWindowsEx only say on stderr what they would do.
  */
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
+#include <dirent.h>
+#include <signal.h>
 #include <string.h>
+#include <sys/stat.h>
+#include <unistd.h>
 
 typedef uint16_t WCHAR;
 
@@ -167,4 +174,182 @@ int GetClassName(void *window, char *name, int size)
     if (name && size > 0)
         name[0] = 0;
     return 0;
+}
+
+/* The device's backslashes as this machine's slashes. */
+static void device_path(const char *path, char *out, size_t size)
+{
+    size_t i;
+    for (i = 0; path[i] && i + 1 < size; i++)
+        out[i] = path[i] == '\\' ? '/' : path[i];
+    out[i] = 0;
+}
+
+/* A Windows CE shortcut file: "<length>#<target>". */
+int SHCreateShortcut(const char *shortcut, const char *target)
+{
+    char path[4096];
+    FILE *file;
+    if (!shortcut || !target)
+        return 0;
+    device_path(shortcut, path, sizeof path);
+    file = fopen(path, "w");
+    if (!file)
+        return 0;
+    fprintf(file, "%u#%s", (unsigned)strlen(target), target);
+    return fclose(file) == 0;
+}
+
+#define FILE_ATTRIBUTE_READONLY 0x1
+#define FILE_ATTRIBUTE_HIDDEN 0x2
+#define FILE_ATTRIBUTE_DIRECTORY 0x10
+#define FILE_ATTRIBUTE_NORMAL 0x80
+
+uint32_t GetFileAttributes(const char *name)
+{
+    char path[4096];
+    const char *base;
+    struct stat info;
+    uint32_t attributes = 0;
+    if (!name)
+        return 0xFFFFFFFF;
+    device_path(name, path, sizeof path);
+    if (stat(path, &info) != 0)
+        return 0xFFFFFFFF;
+    base = strrchr(path, '/');
+    base = base ? base + 1 : path;
+    if (S_ISDIR(info.st_mode))
+        attributes |= FILE_ATTRIBUTE_DIRECTORY;
+    if (access(path, W_OK) != 0)
+        attributes |= FILE_ATTRIBUTE_READONLY;
+    if (base[0] == '.')
+        attributes |= FILE_ATTRIBUTE_HIDDEN;
+    return attributes ? attributes : FILE_ATTRIBUTE_NORMAL;
+}
+
+/* PROCESSENTRY32 as the programs marshal it: nine 32-bit fields, a 260-byte name, two more. */
+struct process_entry {
+    uint32_t dwSize, cntUsage, th32ProcessID, th32DefaultHeapID, th32ModuleID, cntThreads,
+        th32ParentProcessID;
+    int32_t pcPriClassBase;
+    uint32_t dwFlags;
+    char szExeFile[260];
+    uint32_t th32MemoryBase, th32AccessKey;
+};
+
+struct snapshot {
+    DIR *proc;
+};
+
+void *CreateToolhelp32Snapshot(uint32_t flags, uint32_t process)
+{
+    struct snapshot *snapshot;
+    (void)flags; (void)process;
+    snapshot = malloc(sizeof *snapshot);
+    if (!snapshot)
+        return INVALID_HANDLE_VALUE;
+    snapshot->proc = opendir("/proc");
+    if (!snapshot->proc) {
+        free(snapshot);
+        return INVALID_HANDLE_VALUE;
+    }
+    return snapshot;
+}
+
+/* The next process of the snapshot: its id and its name (/proc/<id>/comm). */
+int Process32Next(struct snapshot *snapshot, struct process_entry *entry)
+{
+    struct dirent *next;
+    char path[64];
+    FILE *comm;
+    if (!snapshot || snapshot == INVALID_HANDLE_VALUE || !entry)
+        return 0;
+    while ((next = readdir(snapshot->proc))) {
+        char *end;
+        unsigned long id = strtoul(next->d_name, &end, 10);
+        if (*end || end == next->d_name)
+            continue;
+        snprintf(path, sizeof path, "/proc/%lu/comm", id);
+        comm = fopen(path, "r");
+        if (!comm)
+            continue;
+        memset(entry->szExeFile, 0, sizeof entry->szExeFile);
+        if (fgets(entry->szExeFile, sizeof entry->szExeFile, comm))
+            entry->szExeFile[strcspn(entry->szExeFile, "\n")] = 0;
+        fclose(comm);
+        entry->th32ProcessID = (uint32_t)id;
+        entry->cntUsage = 1;
+        return 1;
+    }
+    return 0;
+}
+
+int Process32First(struct snapshot *snapshot, struct process_entry *entry)
+{
+    if (!snapshot || snapshot == INVALID_HANDLE_VALUE)
+        return 0;
+    rewinddir(snapshot->proc);
+    return Process32Next(snapshot, entry);
+}
+
+int CloseToolhelp32Snapshot(struct snapshot *snapshot)
+{
+    if (!snapshot || snapshot == INVALID_HANDLE_VALUE)
+        return 0;
+    closedir(snapshot->proc);
+    free(snapshot);
+    return 1;
+}
+
+/* The program file of the process whose id is given as the module. */
+int GetModuleFileName(uint32_t module, char *name, int size)
+{
+    char path[64];
+    ssize_t length;
+    if (!name || size <= 0)
+        return 0;
+    snprintf(path, sizeof path, "/proc/%u/exe", module ? module : (uint32_t)getpid());
+    length = readlink(path, name, (size_t)size - 1);
+    if (length < 0)
+        length = 0;
+    name[length] = 0;
+    return (int)length;
+}
+
+/* A process handle is its id; no such process gives none. */
+void *OpenProcess(int access_rights, int inherit, uint32_t process)
+{
+    (void)access_rights; (void)inherit;
+    return process && kill((pid_t)process, 0) == 0 ? (void *)(intptr_t)process : NULL;
+}
+
+int TerminateProcess(void *process, uint32_t exit_code)
+{
+    (void)exit_code;
+    return process && kill((pid_t)(intptr_t)process, SIGKILL) == 0;
+}
+
+int CloseHandle(void *handle)
+{
+    return handle != NULL && handle != INVALID_HANDLE_VALUE;
+}
+
+int SendMessage(void *window, uint32_t message, int wparam, int lparam)
+{
+    fprintf(stderr, "coredll SendMessage: would send message 0x%x (%d, %d) to window %p\n",
+            message, wparam, lparam, window);
+    return 0;
+}
+
+void SystemIdleTimerReset(void)
+{
+    fprintf(stderr, "coredll SystemIdleTimerReset: would keep the device awake\n");
+}
+
+int ExitWindowsEx(uint32_t flags, int reserved)
+{
+    (void)reserved;
+    fprintf(stderr, "aygshell ExitWindowsEx: would %s (flags 0x%x)\n",
+            (flags & 2) ? "reset the device" : "shut down", flags);
+    return 1;
 }

@@ -1,0 +1,186 @@
+// Stand-in for the Windows Mobile helper programs UC_NET starts; it acts by the name it is
+// started under. FS_TaskMgr: "<file> /silent" imports a .reg or .rgu file into the registry,
+// "/regxpkey <file> <key>" exports a key to a .reg file, "/apps" shows nothing. PPCPimBackup,
+// wceload and certinstaller are device programs: they end with 0 when the file they are given
+// exists, else 1.
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Text;
+using Microsoft.Win32;
+
+static class DeviceHelpers
+{
+    static int Main(string[] args)
+    {
+        string name = Path.GetFileNameWithoutExtension(Assembly.GetEntryAssembly().Location);
+        try
+        {
+            if (!name.Equals("FS_TaskMgr", StringComparison.OrdinalIgnoreCase))
+            {
+                string file = args.LastOrDefault(a => !a.StartsWith("/"));
+                return file != null && File.Exists(file.Trim('"')) ? 0 : 1;
+            }
+            if (args.Length > 0 && args[0] == "/apps")
+                return 0;
+            if (args.Length >= 3 && args[0] == "/regxpkey")
+            {
+                Export(args[1], string.Join(" ", args.Skip(2)));
+                return 0;
+            }
+            if (args.Length >= 2 && args.Last() == "/silent")
+            {
+                Import(string.Join(" ", args.Take(args.Length - 1)).Trim('"'));
+                return 0;
+            }
+            Console.Error.WriteLine(name + ": unknown arguments " + string.Join(" ", args));
+            return 2;
+        }
+        catch (Exception e)
+        {
+            Console.Error.WriteLine(name + ": " + e.Message);
+            return 1;
+        }
+    }
+
+    static readonly string[][] roots =
+    {
+        new[] { "HKEY_LOCAL_MACHINE", "HKLM" }, new[] { "HKEY_CURRENT_USER", "HKCU" },
+        new[] { "HKEY_CLASSES_ROOT", "HKCR" }, new[] { "HKEY_USERS", "HKU" },
+    };
+
+    static RegistryKey Root(string path, out string subKey)
+    {
+        int split = path.IndexOf('\\');
+        string root = split < 0 ? path : path.Substring(0, split);
+        subKey = split < 0 ? "" : path.Substring(split + 1);
+        switch (Array.FindIndex(roots, names => names.Contains(root.ToUpperInvariant())))
+        {
+            case 0: return Registry.LocalMachine;
+            case 1: return Registry.CurrentUser;
+            case 2: return Registry.ClassesRoot;
+            case 3: return Registry.Users;
+        }
+        throw new ArgumentException("unknown registry root " + root);
+    }
+
+    /// <summary>
+    /// A .reg (or Unicode .rgu) file: [key], [-key], "name"="text", "name"=dword:..., hex:, hex(2):,
+    /// hex(7):, "name"=- and @ for the default value.
+    /// </summary>
+    static void Import(string file)
+    {
+        RegistryKey key = null;
+        string pending = "";
+        foreach (string raw in File.ReadAllLines(file))
+        {
+            string line = pending + raw.Trim();
+            pending = "";
+            if (line.EndsWith("\\") && line.Contains("=hex"))
+            {
+                pending = line.TrimEnd('\\');
+                continue;
+            }
+            if (line.StartsWith("[-") && line.EndsWith("]"))
+            {
+                key?.Close();
+                key = null;
+                Root(line.Substring(2, line.Length - 3), out string sub).DeleteSubKeyTree(sub, false);
+            }
+            else if (line.StartsWith("[") && line.EndsWith("]"))
+            {
+                key?.Close();
+                key = Root(line.Substring(1, line.Length - 2), out string sub).CreateSubKey(sub);
+            }
+            else if (key != null && (line.StartsWith("\"") || line.StartsWith("@=")))
+                SetValue(key, line);
+        }
+        key?.Close();
+    }
+
+    static void SetValue(RegistryKey key, string line)
+    {
+        string name = "";
+        int at = 1;
+        if (line[0] == '"')
+        {
+            var builder = new StringBuilder();
+            for (at = 1; line[at] != '"'; at++)
+                builder.Append(line[at] == '\\' ? line[++at] : line[at]);
+            name = builder.ToString();
+            at += 2;
+        }
+        else
+            at = 2;
+        string data = line.Substring(at);
+        if (data == "-")
+            key.DeleteValue(name, false);
+        else if (data.StartsWith("\""))
+            key.SetValue(name, Unquote(data), RegistryValueKind.String);
+        else if (data.StartsWith("dword:"))
+            key.SetValue(name, unchecked((int)Convert.ToUInt32(data.Substring(6), 16)), RegistryValueKind.DWord);
+        else
+        {
+            int colon = data.IndexOf(':');
+            string kind = data.Substring(0, colon);
+            byte[] bytes = data.Substring(colon + 1).Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries).Select(b => Convert.ToByte(b.Trim(), 16)).ToArray();
+            if (kind == "hex(7)")
+                key.SetValue(name, Encoding.Unicode.GetString(bytes).TrimEnd('\0').Split('\0'), RegistryValueKind.MultiString);
+            else if (kind == "hex(2)")
+                key.SetValue(name, Encoding.Unicode.GetString(bytes).TrimEnd('\0'), RegistryValueKind.ExpandString);
+            else
+                key.SetValue(name, bytes, RegistryValueKind.Binary);
+        }
+    }
+
+    static string Unquote(string quoted)
+    {
+        var builder = new StringBuilder();
+        for (int i = 1; i < quoted.Length - 1; i++)
+            builder.Append(quoted[i] == '\\' ? quoted[++i] : quoted[i]);
+        return builder.ToString();
+    }
+
+    static string Quote(string text)
+    {
+        return "\"" + text.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"";
+    }
+
+    static void Export(string file, string path)
+    {
+        RegistryKey key = Root(path, out string sub).OpenSubKey(sub);
+        if (key == null)
+            throw new ArgumentException("no registry key " + path);
+        var text = new StringBuilder("REGEDIT4\r\n");
+        Write(text, key, path);
+        File.WriteAllText(file, text.ToString());
+    }
+
+    static void Write(StringBuilder text, RegistryKey key, string path)
+    {
+        text.Append("\r\n[" + path + "]\r\n");
+        foreach (string name in key.GetValueNames())
+        {
+            object value = key.GetValue(name, null, RegistryValueOptions.DoNotExpandEnvironmentNames);
+            text.Append(name == "" ? "@" : Quote(name)).Append('=');
+            switch (key.GetValueKind(name))
+            {
+                case RegistryValueKind.DWord: text.AppendFormat("dword:{0:x8}", (int)value); break;
+                case RegistryValueKind.MultiString: text.Append("hex(7):" + Hex(Encoding.Unicode.GetBytes(string.Join("\0", (string[])value) + "\0\0"))); break;
+                case RegistryValueKind.ExpandString: text.Append("hex(2):" + Hex(Encoding.Unicode.GetBytes(value + "\0"))); break;
+                case RegistryValueKind.Binary: text.Append("hex:" + Hex((byte[])value)); break;
+                default: text.Append(Quote(value.ToString())); break;
+            }
+            text.Append("\r\n");
+        }
+        foreach (string name in key.GetSubKeyNames())
+            using (RegistryKey child = key.OpenSubKey(name))
+                Write(text, child, path + "\\" + name);
+    }
+
+    static string Hex(byte[] bytes)
+    {
+        return string.Join(",", bytes.Select(b => b.ToString("x2")));
+    }
+}
