@@ -1510,7 +1510,9 @@ namespace UC_NET
 			
 			try
 			{
-				Process proc = Process.Start(appName, appParams);
+				// Mono splits the arguments as a shell does, where a backslash escapes the next
+				// character: doubled, the device's separators reach the program.
+				Process proc = Process.Start(appName, appParams.Replace("\\", "\\\\"));
 
 				bool bWarningShown = false;
 				// Polls every 500 ms while pumping messages. A warning is raised each time the
@@ -1779,7 +1781,7 @@ namespace UC_NET
 			basePath_ = dirXDAUC.ToString();
 			// Log entries and the progress text use a rooted path, so a relative directory name
 			// gets a leading backslash.
-			if (!basePath_.StartsWith(@"\")) { basePath_ = @"\" + basePath_; }
+			if (!basePath_.StartsWith(@"\") && !basePath_.StartsWith("/")) { basePath_ = @"\" + basePath_; }
 
 			TaskList t = TaskList.GetTaskList(dirXDAUC);
 			// The count is taken before SortTasks and before any step runs. It is what
@@ -2544,7 +2546,7 @@ namespace UC_NET
 			string fileName = basePathXDAUC_;
 			// The log goes to UC_NET_LOG.txt in the rooted base folder, replacing an older log
 			// there.
-			if (!fileName.StartsWith(@"\")) { fileName = @"\" + fileName; }
+			if (!fileName.StartsWith(@"\") && !fileName.StartsWith("/")) { fileName = @"\" + fileName; }
 			if (!fileName.EndsWith(@"" + Path.DirectorySeparatorChar)) { fileName = fileName + @"" + Path.DirectorySeparatorChar; }
 			fileName = fileName + "UC_NET_LOG.txt";
 			EnsureFileDoesNotExist(fileName);

@@ -23,9 +23,9 @@ namespace UC_NET
         public static TaskList GetTaskList(DirectoryInfo dirXDAUC)
         {
             string absolutePath = dirXDAUC.ToString();
-            if (!(absolutePath.StartsWith("\\")))
+            if (!(absolutePath.StartsWith("\\") || absolutePath.StartsWith("/")))
             {
-                // store this item as NTFS absolute path even if it is not
+                // store this item as an absolute path (this machine's start with /) even if it is not
                 absolutePath = "\\" + absolutePath;
             }
 
@@ -145,9 +145,9 @@ namespace UC_NET
         private void InitFromFolderXDAUC(DirectoryInfo dirXDAUC)
         {
             string absolutePath = dirXDAUC.ToString();
-            if (!(absolutePath.StartsWith("\\")))
+            if (!(absolutePath.StartsWith("\\") || absolutePath.StartsWith("/")))
             {
-                // store this item as NTFS absolute path even if it is not
+                // store this item as an absolute path (this machine's start with /) even if it is not
                 absolutePath = "\\" + absolutePath;
             }
 

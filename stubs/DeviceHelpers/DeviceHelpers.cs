@@ -19,8 +19,7 @@ static class DeviceHelpers
         {
             if (!name.Equals("FS_TaskMgr", StringComparison.OrdinalIgnoreCase))
             {
-                string file = args.LastOrDefault(a => !a.StartsWith("/"));
-                return file != null && File.Exists(file.Trim('"')) ? 0 : 1;
+                return args.Any(a => File.Exists(a.Trim('"'))) ? 0 : 1;
             }
             if (args.Length > 0 && args[0] == "/apps")
                 return 0;
