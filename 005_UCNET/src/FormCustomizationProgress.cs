@@ -206,6 +206,9 @@ namespace UC_NET
 		private void Init()
 		{
 			InitializeComponent();
+			// The worker's Invoke calls need the window, which the device makes with the form;
+			// here it is made now, also when no window is shown (the command line).
+			CreateHandle();
 
 			if (bChefCustomizationMode_)
 			{
@@ -2546,7 +2549,7 @@ namespace UC_NET
 			string fileName = basePathXDAUC_;
 			// The log goes to UC_NET_LOG.txt in the rooted base folder, replacing an older log
 			// there.
-			if (!fileName.StartsWith(@"\") && !fileName.StartsWith("/")) { fileName = @"\" + fileName; }
+			if (!fileName.StartsWith(@"\") && !fileName.StartsWith("/")) { fileName = Path.DirectorySeparatorChar + fileName; }
 			if (!fileName.EndsWith(@"" + Path.DirectorySeparatorChar)) { fileName = fileName + @"" + Path.DirectorySeparatorChar; }
 			fileName = fileName + "UC_NET_LOG.txt";
 			EnsureFileDoesNotExist(fileName);

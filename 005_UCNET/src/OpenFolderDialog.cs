@@ -32,7 +32,7 @@ namespace UC_NET
             senseListCtrl.OnShowItemChildren += new BribeRia.SenseSDK.SenseListControl.ShowItemChildrenHandler(OnShowItemChildren);
             senseListCtrl.OnHideItemChildren += new BribeRia.SenseSDK.SenseListControl.HideItemChildrenHandler(OnHideItemChildren);
 
-			List<SensePanelMoreItem> items = readFolder(@"\");
+			List<SensePanelMoreItem> items = readFolder(Path.DirectorySeparatorChar.ToString());
 
             senseListCtrl.BeginUpdate();
 
