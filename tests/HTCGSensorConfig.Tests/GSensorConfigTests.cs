@@ -82,31 +82,8 @@ namespace HTCGSensorConfig.Tests
             return (string)list.FocusedItem.Tag;
         }
 
-        /// <summary>
-        /// Runs the action; when a window of the given type opens meanwhile, hands it to the answer.
-        /// Returns the message when that window is a message box.
-        /// </summary>
-        static string When(string windowType, Action<Form> answer, Action action)
-        {
-            string message = null;
-            var timer = new Timer { Interval = 50 };
-            timer.Tick += (sender, e) =>
-            {
-                Form window = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == windowType);
-                if (window == null)
-                    return;
-                timer.Stop();
-                message = window.GetType().GetField("msgbox_text", NonPublic)?.GetValue(window) as string;
-                answer(window);
-            };
-            timer.Start();
-            action();
-            timer.Dispose();
-            return message;
-        }
-
         static string Answer(string button, Action action) =>
-            When("MessageBoxForm", box => box.Controls.OfType<Button>().First(b => b.Text == button).PerformClick(), action);
+            OpenWindows.When("MessageBoxForm", box => box.Controls.OfType<Button>().First(b => b.Text == button).PerformClick(), action);
 
         static MenuItem Menu(Form form, string text) =>
             form.Menu.MenuItems.Cast<MenuItem>().SelectMany(m => m.MenuItems.Cast<MenuItem>().Prepend(m)).First(m => m.Text == text);
@@ -155,7 +132,7 @@ namespace HTCGSensorConfig.Tests
         {
             Seed("Camera");
             frmMain form = Start();
-            When("frmAdd", add =>
+            OpenWindows.When("frmAdd", add =>
             {
                 ((frmAdd)add).newKeys.Add("Camera", "Other");
                 ((frmAdd)add).newKeys.Add("Notes", "NotesClass");
@@ -163,7 +140,7 @@ namespace HTCGSensorConfig.Tests
             }, () => Menu(form, "Add From Run Applications").PerformClick());
             Assert.Equal(new[] { "Notes" }, Hidden<Hashtable>(form, "newKeys").Keys.Cast<string>());
 
-            When("frmAdd", add =>
+            OpenWindows.When("frmAdd", add =>
             {
                 ((frmAdd)add).newKeys.Add("Mail", "MailClass");
                 Menu(add, "Back").PerformClick();

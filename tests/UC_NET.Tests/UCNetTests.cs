@@ -72,30 +72,7 @@ namespace UC_NET.Tests
             return "/" + name;
         }
 
-        /// <summary>
-        /// Runs the action; when a window of the given type opens meanwhile, hands it to the answer
-        /// and returns the message box text, if it is one.
-        /// </summary>
-        static string When(string windowType, Action<Form> answer, Action action)
-        {
-            string message = null;
-            var timer = new Timer { Interval = 50 };
-            timer.Tick += (sender, e) =>
-            {
-                Form window = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == windowType);
-                if (window == null)
-                    return;
-                timer.Stop();
-                message = window.GetType().GetField("msgbox_text", NonPublic)?.GetValue(window) as string;
-                answer(window);
-            };
-            timer.Start();
-            action();
-            timer.Dispose();
-            return message;
-        }
-
-        static string Closing(Action action) => When("MessageBoxForm", box => box.Close(), action);
+        static string Closing(Action action) => OpenWindows.When("MessageBoxForm", box => box.Close(), action);
 
         static MenuItem Menu(Form form, string text) =>
             form.Menu.MenuItems.Cast<MenuItem>().SelectMany(m => m.MenuItems.Cast<MenuItem>().SelectMany(s => s.MenuItems.Cast<MenuItem>().Prepend(s)).Prepend(m)).First(m => m.Text == text);
@@ -285,7 +262,7 @@ namespace UC_NET.Tests
             Assert.Equal("\"" + Util.GetAppFullPath() + "\" /base=\"" + folder + "\"", File.ReadAllText(InRoot("UC_NET xda_uc.lnk")).Split(new[] { '#' }, 2)[1]);
             Assert.Contains(Util.AppVersion(), Closing(() => Menu(form, Properties.Resources.String_Menu_About_UC_NET).PerformClick()));
             bool aboutShown = false;
-            When("ITranslucentForm", about => { aboutShown = about.Name == "SenseAboutBox"; about.Close(); }, () => Menu(form, Properties.Resources.String_Menu_About_SenseSDK).PerformClick());
+            OpenWindows.When("ITranslucentForm", about => { aboutShown = about.Name == "SenseAboutBox"; about.Close(); }, () => Menu(form, Properties.Resources.String_Menu_About_SenseSDK).PerformClick());
             Assert.True(aboutShown);
             Assert.False(Field<MenuItem>(form, "menuItem_ShowLog").Enabled);
             form.Close();
