@@ -78,8 +78,8 @@ namespace UC_NET.Tests
             form.Menu.MenuItems.Cast<MenuItem>().SelectMany(m => m.MenuItems.Cast<MenuItem>().SelectMany(s => s.MenuItems.Cast<MenuItem>().Prepend(s)).Prepend(m)).First(m => m.Text == text);
 
         /// <summary>
-        /// A folder with one file of each kind the steps read that works on this machine; the
-        /// CAB has no installer here, so it ends in errors.
+        /// A folder with one file of each kind the steps read; the CAB has no installer and the
+        /// script no MortScript here, so they end in errors.
         /// </summary>
         string CustomizationFolder()
         {
@@ -93,6 +93,14 @@ namespace UC_NET.Tests
             Write("card/xda_uc/UC_NET_CreateShortcuts.txt", output + "/Notes.lnk=\\Windows\\notes.exe\r\n");
             Write("card/xda_uc/UC_NET_BackupReg.txt", output + "/backup.reg=HKEY_LOCAL_MACHINE\\" + TestKey + "\r\n");
             Write("card/xda_uc/app.cab", "cab");
+            File.WriteAllText(Path.Combine(root, "card/xda_uc/more.rgu"), "REGEDIT4\r\n\r\n[HKEY_LOCAL_MACHINE\\" + TestKey + "]\r\n\"FromRgu\"=\"yes\"\r\n", System.Text.Encoding.Unicode);
+            Write("card/xda_uc/tomove/move.txt", "move");
+            Write("card/xda_uc/UC_NET_MoveFiles.txt", output + "/moved.txt=" + root + "/card/xda_uc/tomove/move.txt\r\n");
+            Write("card/xda_uc/UC_NET_Run.txt", "\"/bin/sh\" -c \"echo run > " + output + "/ran.txt\"\r\n");
+            Write("card/xda_uc/Execute/started", "");
+            Write("card/xda_uc/contacts.pib", "pib");
+            Write("card/xda_uc/script.mscr", "");
+            Write("card/xda_uc/UC_NET_RefreshToday.txt", "");
             return Path.Combine(root, "card/xda_uc");
         }
 
@@ -218,7 +226,8 @@ namespace UC_NET.Tests
                 Assert.Equal(Properties.Resources.String_Menu_Pause, pause.Text);
             });
             Assert.True(pausedHeld);
-            Assert.Equal(("yes", 7), (Get(TestKey, "FromReg"), Get(TestKey, "FromXml")));
+            Assert.Equal(("yes", 7, "yes"), (Get(TestKey, "FromReg"), Get(TestKey, "FromXml"), Get(TestKey, "FromRgu")));
+            Assert.Equal(("move", false, "run\n"), (File.ReadAllText(Path.Combine(output, "moved.txt")), File.Exists(Path.Combine(folder, "tomove/move.txt")), File.ReadAllText(Path.Combine(output, "ran.txt"))));
             Assert.Equal(new[] { "one", "two" }, Directory.GetFiles(Path.Combine(output, "copied")).OrderBy(f => f).Select(File.ReadAllText));
             Assert.False(File.Exists(Path.Combine(output, "old.txt")));
             Assert.Equal("20#\"\\Windows\\notes.exe\"", File.ReadAllText(Path.Combine(output, "Notes.lnk")));
@@ -227,7 +236,9 @@ namespace UC_NET.Tests
             int errors = Field<int>(progress, "errors_"), warnings = Field<int>(progress, "warnings_");
             Assert.True(errors >= 1);
             string log = File.ReadAllText(Path.Combine(folder, "UC_NET_LOG.txt"));
-            Assert.Contains("app.cab", log);
+            Assert.Contains("[OK]" + folder + "/contacts.pib", log);
+            Assert.Contains("[WARNING]" + folder + "/script.mscr", log);
+            Assert.Contains("[ERROR]" + folder + "/app.cab", log);
             Assert.EndsWith(string.Format(Properties.Resources.String_MoreItem_Errors, errors), log.TrimEnd());
             Assert.True(warnings >= 1);
             Assert.Equal(Path.Combine(folder, "UC_NET_LOG.txt"), progress.logFileName_);
@@ -334,7 +345,9 @@ namespace UC_NET.Tests
             Write("card/xda_uc/c.pib", "");
             Write("card/xda_uc/7/x.rgu", "");
             Write("card/xda_uc/07/y.rgu", "");
-            Assert.Equal(1 + 1 + 2 + 1 + 1 + 1 + 1 + 1, TaskList.GetTaskList(new DirectoryInfo(folder)).GetStepsCount());
+            // script, backup, reg, rgu, xml, Execute and Run entries, cab, shortcut, two copies,
+            // move, delete, and the two .pib files as one step.
+            Assert.Equal(1 + 1 + 1 + 1 + 1 + 2 + 1 + 1 + 2 + 1 + 1 + 1, TaskList.GetTaskList(new DirectoryInfo(folder)).GetStepsCount());
             Assert.Equal(new[] { Util.PathWithBackslash(folder) + "7/", Util.PathWithBackslash(folder) }, Util.GetFolderAnd100Subfolders(folder));
             Assert.False(Util.IsEmptyXDAUC(folder));
         }
