@@ -991,19 +991,12 @@ namespace BribeRia.SenseSDK
     public class SenseNumericFSControl : System.Windows.Forms.Control
     {
         readonly SenseTouch touch;
-        readonly SenseNumericRange range = new SenseNumericRange();
+        readonly SenseNumericRange range;
 
         public SenseNumericFSControl()
         {
             touch = new SenseTouch(this);
-        }
-
-        void Change(int minimum, int maximum, int value)
-        {
-            bool changed = range.Set(minimum, maximum, value);
-            Invalidate();
-            if (changed)
-                OnValueChanged?.Invoke(this, range.Value);
+            range = new SenseNumericRange(this, value => OnValueChanged?.Invoke(this, value));
         }
 
 
@@ -1038,21 +1031,21 @@ namespace BribeRia.SenseSDK
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Value { get { return range.Value; } set { Change(range.Minimum, range.Maximum, value); } }
+        public int Value { get { return range.Value; } set { range.Set(range.Minimum, range.Maximum, value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { get { return range.Minimum; } set { Change(value, range.Maximum, range.Value); } }
+        public int Minimum { get { return range.Minimum; } set { range.Set(value, range.Maximum, range.Value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { get { return range.Maximum; } set { Change(range.Minimum, value, range.Value); } }
+        public int Maximum { get { return range.Maximum; } set { range.Set(range.Minimum, value, range.Value); } }
 
         #endregion
 

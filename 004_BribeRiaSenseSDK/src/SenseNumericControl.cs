@@ -11,19 +11,12 @@ namespace BribeRia.SenseSDK
     public class SenseNumericControl : System.Windows.Forms.Control
     {
         readonly SenseTouch touch;
-        readonly SenseNumericRange range = new SenseNumericRange();
+        readonly SenseNumericRange range;
 
         public SenseNumericControl()
         {
             touch = new SenseTouch(this);
-        }
-
-        void Change(int minimum, int maximum, int value)
-        {
-            bool changed = range.Set(minimum, maximum, value);
-            Invalidate();
-            if (changed)
-                OnValueChanged?.Invoke(this, range.Value);
+            range = new SenseNumericRange(this, value => OnValueChanged?.Invoke(this, value));
         }
 
         /// <summary>
@@ -42,14 +35,14 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { get { return range.Maximum; } set { Change(range.Minimum, value, range.Value); } }
+        public int Maximum { get { return range.Maximum; } set { range.Set(range.Minimum, value, range.Value); } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [RefreshProperties(RefreshProperties.All)]
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { get { return range.Minimum; } set { Change(value, range.Maximum, range.Value); } }
+        public int Minimum { get { return range.Minimum; } set { range.Set(value, range.Maximum, range.Value); } }
 
         /// <summary>
         /// Value is an int like Maximum and Minimum.
@@ -59,7 +52,7 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public int Value { get { return range.Value; } set { Change(range.Minimum, range.Maximum, value); } }
+        public int Value { get { return range.Value; } set { range.Set(range.Minimum, range.Maximum, value); } }
 
         [Browsable(false)]
         public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }

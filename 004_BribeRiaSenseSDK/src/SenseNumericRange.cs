@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Windows.Forms;
 using BribeRia.SenseSDK.DrawingCE;
 
 namespace BribeRia.SenseSDK
@@ -10,22 +11,35 @@ namespace BribeRia.SenseSDK
     /// </summary>
     internal sealed class SenseNumericRange
     {
+        readonly Control control;
+        readonly Action<int> report;
         internal int Minimum;
         internal int Maximum = 100;
         internal int Value;
 
         /// <summary>
-        /// Takes the range (a maximum below the minimum is raised to it) and keeps the value
-        /// inside it; tells whether the value changed.
+        /// The control shows the range; report tells its handlers of a new value.
         /// </summary>
-        internal bool Set(int minimum, int maximum, int value)
+        internal SenseNumericRange(Control control, Action<int> report)
+        {
+            this.control = control;
+            this.report = report;
+        }
+
+        /// <summary>
+        /// Takes the range (a maximum below the minimum is raised to it), keeps the value inside
+        /// it, redraws the control and reports a value that changed.
+        /// </summary>
+        internal void Set(int minimum, int maximum, int value)
         {
             Minimum = minimum;
             Maximum = Math.Max(minimum, maximum);
             int clamped = Math.Max(Minimum, Math.Min(Maximum, value));
             bool changed = clamped != Value;
             Value = clamped;
-            return changed;
+            control.Invalidate();
+            if (changed)
+                report(clamped);
         }
 
         /// <summary>

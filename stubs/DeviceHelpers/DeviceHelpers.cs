@@ -43,23 +43,17 @@ static class DeviceHelpers
         }
     }
 
-    static readonly string[][] roots =
-    {
-        new[] { "HKEY_LOCAL_MACHINE", "HKLM" }, new[] { "HKEY_CURRENT_USER", "HKCU" },
-        new[] { "HKEY_CLASSES_ROOT", "HKCR" }, new[] { "HKEY_USERS", "HKU" },
-    };
-
     static RegistryKey Root(string path, out string subKey)
     {
         int split = path.IndexOf('\\');
         string root = split < 0 ? path : path.Substring(0, split);
         subKey = split < 0 ? "" : path.Substring(split + 1);
-        switch (Array.FindIndex(roots, names => names.Contains(root.ToUpperInvariant())))
+        switch (root.ToUpperInvariant())
         {
-            case 0: return Registry.LocalMachine;
-            case 1: return Registry.CurrentUser;
-            case 2: return Registry.ClassesRoot;
-            case 3: return Registry.Users;
+            case "HKEY_LOCAL_MACHINE": case "HKLM": return Registry.LocalMachine;
+            case "HKEY_CURRENT_USER": case "HKCU": return Registry.CurrentUser;
+            case "HKEY_CLASSES_ROOT": case "HKCR": return Registry.ClassesRoot;
+            case "HKEY_USERS": case "HKU": return Registry.Users;
         }
         throw new ArgumentException("unknown registry root " + root);
     }
