@@ -8,6 +8,7 @@ using System.Runtime.InteropServices;
 using Microsoft.Win32;
 using System.IO;
 using System.Reflection;
+using OpenNETCF.ToolHelp;
 
 namespace HTCGSensorConfig {
 	/// <summary>
@@ -92,7 +93,7 @@ namespace HTCGSensorConfig {
 				return;
 			}
 			LoadCurrentItems();
-			FillItems();
+			FillItems(currentKeys, newKeys);
 		}
 
 		/// <summary>
@@ -214,7 +215,7 @@ namespace HTCGSensorConfig {
 		/// All entries start checked, meaning they stay in the whitelist. The tag holds the value
 		/// name, which is what the check handler and Apply use.
 		/// </summary>
-		private void FillItems()
+		private void FillItems(Hashtable currentKeys, Hashtable newKeys)
 		{
 			Bitmap	bmpThumb		= Resource.Thumb; // The thumb indicating which item is selected
 			Bitmap	bmpToggleOn		= Resource.ToggleOn; // Toggle Item: On (when double-clicked)
@@ -341,15 +342,17 @@ namespace HTCGSensorConfig {
 			frmAdd frmAdd1 = new frmAdd();
 			if (frmAdd1.ShowDialog() == DialogResult.OK)
 			{
+				Hashtable addedKeys = new Hashtable();
 				foreach (DictionaryEntry key in frmAdd1.newKeys)
 				{
 					if ((!(this.newKeys.Contains(key.Key))) && (!(this.currentKeys.ContainsKey(key.Key))))
 					{
 						this.newKeys.Add(key.Key, key.Value);
+						addedKeys.Add(key.Key, key.Value);
 					}
 				}
-				// The list is only redrawn when the add form returns OK.
-				this.FillItems();
+				// Only the rows of the values just added join the list when the add form returns OK.
+				this.FillItems(new Hashtable(), addedKeys);
 			}
 			// The form's newKeys is read before the form is disposed.
 			frmAdd1.Dispose();

@@ -272,6 +272,9 @@ namespace UC_NET
                 try
                 {
                     frmProgress.ShowDialog();
+                    // The progress window's Application.Exit ends the chef run; under Mono it ends
+                    // only the dialog's loop and leaves Program.Main waiting, so the run ends here.
+                    if (bChefCustomizationMode_) Environment.Exit(0);
                 }
                 catch (Exception)
                 {

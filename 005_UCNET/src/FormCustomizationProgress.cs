@@ -209,6 +209,7 @@ namespace UC_NET
 			// The worker's Invoke calls need the window, which the device makes with the form;
 			// here it is made now, also when no window is shown (the command line).
 			CreateHandle();
+			log_.Start();
 
 			if (bChefCustomizationMode_)
 			{
@@ -2541,6 +2542,7 @@ namespace UC_NET
 		{
 			SetCurrentOperation(Properties.Resources.String_LOG_Completed);
 			Log_NewAction(Properties.Resources.String_LOG_Finished, true);
+			log_.Stop();
 
 			//
 			//Save Log to UC_NET_LOG.txt

@@ -144,7 +144,7 @@ namespace UC_NET
 		private void DisplayParentFolderInHeader(string folder)
 		{
 			// The root is not pushed, so the stack is empty at the top level and Back closes.
-			if (folder != @"\") prevFolders_.Add(senseHeaderCtrl.Text);
+			if (folder != @"\" && folder != "/") prevFolders_.Add(senseHeaderCtrl.Text);
 
 			senseHeaderCtrl.Text = folder;
 			// Ensures a trailing separator: "\Storage Card" becomes "\Storage Card\", while "\"

@@ -2,7 +2,7 @@
 // process list is this machine's; window text is read from this process's windows.
 using System;
 using System.Diagnostics;
-using System.Linq;
+using System.Collections.Generic;
 using System.Windows.Forms;
 
 namespace OpenNETCF.ToolHelp
@@ -12,9 +12,26 @@ namespace OpenNETCF.ToolHelp
         public uint ProcessID { get; private set; }
         public string ExeFile { get; private set; }
 
+        /// <summary>
+        /// A snapshot of the running processes; one that ends while it is taken is left out.
+        /// </summary>
         public static ProcessEntry[] GetProcesses()
         {
-            return Process.GetProcesses().Select(p => new ProcessEntry { ProcessID = (uint)p.Id, ExeFile = p.ProcessName }).ToArray();
+            List<ProcessEntry> entries = new List<ProcessEntry>();
+            foreach (Process process in Process.GetProcesses())
+            {
+                try
+                {
+                    ProcessEntry entry = new ProcessEntry();
+                    entry.ExeFile = process.ProcessName;
+                    entry.ProcessID = (uint)process.Id;
+                    entries.Add(entry);
+                }
+                catch (InvalidOperationException)
+                {
+                }
+            }
+            return entries.ToArray();
         }
     }
 }

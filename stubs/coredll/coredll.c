@@ -200,31 +200,18 @@ int SHCreateShortcut(const char *shortcut, const char *target)
     return fclose(file) == 0;
 }
 
-#define FILE_ATTRIBUTE_READONLY 0x1
-#define FILE_ATTRIBUTE_HIDDEN 0x2
-#define FILE_ATTRIBUTE_DIRECTORY 0x10
+/* The one caller reads only the ROM flag: a file that is there is a plain one (nothing is in
+   ROM here), a missing one gives INVALID_FILE_ATTRIBUTES. */
 #define FILE_ATTRIBUTE_NORMAL 0x80
 
 uint32_t GetFileAttributes(const char *name)
 {
     char path[4096];
-    const char *base;
     struct stat info;
-    uint32_t attributes = 0;
     if (!name)
         return 0xFFFFFFFF;
     device_path(name, path, sizeof path);
-    if (stat(path, &info) != 0)
-        return 0xFFFFFFFF;
-    base = strrchr(path, '/');
-    base = base ? base + 1 : path;
-    if (S_ISDIR(info.st_mode))
-        attributes |= FILE_ATTRIBUTE_DIRECTORY;
-    if (access(path, W_OK) != 0)
-        attributes |= FILE_ATTRIBUTE_READONLY;
-    if (base[0] == '.')
-        attributes |= FILE_ATTRIBUTE_HIDDEN;
-    return attributes ? attributes : FILE_ATTRIBUTE_NORMAL;
+    return stat(path, &info) == 0 ? FILE_ATTRIBUTE_NORMAL : 0xFFFFFFFF;
 }
 
 /* PROCESSENTRY32 as the programs marshal it: nine 32-bit fields, a 260-byte name, two more. */

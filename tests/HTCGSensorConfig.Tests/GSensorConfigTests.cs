@@ -139,6 +139,8 @@ namespace HTCGSensorConfig.Tests
                 Menu(add, "Add Selected").PerformClick();
             }, () => Menu(form, "Add From Run Applications").PerformClick());
             Assert.Equal(new[] { "Notes" }, Hidden<Hashtable>(form, "newKeys").Keys.Cast<string>());
+            var rows = Hidden<System.Collections.Generic.List<IItem>>(Hidden<DalbeRex.PPC.SliderList.SliderList>(form, "sliderList"), "items");
+            Assert.Equal(new[] { "Camera", "Notes" }, rows.Select(row => (string)row.Tag));
 
             OpenWindows.When("frmAdd", add =>
             {

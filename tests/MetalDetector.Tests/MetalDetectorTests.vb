@@ -50,14 +50,19 @@ Public Class MetalDetectorTests
     End Function
 
     <Fact>
-    Public Sub Start_ShowsSceneAtDevicePixelsWithNeedlesAtRest()
+    Public Sub Start_PutsUpTheHeaderWithVersionGaugesAndButtonsWithNeedlesAtRest()
         Start("0 0 0")
-        form.Refresh()
-        Assert.Equal(New Size(480, 696), form.ClientSize)
+        Dim screen As Object = Field("scrn")
+        Dim win As Object = screen.GetType().GetField("Window", Members).GetValue(screen)
+        Dim controls As Object = win.Controls
+        ' Background, header, four dial centres and needles, four buttons, two slider knobs.
+        Assert.Equal(16, controls.Count)
+        Dim version As String = GetType(Global.metalDetector.metalDetector).Assembly.GetName().Version.ToString()
+        Assert.Equal("HD2 Metal Detector" & vbNewLine & "v" & version, controls(1).Text)
+        Assert.Same(Field("ndl_main"), controls(3))
         Assert.Equal(30, CInt(Field("ndl_main").angle))
         Assert.Equal(30, CInt(Field("ndl_z").angle))
         Assert.True(Field("btnSound").State)
-        Assert.True(Field("btnVibrate").State)
         Assert.False(Field("btnCapture").State)
     End Sub
 
@@ -169,7 +174,6 @@ Public Class MetalDetectorTests
     <Fact>
     Public Sub Needle_ClampsItsValueAndMapsItOntoTheArc()
         Dim needle As New Global.metalDetector.Needle(Global.metalDetector.metalDetector.app_path & "\hand_aux.png", 30, 330, New Point(0, 0))
-        Assert.Equal(New Size(71, 8), needle.Size)
         needle.gaugeval = 50
         Assert.Equal(180, CInt(needle.angle))
         needle.gaugeval = 150

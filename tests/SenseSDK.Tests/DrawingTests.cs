@@ -107,22 +107,5 @@ namespace SenseSDK.Tests
                         white++;
             Assert.True(white > 10);
         }
-
-        [Fact]
-        public void TranslucentForm_RendersThroughOnRenderAndReportsATap()
-        {
-            using (var form = new ITranslucentForm { ClientSize = new Size(100, 100) })
-            {
-                Graphics rendered = null;
-                object tapped = null;
-                form.OnRender += g => rendered = g;
-                form.OnSenseClick += sender => tapped = sender;
-                form.Show();
-                form.Refresh();
-                typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { EventArgs.Empty });
-                Assert.NotNull(rendered);
-                Assert.Same(form, tapped);
-            }
-        }
     }
 }

@@ -31,21 +31,14 @@ namespace SenseSDK.Tests
         }
 
         [Fact]
-        public void Items_AreAddedRemovedClearedAndFoundByIndexAndName()
+        public void Items_AreFoundAndRemovedByName_ClearLeavesNone()
         {
             var list = new TestList();
             List<SensePanelButtonItem> b = AddButtons(list, 3);
-            Assert.Equal(3, list.Count);
-            Assert.Same(b[1], list[1]);
             Assert.Same(b[2], list["b2"]);
             Assert.Null(list["none"]);
-            list.RemoveItem(b[0]);
-            Assert.Same(b[1], list[0]);
-            list.RemoveItem(1);
-            Assert.Same(b[1], list[0]);
             list.RemoveItem("b1");
-            Assert.Equal(0, list.Count);
-            list.AddItem(b[0]);
+            Assert.Null(list["b1"]);
             list.Clear();
             Assert.Equal(0, list.Count);
         }

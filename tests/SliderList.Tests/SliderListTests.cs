@@ -78,7 +78,7 @@ namespace SliderList.Tests
             Enumerable.Range(0, count).Select(i => list.Add(new TextItem(list), "Row " + i)).ToList();
 
         [Fact]
-        public void List_PaintsRowsAndIndicator_FlingScrollsOnAndSpringsBack_TapFocusesAndClicks()
+        public void List_PaintsRowsAndIndicator_FlingScrollsOnAndSpringsBack_TapFocuses()
         {
             using (var list = new TestList())
             {
@@ -91,6 +91,10 @@ namespace SliderList.Tests
                 list.Drag(100, 250, 100, 50);
                 Assert.Equal(5, list.TopIndex);
                 Assert.Equal(Color.Navy.ToArgb(), list.Picture().GetPixel(100, 280).ToArgb());
+                list.TopIndex = 0;
+                list.Drag(100, 20, 100, 220);
+                Assert.Equal(0, list.TopIndex);
+                Assert.Equal(Color.Navy.ToArgb(), list.Picture().GetPixel(100, 30).ToArgb());
 
                 IItem focused = null;
                 list.OnItemFocused += item => focused = item;
@@ -102,7 +106,7 @@ namespace SliderList.Tests
         }
 
         [Fact]
-        public void Scroll_AndTaps_SkipHiddenRows()
+        public void Taps_SkipHiddenRows()
         {
             using (var list = new TestList())
             {

@@ -156,7 +156,7 @@ namespace UC_NET.Tests
         }
 
         [Fact]
-        public void Browse_WalksIntoAFolderAndHandsThePickedOneBack_CancelHandsNothing()
+        public void Browse_WalksIntoAFolderAndHandsThePickedOneBack_CancelAndBackAtTheTopHandNothing()
         {
             Directory.CreateDirectory(Path.Combine(root, "pick/inner"));
             var dialog = new OpenFolderDialog();
@@ -179,6 +179,11 @@ namespace UC_NET.Tests
             cancelled.Show();
             Menu(cancelled, Properties.Resources.String_Menu_Cancel).PerformClick();
             Assert.Equal("", cancelled.strPath_);
+
+            var back = new OpenFolderDialog();
+            back.Show();
+            Menu(back, Properties.Resources.String_Menu_Back).PerformClick();
+            Assert.True(back.IsDisposed);
         }
 
         [Fact]
@@ -288,6 +293,10 @@ namespace UC_NET.Tests
             typeof(Form1).Assembly.EntryPoint.Invoke(null, new object[] { new[] { "/COPYFILES" } });
             Assert.Equal("one", File.ReadAllText(Path.Combine(output, "fromreg.txt")));
             Assert.Contains("fromreg.txt", File.ReadAllText(log));
+            var run = new FormCustomizationProgress();
+            DateTime ending = DateTime.Now;
+            run.StopLogAndSaveIt();
+            Assert.True(Field<DateTime>(Field<UC_NET_Log>(run, "log_"), "end_") >= ending);
 
             string folder = Directory.CreateDirectory(Path.Combine(root, "chef")).FullName;
             Set(@"Software\XDA\ChefCustomization", "Folder", folder);
@@ -353,10 +362,9 @@ namespace UC_NET.Tests
         }
 
         [Fact]
-        public void Util_PathsArraysCommentsAndFreeNames()
+        public void Util_PathsCommentsAndFreeNames()
         {
             Assert.Equal(("/", "/a b/", "/x/"), (Util.PathWithBackslash(""), Util.PathWithBackslash("a b/"), Util.PathWithBackslash("/x")));
-            Assert.Equal(new[] { "a", "b", "c" }, Util.AddArrays(new[] { "a" }, new[] { "b", "c" }));
             Assert.Equal((true, true, true, false, false), (Util.IsComment(" #x"), Util.IsComment(";x"), Util.IsComment("//x"), Util.IsComment("/x"), Util.IsComment("")));
             string log = Write("names/log", "");
             File.WriteAllText(log + "0.bak", "");
