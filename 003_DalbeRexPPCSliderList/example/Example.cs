@@ -28,9 +28,16 @@ static class Example
 		return item;
 	}
 
+	static Form form;
+
+	static void ShowThumbnailClicked(IItem item)
+	{
+		form.Text = ((TextItem)item).Text + ": thumbnail";
+	}
+
 	static void Main()
 	{
-		Form form = new Form { Text = "SliderList example", ClientSize = new Size(240, 320) };
+		form = new Form { Text = "SliderList example", ClientSize = new Size(240, 320) };
 		SliderList list = new SliderList { Dock = DockStyle.Fill };
 		form.Controls.Add(list);
 
@@ -41,7 +48,7 @@ static class Example
 			check.Thumbnail = Picture(Color.SteelBlue, 32);
 			check.IconChecked = Picture(Color.LimeGreen, 24);
 			check.IconUnchecked = Picture(Color.DimGray, 24);
-			check.OnThumbnailClicked += item => form.Text = ((TextItem)item).Text + ": thumbnail";
+			check.OnThumbnailClicked += new ThumbnailClicked(ShowThumbnailClicked);
 			list.AddItem(check);
 		}
 

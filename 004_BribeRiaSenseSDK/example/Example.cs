@@ -22,7 +22,7 @@ static class Example
 		combo.Items.Add(new SensePanelComboItem.Item("Second", 2));
 		combo.SelectedIndex = 0;
 		list.AddItem(combo);
-		list.AddItem(new SensePanelTextboxItem("textbox") { LabelText = "Textbox", LabelWidth = 40, Text = "tap to edit" });
+		list.AddItem(new SensePanelTextboxItem("textbox") { LabelText = "Textbox", LabelWidth = 40, Text = "one line of text" });
 		list.AddItem(new SensePanelTrackbarItem("Trackbar item"));
 		list.AddItem(new SensePanelRadioItem("Radio item A") { GroupName = "radio", Status = ItemStatus.On });
 		list.AddItem(new SensePanelRadioItem("Radio item B") { GroupName = "radio" });

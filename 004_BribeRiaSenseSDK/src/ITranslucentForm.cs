@@ -25,13 +25,15 @@ namespace BribeRia.SenseSDK
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
-            OnRender?.Invoke(e.Graphics);
+            if (OnRender != null)
+                OnRender(e.Graphics);
         }
 
         protected override void OnClick(EventArgs e)
         {
             base.OnClick(e);
-            OnSenseClick?.Invoke(this);
+            if (OnSenseClick != null)
+                OnSenseClick(this);
         }
     }
 }

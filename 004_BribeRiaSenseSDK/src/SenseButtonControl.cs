@@ -26,22 +26,22 @@ namespace BribeRia.SenseSDK
 			touch = new SenseTouch(this);
 			SetStyle(ControlStyles.StandardClick, false);
 		}
-		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+		new public Boolean Enabled { set { base.Enabled = value; Invalidate(); } }
 
 
-		new public String Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
-
-		[Browsable(false)]
-		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+		new public String Text { set { base.Text = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+		new public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+		new public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+		new public virtual Font Font { set { base.Font = value; Invalidate(); } }
+
+		[Browsable(false)]
+		new public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
 
 		/// <summary>
 		/// Calls the base method so Resize handlers still run.
@@ -52,7 +52,7 @@ namespace BribeRia.SenseSDK
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			var rect = new Rectangle(0, 0, Width - 1, Height - 1);
+			Rectangle rect = new Rectangle(0, 0, Width - 1, Height - 1);
 			SenseAPIs.SenseImage.Control.Draw.ButtonImage(e.Graphics, rect, touch.Pressed, base.Enabled, base.Focused);
 			SenseAPIs.SenseFont.Control.Draw.ButtonText(e.Graphics, base.Text, rect, base.Enabled, false);
 		}

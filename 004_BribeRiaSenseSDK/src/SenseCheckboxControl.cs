@@ -25,11 +25,11 @@ namespace BribeRia.SenseSDK
         /// </summary>
         public delegate void StatusEventHandler(object item, ItemStatus status);
 
-        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public bool Enabled { set { base.Enabled = value; Invalidate(); } }
         /// <summary>
         /// Unlike the on/off control, Text is not hidden here, so the designer shows it.
         /// </summary>
-        public string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public string Text { set { base.Text = value; Invalidate(); } }
 
         /// <summary>
         /// Status is the designer-visible state that OnStatusChanged reports with.
@@ -41,25 +41,25 @@ namespace BribeRia.SenseSDK
         [Category("Appearance")]
         public ItemStatus Status
         {
-            get { return status; }
             set
             {
                 if (status == value)
                     return;
                 status = value;
                 Invalidate();
-                OnStatusChanged?.Invoke(this, value);
+                if (OnStatusChanged != null)
+                    OnStatusChanged(this, value);
             }
         }
 
         [Browsable(false)]
-        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
 
         public event StatusEventHandler OnStatusChanged;
         protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
@@ -67,7 +67,8 @@ namespace BribeRia.SenseSDK
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            touch.PaintMarked(e.Graphics, base.Text, box => SenseAPIs.SenseImage.Control.Draw.CheckboxImage(e.Graphics, box, status == ItemStatus.On, base.Enabled));
+            Rectangle box = touch.PaintMarked(e.Graphics, base.Text);
+            SenseAPIs.SenseImage.Control.Draw.CheckboxImage(e.Graphics, box, status == ItemStatus.On, base.Enabled);
         }
 
         protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }

@@ -29,7 +29,7 @@ namespace BribeRia.SenseSDK
 			touch = new SenseTouch(this);
 		}
 
-		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+		new public Boolean Enabled { set { base.Enabled = value; Invalidate(); } }
 
 		/// <summary>
 		/// Content serialization makes the designer write out each item, not replace the list
@@ -53,15 +53,16 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		new public Int32 SelectedIndex
 		{
-			get { return selectedIndex; }
 			set
 			{
-				if (value < -1 || value >= Items.Count || value == selectedIndex)
+				if (value == selectedIndex)
 					return;
 				selectedIndex = value;
 				Invalidate();
-				selectedIndexChanged?.Invoke(this, value);
-				selectedValueChanged?.Invoke(this, SelectedValue);
+				if (selectedIndexChanged != null)
+					selectedIndexChanged(this, value);
+				if (selectedValueChanged != null)
+					selectedValueChanged(this, SelectedValue);
 			}
 		}
 
@@ -75,23 +76,34 @@ namespace BribeRia.SenseSDK
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		new public String SelectedText { get { return SelectedItem?.Text; } set { SelectedItem = Items.FirstOrDefault(item => item.Text == value); } }
+		new public String SelectedText { get { return SelectedItem == null ? null : SelectedItem.Text; } set { SelectedIndex = IndexOf(Items.Count, delegate(int i) { return Items[i].Text == value; }); } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Object SelectedValue { get { return SelectedItem?.Value; } set { SelectedItem = Items.FirstOrDefault(item => Equals(item.Value, value)); } }
+		public Object SelectedValue { get { return SelectedItem == null ? null : SelectedItem.Value; } set { SelectedIndex = IndexOf(Items.Count, delegate(int i) { return Equals(Items[i].Value, value); }); } }
+
+		/// <summary>
+		/// The first of count entries that matches; -1 when none does.
+		/// </summary>
+		internal static int IndexOf(int count, Predicate<int> matches)
+		{
+			for (int i = 0; i < count; i++)
+				if (matches(i))
+					return i;
+			return -1;
+		}
 
 		[Browsable(false)]
-		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+		new public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+		new public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+		new public virtual Font Font { set { base.Font = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+		new public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
 
 
         
@@ -101,7 +113,7 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[Browsable(false)]
-		new public virtual String Text { get { return SelectedText; } set { SelectedText = value; } }
+		new public virtual String Text { set { SelectedText = value; } }
 
         public event SelectedIndexChangedEventHandler OnSelectedIndexChanged
         {
@@ -134,8 +146,8 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			var rect = new Rectangle(0, 0, Width - 1, Height - 1);
-			var arrow = new Rectangle(rect.Right - rect.Height, rect.Top, rect.Height, rect.Height);
+			Rectangle rect = new Rectangle(0, 0, Width - 1, Height - 1);
+			Rectangle arrow = new Rectangle(rect.Right - rect.Height, rect.Top, rect.Height, rect.Height);
 			e.Graphics.DrawRoundedRectangle(Focused ? SenseColors.Selection_Dark : Color.DimGray, base.Enabled ? Color.White : Color.Gainsboro, rect, new Size(rect.Height / 4, rect.Height / 4));
 			SenseAPIs.SenseFont.Control.Draw.ComboText(e.Graphics, SelectedText, Rectangle.FromLTRB(rect.Left + Resolution.LRMargin, rect.Top, arrow.Left, rect.Bottom), touch.Pressed, base.Enabled);
 			SenseAPIs.SenseImage.Control.Draw.ComboDropdownImage(e.Graphics, arrow);
@@ -169,17 +181,22 @@ namespace BribeRia.SenseSDK
 			int rows = Math.Max(1, Math.Min(Items.Count, MaxDropdowns));
 			dropdown.Bounds = new Rectangle(form.PointToClient(PointToScreen(new Point(0, Height))), new Size(Width, rows * dropdown.ItemHeight + 4));
 			dropdown.SelectedIndex = selectedIndex;
-			dropdown.SelectedIndexChanged += (sender, e) =>
-			{
-				int picked = dropdown.SelectedIndex;
-				form.Controls.Remove(dropdown);
-				dropdown.Dispose();
-				dropdown = null;
-				SelectedIndex = picked;
-			};
+			dropdown.SelectedIndexChanged += new EventHandler(OnDropdownPicked);
 			form.Controls.Add(dropdown);
 			dropdown.BringToFront();
 			dropdown.Focus();
+		}
+
+		/// <summary>
+		/// The entry picked in the drop-down list is selected, and the list closes.
+		/// </summary>
+		void OnDropdownPicked(object sender, EventArgs e)
+		{
+			int picked = dropdown.SelectedIndex;
+			dropdown.Parent.Controls.Remove(dropdown);
+			dropdown.Dispose();
+			dropdown = null;
+			SelectedIndex = picked;
 		}
 
         /// <summary>

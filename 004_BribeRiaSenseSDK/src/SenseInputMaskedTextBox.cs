@@ -41,7 +41,7 @@ namespace BribeRia.SenseSDK
 		/// The inner text box that carries the text; its events reach this control's events through
 		/// the _tb_ handlers.
 		/// </summary>
-		protected readonly TextBox _tb = new TextBox();
+		private readonly TextBox _tb = new TextBox();
 
 		public SenseMaskedEditControl()
 		{
@@ -59,7 +59,7 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
 		[AmbientValue(typeof(Boolean),"False")]
-		public Boolean AcceptsReturn { get { return _tb.AcceptsReturn; } set { _tb.AcceptsReturn = value; } }
+		public Boolean AcceptsReturn { set { _tb.AcceptsReturn = value; } }
 
 		[EditorBrowsable(EditorBrowsableState.Always)]
 		[Browsable(true)]
@@ -68,7 +68,7 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
 		[AmbientValue(typeof(Boolean),"False")]
-		public Boolean AcceptsTab { get { return _tb.AcceptsTab; } set { _tb.AcceptsTab = value; } }
+		public Boolean AcceptsTab { set { _tb.AcceptsTab = value; } }
 
 		/// <summary>
 		/// Hidden from the property grid because it reports run-time state that has no meaning at
@@ -81,7 +81,7 @@ namespace BribeRia.SenseSDK
 		/// Declared with new, so it hides Control.Enabled; a call made through a Control reference
 		/// reaches the base member, not this one.
 		/// </summary>
-		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+		new public Boolean Enabled { set { base.Enabled = value; Invalidate(); } }
 
 		new public Boolean Focused { get { return _tb.Focused; } }
 
@@ -92,7 +92,7 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
 		[AmbientValue(typeof(Boolean),"True")]
-		public Boolean HideSelection { get { return _tb.HideSelection; } set { _tb.HideSelection = value; } }
+		public Boolean HideSelection { set { _tb.HideSelection = value; } }
 
 		new public char InputChar { get; set; } = '_';
 
@@ -100,7 +100,7 @@ namespace BribeRia.SenseSDK
 		/// A custom mask set here sits alongside StdInputMask, which picks one of the named formats
 		/// instead.
 		/// </summary>
-		new public string InputMask { get { return mask; } set { Use(value, null, null); } }
+		new public string InputMask { set { Use(value, null, null); } }
 
 		new public bool IsValid
 		{
@@ -121,7 +121,7 @@ namespace BribeRia.SenseSDK
 		[Category("Behavior")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
-		public int MaxLength { get { return _tb.MaxLength; } set { _tb.MaxLength = value; } }
+		public int MaxLength { set { _tb.MaxLength = value; } }
 
 		[EditorBrowsable(EditorBrowsableState.Always)]
 		[Browsable(true)]
@@ -130,10 +130,10 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
 		[AmbientValue(typeof(Boolean),"False")]
-		public Boolean ReadOnly { get { return _tb.ReadOnly; } set { _tb.ReadOnly = value; } }
+		public Boolean ReadOnly { set { _tb.ReadOnly = value; } }
 
 		[Browsable(false)]
-		public ScrollBars ScrollBars { get { return _tb.ScrollBars; } set { _tb.ScrollBars = value; } }
+		public ScrollBars ScrollBars { set { _tb.ScrollBars = value; } }
 
 		/// <summary>
 		/// Selection members are hidden from the grid; they describe the live caret and selection,
@@ -141,19 +141,18 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public string SelectedText { get { return _tb.SelectedText; } set { _tb.SelectedText = value; } }
+		public string SelectedText { set { _tb.SelectedText = value; } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public int SelectionLength { get { return _tb.SelectionLength; } set { _tb.SelectionLength = value; } }
+		public int SelectionLength { set { _tb.SelectionLength = value; } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public int SelectionStart { get { return _tb.SelectionStart; } set { _tb.SelectionStart = value; } }
+		public int SelectionStart { set { _tb.SelectionStart = value; } }
 
 		public SenseInputMaskType StdInputMask
 		{
-			get { return stdInputMask; }
 			set
 			{
 				stdInputMask = value;
@@ -207,8 +206,14 @@ namespace BribeRia.SenseSDK
 		/// </summary>
 		bool Fits(string text)
 		{
-			if (mask != null && (text.Length > mask.Length || text.Where((c, i) => !FitsPlace(mask[i], c)).Any()))
-				return false;
+			if (mask != null)
+			{
+				if (text.Length > mask.Length)
+					return false;
+				for (int i = 0; i < text.Length; i++)
+					if (!FitsPlace(mask[i], text[i]))
+						return false;
+			}
 			return partial == null || partial.IsMatch(text);
 		}
 
@@ -234,7 +239,7 @@ namespace BribeRia.SenseSDK
 			}
 		}
 
-		new public object Tag { get { return base.Tag; } set { base.Tag = value; Invalidate(); } }
+		new public object Tag { set { base.Tag = value; Invalidate(); } }
 
 		/// <summary>
 		/// An empty default lets the designer skip serializing an unchanged text.
@@ -246,14 +251,14 @@ namespace BribeRia.SenseSDK
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
 		[AmbientValue(typeof(string),"")]
-		public override string Text { get { return _tb.Text; } set { _tb.Text = value; } }
+		public override string Text { set { _tb.Text = value; } }
 
 		[EditorBrowsable(EditorBrowsableState.Always)]
 		[Browsable(true)]
 		[Category("Appearance")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
-		public HorizontalAlignment TextAlign { get { return _tb.TextAlign; } set { _tb.TextAlign = value; } }
+		public HorizontalAlignment TextAlign { set { _tb.TextAlign = value; } }
 
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
@@ -272,7 +277,6 @@ namespace BribeRia.SenseSDK
 		[AmbientValue(typeof(string),"")]
 		public string Value
 		{
-			get { return mask == null ? _tb.Text : new string(_tb.Text.Where((c, i) => i < mask.Length && !IsLiteral(mask[i])).ToArray()); }
 			set
 			{
 				string text = value ?? "";
@@ -289,16 +293,16 @@ namespace BribeRia.SenseSDK
 		/// own look.
 		/// </summary>
 		[Browsable(false)]
-		public virtual Color BackColor { get { return _tb.BackColor; } set { _tb.BackColor = value; } }
+		public virtual Color BackColor { set { _tb.BackColor = value; } }
 
 		[Browsable(false)]
-		public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+		public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { get { return _tb.Font; } set { _tb.Font = value; } }
+		new public virtual Font Font { set { _tb.Font = value; } }
 
 		[Browsable(false)]
-		public virtual Color ForeColor { get { return _tb.ForeColor; } set { _tb.ForeColor = value; } }
+		public virtual Color ForeColor { set { _tb.ForeColor = value; } }
 
 		/// <summary>
 		/// These events hide the Control events of the same name; a handler attached through a
@@ -338,20 +342,20 @@ namespace BribeRia.SenseSDK
 		/// The _tb_ handlers receive events from an inner box and pass them on through the events
 		/// declared above.
 		/// </summary>
-		protected void _tb_KeyPress(Object sender, KeyPressEventArgs e) { RefuseUnfitting(e); KeyPress?.Invoke(this, e); }
+		protected void _tb_KeyPress(Object sender, KeyPressEventArgs e) { RefuseUnfitting(e); if (KeyPress != null) KeyPress(this, e); }
 
-		protected void _tb_KeyDown(Object sender, KeyEventArgs e) { KeyDown?.Invoke(this, e); }
+		protected void _tb_KeyDown(Object sender, KeyEventArgs e) { if (KeyDown != null) KeyDown(this, e); }
 
-		protected void _tb_KeyUp(Object sender, KeyEventArgs e) { KeyUp?.Invoke(this, e); }
+		protected void _tb_KeyUp(Object sender, KeyEventArgs e) { if (KeyUp != null) KeyUp(this, e); }
 
-		protected void _tb_GotFocus(Object sender, EventArgs e) { GotFocus?.Invoke(this, e); }
+		protected void _tb_GotFocus(Object sender, EventArgs e) { if (GotFocus != null) GotFocus(this, e); }
 
-		protected void _tb_LostFocus(Object sender, EventArgs e) { LostFocus?.Invoke(this, e); }
+		protected void _tb_LostFocus(Object sender, EventArgs e) { if (LostFocus != null) LostFocus(this, e); }
 
-		protected void _tb_Validating(Object sender, CancelEventArgs e) { Validating?.Invoke(this, e); }
+		protected void _tb_Validating(Object sender, CancelEventArgs e) { if (Validating != null) Validating(this, e); }
 
-		protected void _tb_Validated(Object sender, EventArgs e) { Validated?.Invoke(this, e); }
+		protected void _tb_Validated(Object sender, EventArgs e) { if (Validated != null) Validated(this, e); }
 
-		protected void _tb_TextChanged(Object sender, EventArgs e) { TextChanged?.Invoke(this, e); }
+		protected void _tb_TextChanged(Object sender, EventArgs e) { if (TextChanged != null) TextChanged(this, e); }
 	} //SenseMaskedEditControl
 }

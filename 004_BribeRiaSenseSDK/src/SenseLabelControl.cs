@@ -23,10 +23,10 @@ namespace BribeRia.SenseSDK
 		/// Enabled and Text hide the Control members with new; only calls made through this type
 		/// reach them.
 		/// </summary>
-		new public Boolean Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+		new public Boolean Enabled { set { base.Enabled = value; Invalidate(); } }
 
 
-		new public String Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+		new public String Text { set { base.Text = value; Invalidate(); } }
 
 		/// <summary>
 		/// No DefaultValue, so the designer always serializes the alignment.
@@ -36,21 +36,21 @@ namespace BribeRia.SenseSDK
 		[Category("Appearance")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		[RefreshProperties(RefreshProperties.All)]
-		new public HorizontalAlignment TextAlign { get { return textAlign; } set { textAlign = value; Invalidate(); } }
+		new public HorizontalAlignment TextAlign { set { textAlign = value; Invalidate(); } }
 
 		HorizontalAlignment textAlign;
 
 		[Browsable(false)]
-		new public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+		new public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+		new public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+		new public virtual Font Font { set { base.Font = value; Invalidate(); } }
 
 		[Browsable(false)]
-		new public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+		new public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
 
 		/// <summary>
 		/// Calls the base method so Resize handlers still run.
@@ -77,7 +77,12 @@ namespace BribeRia.SenseSDK
         public SensePanelComboItem(String name) : base(name)
         {
             Items = new BindingList<Item>();
-            Items.ListChanged += (sender, e) => Invalidate();
+            Items.ListChanged += new ListChangedEventHandler(OnItemsChanged);
+        }
+
+        void OnItemsChanged(object sender, ListChangedEventArgs e)
+        {
+            Invalidate();
         }
 
         string labelText;
@@ -105,11 +110,13 @@ namespace BribeRia.SenseSDK
             get { return selectedIndex; }
             set
             {
-                if (value < -1 || value >= Items.Count || value == selectedIndex)
+                if (value == selectedIndex)
                     return;
                 Set(ref selectedIndex, value);
-                OnSelectedIndexChanged?.Invoke(this, value);
-                OnSelectedValueChanged?.Invoke(this, SelectedValue);
+                if (OnSelectedIndexChanged != null)
+                    OnSelectedIndexChanged(this, value);
+                if (OnSelectedValueChanged != null)
+                    OnSelectedValueChanged(this, SelectedValue);
             }
         }
 
@@ -121,14 +128,14 @@ namespace BribeRia.SenseSDK
 
         public String SelectedText
         {
-            get { return SelectedItem?.Text; }
-            set { SelectedItem = Items.FirstOrDefault(item => item.Text == value); }
+            get { return SelectedItem == null ? null : SelectedItem.Text; }
+            set { SelectedIndex = SenseComboControl.IndexOf(Items.Count, delegate(int i) { return Items[i].Text == value; }); }
         }
 
         public Object SelectedValue
         {
-            get { return SelectedItem?.Value; }
-            set { SelectedItem = Items.FirstOrDefault(item => Equals(item.Value, value)); }
+            get { return SelectedItem == null ? null : SelectedItem.Value; }
+            set { SelectedIndex = SenseComboControl.IndexOf(Items.Count, delegate(int i) { return Equals(Items[i].Value, value); }); }
         }
 
         public event SelectedIndexChangedEventHandler OnSelectedIndexChanged;
@@ -165,8 +172,8 @@ namespace BribeRia.SenseSDK
         protected override void Render(Graphics g, Rectangle rect)
         {
             int margin = Resolution.LRMargin;
-            var arrow = new Rectangle(rect.Right - ButtonWidth, rect.Top, ButtonWidth, rect.Height);
-            var text = Rectangle.FromLTRB(rect.Left + margin, rect.Top, arrow.Left, rect.Bottom);
+            Rectangle arrow = new Rectangle(rect.Right - ButtonWidth, rect.Top, ButtonWidth, rect.Height);
+            Rectangle text = Rectangle.FromLTRB(rect.Left + margin, rect.Top, arrow.Left, rect.Bottom);
             if (!String.IsNullOrEmpty(labelText))
             {
                 int half = rect.Height / 2;

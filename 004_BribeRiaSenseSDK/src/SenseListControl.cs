@@ -86,7 +86,7 @@ namespace BribeRia.SenseSDK
         {
             base.BackColor = SenseColors.List_Background;
             animation.Interval = 40;
-            animation.Tick += OnAnimationTick;
+            animation.Tick += new EventHandler(OnAnimationTick);
         }
 
         #region Properties
@@ -117,7 +117,6 @@ namespace BribeRia.SenseSDK
         float velocity = 0.9f, springback = 0.9f;
         readonly Timer animation = new Timer();
         Bitmap listImage;
-        TextBox editor;
 
         /// <summary>
         /// The designer serializes this, but it is kept out of the property grid.
@@ -132,7 +131,16 @@ namespace BribeRia.SenseSDK
         /// </summary>
         public SenseListControl.ISenseListItem this[int index] { get { return items[index]; } }
 
-        public SenseListControl.ISenseListItem this[string name] { get { return items.FirstOrDefault(item => item.Name == name); } }
+        public SenseListControl.ISenseListItem this[string name]
+        {
+            get
+            {
+                foreach (ISenseListItem item in items)
+                    if (item.Name == name)
+                        return item;
+                return null;
+            }
+        }
 
         /// <summary>
         /// Write-only; assigning moves focus to the given item.
@@ -236,8 +244,8 @@ namespace BribeRia.SenseSDK
         #region Methods
 
         /// <summary>
-        /// The item types in this file have the same members as ISenseListItem but do not declare
-        /// the interface, so the compiler accepts them here only through a type that does.
+        /// Takes any ISenseListItem: the panel items declare the interface through
+        /// SensePanelItemBase.
         /// </summary>
         public void AddItem(ISenseListItem item)
         {
@@ -355,10 +363,10 @@ namespace BribeRia.SenseSDK
             if (item == null || item.Children == null)
                 return;
             bool cancel = false;
-            OnBeforeShowItemChildren?.Invoke(item, ref cancel);
+            if (OnBeforeShowItemChildren != null)
+                OnBeforeShowItemChildren(item, ref cancel);
             if (cancel || item.Children.Count == 0)
                 return;
-            EndEdit();
             foreach (ISenseListItem shown in items)
                 Detach(shown);
             parents.Push(new Level { Items = items, Focused = item, ScrollOffset = scrollOffset });
@@ -368,7 +376,8 @@ namespace BribeRia.SenseSDK
             focused = pressed = null;
             scrollOffset = 0;
             Relayout();
-            OnShowItemChildren?.Invoke(item);
+            if (OnShowItemChildren != null)
+                OnShowItemChildren(item);
         }
 
         /// <summary>
@@ -380,7 +389,8 @@ namespace BribeRia.SenseSDK
                 return;
             ISenseListItem parent = PopLevel();
             Relayout();
-            OnHideItemChildren?.Invoke(parent);
+            if (OnHideItemChildren != null)
+                OnHideItemChildren(parent);
         }
         #endregion
 
@@ -415,7 +425,8 @@ namespace BribeRia.SenseSDK
                 foreach (ISenseListItem item in items)
                     item.Dispose();
                 items.Clear();
-                listImage?.Dispose();
+                if (listImage != null)
+                    listImage.Dispose();
                 listImage = null;
             }
             base.Dispose(disposing);
@@ -427,7 +438,6 @@ namespace BribeRia.SenseSDK
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e);
-            EndEdit();
             animation.Stop();
             mouseDown = true;
             dragging = false;
@@ -458,12 +468,14 @@ namespace BribeRia.SenseSDK
             {
                 dragging = true;
                 indicatorShown = true;
-                pressed?.OnMouseUp(int.MinValue, int.MinValue);
+                if (pressed != null)
+                    pressed.OnMouseUp(int.MinValue, int.MinValue);
                 pressed = null;
             }
             if (!dragging)
             {
-                pressed?.OnMouseMove(e.X, e.Y);
+                if (pressed != null)
+                    pressed.OnMouseMove(e.X, e.Y);
                 return;
             }
             int now = Environment.TickCount;
@@ -476,22 +488,23 @@ namespace BribeRia.SenseSDK
         }
 
         /// <summary>
-        /// The end of a drag lets the list run on with the finger's speed and spring back into
-        /// its bounds; the end of a press reaches the pressed item.
+        /// Every release lets the list run on with the finger's speed and spring back into its
+        /// bounds (a press stopped it); the end of a press reaches the pressed item.
         /// </summary>
         protected override void OnMouseUp(MouseEventArgs e)
         {
             base.OnMouseUp(e);
             mouseDown = false;
+            animation.Start();
             if (dragging)
             {
                 dragging = false;
-                animation.Start();
                 return;
             }
             ISenseListItem item = pressed;
             pressed = null;
-            item?.OnMouseUp(e.X, e.Y);
+            if (item != null)
+                item.OnMouseUp(e.X, e.Y);
             if (!IsDisposed)
                 Invalidate();
         }
@@ -502,7 +515,8 @@ namespace BribeRia.SenseSDK
                 return;
             if (listImage == null || listImage.Size != ClientSize)
             {
-                listImage?.Dispose();
+                if (listImage != null)
+                    listImage.Dispose();
                 listImage = new Bitmap(ClientSize.Width, ClientSize.Height);
             }
             using (Graphics g = Graphics.FromImage(listImage))
@@ -545,21 +559,22 @@ namespace BribeRia.SenseSDK
 
         #region Private
 
-        int MaxScroll => Math.Max(0, contentHeight - ClientSize.Height);
+        int MaxScroll { get { return Math.Max(0, contentHeight - ClientSize.Height); } }
 
         void Attach(ISenseListItem item)
         {
-            item.RequestAction += OnItemRequestAction;
-            item.RequestParent += OnItemRequestParent;
-            if (item is SensePanelRadioItem radio)
+            item.RequestAction += new RequestActionHandler(OnItemRequestAction);
+            item.RequestParent += new RequestParentHandler(OnItemRequestParent);
+            SensePanelRadioItem radio = item as SensePanelRadioItem;
+            if (radio != null)
                 radio.Siblings = items;
             item.OnHandleCreated();
         }
 
         void Detach(ISenseListItem item)
         {
-            item.RequestAction -= OnItemRequestAction;
-            item.RequestParent -= OnItemRequestParent;
+            item.RequestAction -= new RequestActionHandler(OnItemRequestAction);
+            item.RequestParent -= new RequestParentHandler(OnItemRequestParent);
             item.OnHandleDisposed();
         }
 
@@ -599,23 +614,28 @@ namespace BribeRia.SenseSDK
 
         ISenseListItem ItemAt(int y)
         {
-            return items.FirstOrDefault(item => item.Visible && y >= item.ClientRectangle.Top && y < item.ClientRectangle.Bottom);
+            foreach (ISenseListItem item in items)
+                if (item.Visible && y >= item.ClientRectangle.Top && y < item.ClientRectangle.Bottom)
+                    return item;
+            return null;
         }
 
         void SetFocus(ISenseListItem item, int x, int y)
         {
             if (focused == item)
                 return;
-            focused?.OnLostFocus(x, y);
+            if (focused != null)
+                focused.OnLostFocus(x, y);
             focused = item;
-            item?.OnGotFocus(x, y);
-            OnItemFocused?.Invoke(item);
+            if (item != null)
+                item.OnGotFocus(x, y);
+            if (OnItemFocused != null)
+                OnItemFocused(item);
             Invalidate();
         }
 
         ISenseListItem PopLevel()
         {
-            EndEdit();
             foreach (ISenseListItem item in items)
                 Detach(item);
             Level level = parents.Pop();
@@ -667,39 +687,8 @@ namespace BribeRia.SenseSDK
                 SetFocus(item, 0, 0);
                 ShowChildren();
             }
-            else if (e.Action == RequestActionType.Edit)
-                BeginEdit((SensePanelTextboxItem)item);
             else
                 Relayout();
-        }
-
-        /// <summary>
-        /// Puts a text box over the item's text; what is typed goes to the item when the box loses
-        /// the focus, the list moves, or Enter ends a single line.
-        /// </summary>
-        void BeginEdit(SensePanelTextboxItem item)
-        {
-            EndEdit();
-            editor = new TextBox { Text = item.Text, Multiline = item.Multiline, WordWrap = item.WordWrap, Bounds = item.TextArea, Tag = item };
-            editor.LostFocus += (sender, e) => EndEdit();
-            editor.KeyDown += (sender, e) =>
-            {
-                if (e.KeyCode == Keys.Enter && !editor.Multiline)
-                    EndEdit();
-            };
-            Controls.Add(editor);
-            editor.Focus();
-        }
-
-        void EndEdit()
-        {
-            TextBox box = editor;
-            if (box == null)
-                return;
-            editor = null;
-            ((SensePanelTextboxItem)box.Tag).Text = box.Text;
-            Controls.Remove(box);
-            box.Dispose();
         }
 
         void OnItemRequestParent(ISenseListItem item)
@@ -753,7 +742,8 @@ namespace BribeRia.SenseSDK
             if (!ReadOnly && OnButton(x))
                 Status = ItemStatus.On;
             else
-                OnClick?.Invoke(this);
+                if (OnClick != null)
+                    OnClick(this);
         }
 
         protected override void ReportStatus(ItemStatus status)
@@ -762,13 +752,14 @@ namespace BribeRia.SenseSDK
                 foreach (SensePanelRadioItem other in Siblings.OfType<SensePanelRadioItem>())
                     if (other != this && other.GroupName == GroupName)
                         other.Status = ItemStatus.Off;
-            OnStatusChanged?.Invoke(this, status);
+            if (OnStatusChanged != null)
+                OnStatusChanged(this, status);
         }
 
         protected override void Render(Graphics g, Rectangle rect)
         {
             int side = Resolution.Scale(18);
-            var radio = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
+            Rectangle radio = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, radio.Left, rect.Bottom), PrimaryText, SecondaryText, thumbnail, iThumbnail);
             SenseAPIs.SenseImage.Control.Draw.RadioImage(g, radio, Status == ItemStatus.On, Enabled);
         }
@@ -822,7 +813,7 @@ namespace BribeRia.SenseSDK
         [Browsable(true)]
         [DefaultValue("")]
         [Category("Appearance")]
-        public string GroupName { get { return groupName; } set { groupName = value ?? ""; } }
+        public string GroupName { set { groupName = value ?? ""; } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
@@ -831,7 +822,6 @@ namespace BribeRia.SenseSDK
         [Category("Appearance")]
         public ItemStatus Status
         {
-            get { return status; }
             set
             {
                 if (status == value)
@@ -842,7 +832,8 @@ namespace BribeRia.SenseSDK
                     foreach (SenseRadioControl other in Parent.Controls.OfType<SenseRadioControl>())
                         if (other != this && other.groupName == groupName)
                             other.Status = ItemStatus.Off;
-                OnStatusChanged?.Invoke(this, value);
+                if (OnStatusChanged != null)
+                    OnStatusChanged(this, value);
             }
         }
 
@@ -850,7 +841,7 @@ namespace BribeRia.SenseSDK
         /// 'new' hides Control.Enabled, so setting it through a base Control reference skips this
         /// setter.
         /// </summary>
-        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public new bool Enabled { set { base.Enabled = value; Invalidate(); } }
 
         #endregion
         #region Events
@@ -861,14 +852,14 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public new virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public new virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public new virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
-        public new string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public new virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
+        public new string Text { set { base.Text = value; Invalidate(); } }
 
         #region Methods
 
@@ -877,7 +868,8 @@ namespace BribeRia.SenseSDK
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            touch.PaintMarked(e.Graphics, base.Text, circle => SenseAPIs.SenseImage.Control.Draw.RadioImage(e.Graphics, circle, status == ItemStatus.On, base.Enabled));
+            Rectangle circle = touch.PaintMarked(e.Graphics, base.Text);
+            SenseAPIs.SenseImage.Control.Draw.RadioImage(e.Graphics, circle, status == ItemStatus.On, base.Enabled);
         }
 
         protected override void OnMouseDown(MouseEventArgs e) { touch.Down(e); base.OnMouseDown(e); }
@@ -967,7 +959,7 @@ namespace BribeRia.SenseSDK
         /// </summary>
         internal Time AddMinutes(int minutes)
         {
-            var time = new Time(hour, minute, amPm) { is24HrFormat = is24HrFormat };
+            Time time = new Time(hour, minute, amPm) { is24HrFormat = is24HrFormat };
             time.ConvertTo24HrFormat();
             int total = ((time.hour * 60 + time.minute + minutes) % 1440 + 1440) % 1440;
             time = new Time(total / 60, total % 60);
@@ -996,7 +988,13 @@ namespace BribeRia.SenseSDK
         public SenseNumericFSControl()
         {
             touch = new SenseTouch(this);
-            range = new SenseNumericRange(this, value => OnValueChanged?.Invoke(this, value));
+            range = new SenseNumericRange(this, new Action<int>(ReportValue));
+        }
+
+        void ReportValue(int value)
+        {
+            if (OnValueChanged != null)
+                OnValueChanged(this, value);
         }
 
 
@@ -1018,7 +1016,7 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// Sets this control as enable, UI will be active.
         /// </summary>
-        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public new bool Enabled { set { base.Enabled = value; Invalidate(); } }
 
 
 
@@ -1031,21 +1029,21 @@ namespace BribeRia.SenseSDK
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Value { get { return range.Value; } set { range.Set(range.Minimum, range.Maximum, value); } }
+        public int Value { set { range.Set(range.Minimum, range.Maximum, value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { get { return range.Minimum; } set { range.Set(value, range.Maximum, range.Value); } }
+        public int Minimum { set { range.Set(value, range.Maximum, range.Value); } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { get { return range.Maximum; } set { range.Set(range.Minimum, value, range.Value); } }
+        public int Maximum { set { range.Set(range.Minimum, value, range.Value); } }
 
         #endregion
 
@@ -1056,15 +1054,15 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public new virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public new virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public new virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public new virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public new virtual string Text { set { base.Text = value; Invalidate(); } }
 
 
         #region Methods
@@ -1111,7 +1109,7 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// Sets this control as enable, UI will be active.
         /// </summary>
-        public new bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public new bool Enabled { set { base.Enabled = value; Invalidate(); } }
 
         /// <summary>
         /// The property is typed Time, but its designer default and ambient value are the string
@@ -1133,7 +1131,8 @@ namespace BribeRia.SenseSDK
                     return;
                 this.value = value;
                 Invalidate();
-                OnValueChanged?.Invoke(this, value);
+                if (OnValueChanged != null)
+                    OnValueChanged(this, value);
             }
         }
 
@@ -1146,15 +1145,15 @@ namespace BribeRia.SenseSDK
 
         #region Protected
         [Browsable(false)]
-        public new virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public new virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public new virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public new virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public new virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public new virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public new virtual string Text { set { base.Text = value; Invalidate(); } }
 
         #region Methods
 
@@ -1246,7 +1245,8 @@ namespace BribeRia.SenseSDK
                 if (clamped == this.value)
                     return;
                 Set(ref this.value, clamped);
-                OnValueChanged?.Invoke(this, clamped);
+                if (OnValueChanged != null)
+                    OnValueChanged(this, clamped);
             }
         }
 
@@ -1256,7 +1256,8 @@ namespace BribeRia.SenseSDK
 
         public override void Dispose()
         {
-            animation?.Dispose();
+            if (animation != null)
+                animation.Dispose();
             base.Dispose();
         }
 
@@ -1269,15 +1270,20 @@ namespace BribeRia.SenseSDK
             if (animation == null)
             {
                 animation = new Timer { Interval = 30 };
-                animation.Tick += (sender, e) =>
-                {
-                    int step = Math.Sign(animationTarget - this.value) * Math.Min(5, Math.Abs(animationTarget - this.value));
-                    Value = this.value + step;
-                    if (this.value == animationTarget)
-                        animation.Stop();
-                };
+                animation.Tick += new EventHandler(OnAnimationTick);
             }
             animation.Start();
+        }
+
+        /// <summary>
+        /// One step of the slide: at most 5 towards the target.
+        /// </summary>
+        void OnAnimationTick(object sender, EventArgs e)
+        {
+            int step = Math.Sign(animationTarget - this.value) * Math.Min(5, Math.Abs(animationTarget - this.value));
+            Value = this.value + step;
+            if (this.value == animationTarget)
+                animation.Stop();
         }
 
         /// <summary>
@@ -1298,7 +1304,8 @@ namespace BribeRia.SenseSDK
 
         protected override void OnTap(int x, int y)
         {
-            OnClick?.Invoke(this);
+            if (OnClick != null)
+                OnClick(this);
         }
 
         protected override void Render(Graphics g, Rectangle rect)
@@ -1396,7 +1403,9 @@ namespace BribeRia.SenseSDK.Localization
 
         public static ResourceManager Instance { get { return instance; } }
 
-        public System.Globalization.CultureInfo Culture { get; set; } = System.Globalization.CultureInfo.CurrentUICulture;
+        System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.CurrentUICulture;
+
+        public System.Globalization.CultureInfo Culture { set { culture = value; } }
 
         public ResourceManager() { }
     }
@@ -1439,7 +1448,7 @@ namespace Microsoft.Drawing
 
         public static void DrawAlpha(this System.Drawing.Graphics gDst, System.Drawing.Bitmap imgSrc, byte alpha, int x, int y)
         {
-            using (var attributes = new ImageAttributes())
+            using (ImageAttributes attributes = new ImageAttributes())
             {
                 attributes.SetColorMatrix(new ColorMatrix { Matrix33 = alpha / 255f });
                 gDst.DrawImage(imgSrc, new Rectangle(x, y, imgSrc.Width, imgSrc.Height), 0, 0, imgSrc.Width, imgSrc.Height, GraphicsUnit.Pixel, attributes);
@@ -1448,8 +1457,8 @@ namespace Microsoft.Drawing
 
         public static void DrawImageAlphaChannel(this System.Drawing.Graphics gDst, IImage image, int x, int y)
         {
-            Size size;
-            image.GetPhysicalDimension(out size);
+            Size size = Size.Empty;
+            image.GetPhysicalDimension(ref size);
             gDst.DrawImageAlphaChannel(image, new Rectangle(new Point(x, y), size));
         }
 
@@ -1488,7 +1497,7 @@ namespace Microsoft.Drawing
         /// </summary>
         public static void DrawImageTransparent(this System.Drawing.Graphics gDst, System.Drawing.Image image, Rectangle rect, Color transparentColor)
         {
-            using (var attributes = new ImageAttributes())
+            using (ImageAttributes attributes = new ImageAttributes())
             {
                 attributes.SetColorKey(transparentColor, transparentColor);
                 // libgdiplus stretches through the corner-points form only.
@@ -1501,8 +1510,8 @@ namespace Microsoft.Drawing
         {
             if (rect.Width <= 0 || rect.Height <= 0)
                 return;
-            var mode = direction == FillDirection.LeftToRight ? LinearGradientMode.Horizontal : LinearGradientMode.Vertical;
-            using (var brush = new LinearGradientBrush(rect, colorStart, colorFinish, mode))
+            LinearGradientMode mode = direction == FillDirection.LeftToRight ? LinearGradientMode.Horizontal : LinearGradientMode.Vertical;
+            using (LinearGradientBrush brush = new LinearGradientBrush(rect, colorStart, colorFinish, mode))
                 gDst.FillRectangle(brush, rect);
         }
 
@@ -1515,8 +1524,8 @@ namespace Microsoft.Drawing
             if (rect.Width <= 0 || rect.Height <= 0)
                 return;
             using (GraphicsPath path = RoundedPath(rect, corners))
-            using (var brush = new LinearGradientBrush(rect, shadowStart, shadowEnd, LinearGradientMode.Vertical))
-            using (var pen = new Pen(shadowLight))
+            using (LinearGradientBrush brush = new LinearGradientBrush(rect, shadowStart, shadowEnd, LinearGradientMode.Vertical))
+            using (Pen pen = new Pen(shadowLight))
             {
                 gDst.FillPath(brush, path);
                 gDst.DrawPath(pen, path);
@@ -1525,7 +1534,7 @@ namespace Microsoft.Drawing
 
         public static void DrawRoundedRectangle(this System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners)
         {
-            using (var p = new Pen(pen))
+            using (Pen p = new Pen(pen))
                 gDst.DrawRoundedRect(p, bgColor, rect, corners);
         }
 
@@ -1539,14 +1548,14 @@ namespace Microsoft.Drawing
 
         public static void DrawRoundedRectangleAlpha(this System.Drawing.Graphics gDst, Color pen, Color bgColor, Rectangle rect, Size corners, byte alpha)
         {
-            using (var p = new Pen(Color.FromArgb(alpha, pen)))
+            using (Pen p = new Pen(Color.FromArgb(alpha, pen)))
                 gDst.DrawRoundedRect(p, Color.FromArgb(alpha, bgColor), rect, corners);
         }
 
         public static void DrawRoundedRect(this System.Drawing.Graphics g, System.Drawing.Pen p, Color bgColor, Rectangle r, Size s)
         {
             using (GraphicsPath path = RoundedPath(r, s))
-            using (var brush = new SolidBrush(bgColor))
+            using (SolidBrush brush = new SolidBrush(bgColor))
             {
                 g.FillPath(brush, path);
                 g.DrawPath(p, path);
@@ -1559,7 +1568,7 @@ namespace Microsoft.Drawing
         /// </summary>
         static GraphicsPath RoundedPath(Rectangle r, Size corners)
         {
-            var path = new GraphicsPath();
+            GraphicsPath path = new GraphicsPath();
             int w = Math.Min(corners.Width, r.Width), h = Math.Min(corners.Height, r.Height);
             if (w <= 0 || h <= 0)
             {

@@ -16,7 +16,13 @@ namespace BribeRia.SenseSDK
         public SenseNumericControl()
         {
             touch = new SenseTouch(this);
-            range = new SenseNumericRange(this, value => OnValueChanged?.Invoke(this, value));
+            range = new SenseNumericRange(this, new Action<int>(ReportValue));
+        }
+
+        void ReportValue(int value)
+        {
+            if (OnValueChanged != null)
+                OnValueChanged(this, value);
         }
 
         /// <summary>
@@ -24,7 +30,7 @@ namespace BribeRia.SenseSDK
         /// </summary>
         public delegate void ValueChangedEventHandler(object item, int value);
 
-        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public bool Enabled { set { base.Enabled = value; Invalidate(); } }
 
         /// <summary>
         /// Maximum, Minimum and Value have no DefaultValue, so the designer always writes all three
@@ -35,14 +41,14 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Maximum { get { return range.Maximum; } set { range.Set(range.Minimum, value, range.Value); } }
+        public int Maximum { set { range.Set(range.Minimum, value, range.Value); } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [RefreshProperties(RefreshProperties.All)]
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Browsable(true)]
         [Category("Appearance")]
-        public int Minimum { get { return range.Minimum; } set { range.Set(value, range.Maximum, range.Value); } }
+        public int Minimum { set { range.Set(value, range.Maximum, range.Value); } }
 
         /// <summary>
         /// Value is an int like Maximum and Minimum.
@@ -52,18 +58,18 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public int Value { get { return range.Value; } set { range.Set(range.Minimum, range.Maximum, value); } }
+        public int Value { set { range.Set(range.Minimum, range.Maximum, value); } }
 
         [Browsable(false)]
-        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public virtual string Text { set { base.Text = value; Invalidate(); } }
 
         /// <summary>
         /// The event passes the item and the value as an int.

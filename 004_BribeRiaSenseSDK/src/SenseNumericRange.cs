@@ -53,11 +53,11 @@ namespace BribeRia.SenseSDK
         internal void Paint(Graphics g, Rectangle rect, bool enabled, SenseTouch touch, bool fullScreen)
         {
             int side = Math.Min(rect.Height, rect.Width / 3);
-            var left = new Rectangle(rect.Left, rect.Top, side, rect.Height);
-            var right = new Rectangle(rect.Right - side, rect.Top, side, rect.Height);
+            Rectangle left = new Rectangle(rect.Left, rect.Top, side, rect.Height);
+            Rectangle right = new Rectangle(rect.Right - side, rect.Top, side, rect.Height);
             bool leftPressed = touch.Pressed && touch.At.X < rect.Width / 2;
             bool rightPressed = touch.Pressed && !leftPressed;
-            var middle = Rectangle.FromLTRB(left.Right, rect.Top, right.Left, rect.Bottom);
+            Rectangle middle = Rectangle.FromLTRB(left.Right, rect.Top, right.Left, rect.Bottom);
             if (fullScreen)
             {
                 SenseAPIs.SenseImage.FSControl.Draw.NumericImage(g, left, leftPressed, enabled, true);

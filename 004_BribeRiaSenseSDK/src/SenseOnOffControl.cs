@@ -28,7 +28,7 @@ namespace BribeRia.SenseSDK
         /// Enabled shares its name with Control.Enabled. Code typed as Control reaches the base
         /// member.
         /// </summary>
-        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
+        public bool Enabled { set { base.Enabled = value; Invalidate(); } }
 
         [Category("Appearance")]
         [Browsable(true)]
@@ -37,30 +37,30 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         public ItemStatus Status
         {
-            get { return status; }
             set
             {
                 if (status == value)
                     return;
                 status = value;
                 Invalidate();
-                OnStatusChanged?.Invoke(this, value);
+                if (OnStatusChanged != null)
+                    OnStatusChanged(this, value);
             }
         }
 
         [Browsable(false)]
-        public virtual Color BackColor { get { return base.BackColor; } set { base.BackColor = value; Invalidate(); } }
+        public virtual Color BackColor { set { base.BackColor = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { get { return base.Font; } set { base.Font = value; Invalidate(); } }
+        public virtual Font Font { set { base.Font = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Color ForeColor { get { return base.ForeColor; } set { base.ForeColor = value; Invalidate(); } }
+        public virtual Color ForeColor { set { base.ForeColor = value; Invalidate(); } }
         /// <summary>
         /// Text is hidden from the grid along with the other inherited appearance properties.
         /// </summary>
         [Browsable(false)]
-        public virtual string Text { get { return base.Text; } set { base.Text = value; Invalidate(); } }
+        public virtual string Text { set { base.Text = value; Invalidate(); } }
 
         public event StatusEventHandler OnStatusChanged;
         protected override void OnResize(EventArgs e) { base.OnResize(e); Invalidate(); }
@@ -72,7 +72,7 @@ namespace BribeRia.SenseSDK
         protected override void OnPaint(PaintEventArgs e)
         {
             int width = Math.Min(Width - 1, (Height - 1) * 2);
-            var button = new Rectangle(Width - 1 - width, 0, width, Height - 1);
+            Rectangle button = new Rectangle(Width - 1 - width, 0, width, Height - 1);
             SenseAPIs.SenseFont.Control.Draw.LabelText(e.Graphics, base.Text, Rectangle.FromLTRB(0, 0, button.Left, Height), HorizontalAlignment.Left, base.Enabled);
             SenseAPIs.SenseImage.Control.Draw.OnOffImage(e.Graphics, button, status == ItemStatus.On, touch.Pressed, base.Enabled);
             SenseAPIs.SenseFont.Control.Draw.OnOffText(e.Graphics, button, status == ItemStatus.On, base.Enabled);

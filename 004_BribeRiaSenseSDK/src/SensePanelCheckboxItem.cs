@@ -32,7 +32,8 @@ namespace BribeRia.SenseSDK
 
         protected override void ReportStatus(ItemStatus status)
         {
-            OnStatusChanged?.Invoke(this, status);
+            if (OnStatusChanged != null)
+                OnStatusChanged(this, status);
         }
 
         /// <summary>
@@ -42,13 +43,14 @@ namespace BribeRia.SenseSDK
         protected override void OnTap(int x, int y)
         {
             if (!ToggleOnButton(x))
-                OnClick?.Invoke(this);
+                if (OnClick != null)
+                    OnClick(this);
         }
 
         protected override void Render(Graphics g, Rectangle rect)
         {
             int side = Resolution.Scale(18);
-            var box = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
+            Rectangle box = new Rectangle(rect.Right - (ButtonWidth + side) / 2, rect.Top + (rect.Height - side) / 2, side, side);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, box.Left, rect.Bottom), PrimaryText, SecondaryText, thumbnail, iThumbnail);
             SenseAPIs.SenseImage.Control.Draw.CheckboxImage(g, box, Status == ItemStatus.On, Enabled);
         }

@@ -28,9 +28,16 @@ namespace BribeRia.SenseSDK
             Children = new List<SenseListControl.ISenseListItem>();
         }
 
+        /// <summary>
+        /// RequestAction and RequestParent let the entry call back to the list that hosts it.
+        /// These use SenseListControl's delegate types, so handlers must match those signatures.
+        /// </summary>
         public event SenseListControl.RequestActionHandler RequestAction;
         public event SenseListControl.RequestParentHandler RequestParent;
 
+        /// <summary>
+        /// The parent list assigns the area this entry occupies and draws into.
+        /// </summary>
         public Rectangle ClientRectangle
         {
             get { return clientRectangle; }
@@ -61,6 +68,9 @@ namespace BribeRia.SenseSDK
             set { Set(ref visible, value); }
         }
 
+        /// <summary>
+        /// Child entries use the list control's ISenseListItem type, so one entry can hold others.
+        /// </summary>
         public List<SenseListControl.ISenseListItem> Children { get; set; }
 
         /// <summary>
@@ -96,12 +106,16 @@ namespace BribeRia.SenseSDK
         {
         }
 
-        public virtual void OnMouseDown(int x, int y, ref bool invalidate)
+        /// <summary>
+        /// handled is passed by reference so the caller can learn whether this item consumed the
+        /// press.
+        /// </summary>
+        public virtual void OnMouseDown(int x, int y, ref bool handled)
         {
             if (!enabled)
                 return;
             Pressed = true;
-            invalidate = ButtonAnimation;
+            handled = ButtonAnimation;
         }
 
         /// <summary>
@@ -121,6 +135,9 @@ namespace BribeRia.SenseSDK
         {
         }
 
+        /// <summary>
+        /// Draws onto a Graphics the parent supplies; the entry holds no surface of its own.
+        /// </summary>
         public void OnRender(Graphics graphics)
         {
             Rectangle rect = clientRectangle;
@@ -159,9 +176,12 @@ namespace BribeRia.SenseSDK
         /// <summary>
         /// The part of a row at its right end that holds the item's switch, box or arrow.
         /// </summary>
-        protected int ButtonWidth => Resolution.Scale(DefaultHeight + 10);
+        protected int ButtonWidth { get { return Resolution.Scale(DefaultHeight + 10); } }
 
-        protected bool OnButton(int x) => ProcessEntireButton || x >= clientRectangle.Width - ButtonWidth;
+        protected bool OnButton(int x)
+        {
+            return ProcessEntireButton || x >= clientRectangle.Width - ButtonWidth;
+        }
 
         protected void Set<T>(ref T field, T value)
         {
@@ -173,22 +193,20 @@ namespace BribeRia.SenseSDK
 
         protected void Invalidate()
         {
-            RequestAction?.Invoke(this, new RequestActionEventArgs(RequestActionType.Invalidate));
+            if (RequestAction != null)
+                RequestAction(this, new RequestActionEventArgs(RequestActionType.Invalidate));
         }
 
         protected void RequestShowChildren()
         {
-            RequestAction?.Invoke(this, new RequestActionEventArgs(RequestActionType.ShowChildren));
-        }
-
-        internal void RequestEdit()
-        {
-            RequestAction?.Invoke(this, new RequestActionEventArgs(RequestActionType.Edit));
+            if (RequestAction != null)
+                RequestAction(this, new RequestActionEventArgs(RequestActionType.ShowChildren));
         }
 
         protected void RequestShowParent()
         {
-            RequestParent?.Invoke(this);
+            if (RequestParent != null)
+                RequestParent(this);
         }
 
         /// <summary>
@@ -201,7 +219,7 @@ namespace BribeRia.SenseSDK
             if (thumbnail != null || iThumbnail != null)
             {
                 int side = clientRectangle.Height - 5;
-                var target = new Size(side, side);
+                Size target = new Size(side, side);
                 if (thumbnail != null)
                     SenseAPIs.SenseImage.Panel.Draw.ThumbnailImage(g, thumbnail, target, area);
                 else
@@ -237,7 +255,7 @@ namespace BribeRia.SenseSDK
         public string SecondaryText { get { return secondaryText; } set { Set(ref secondaryText, value); } }
 
         /// <summary>
-        /// Assigning another status reports it through the item's OnStatusChanged.
+        /// Assigning Status reports the new value through OnStatusChanged.
         /// </summary>
         public ItemStatus Status
         {

@@ -52,13 +52,14 @@ namespace BribeRia.SenseSDK
 
         protected override void OnTap(int x, int y)
         {
-            OnClick?.Invoke(this);
+            if (OnClick != null)
+                OnClick(this);
         }
 
         protected override void Render(Graphics g, Rectangle rect)
         {
             int margin = Resolution.LRMargin;
-            var button = Rectangle.Inflate(rect, -margin, -margin / 2 - 1);
+            Rectangle button = Rectangle.Inflate(rect, -margin, -margin / 2 - 1);
             g.DrawGradientRoundedRectangle(button, Color.DimGray, Color.White, Color.Gainsboro, new Size(margin * 2, margin * 2));
             SenseAPIs.SenseFont.Control.Draw.ButtonText(g, text, button, Enabled, false);
         }
@@ -79,7 +80,8 @@ namespace BribeRia.SenseSDK
 
         protected override void ReportStatus(ItemStatus status)
         {
-            OnStatusChanged?.Invoke(this, status);
+            if (OnStatusChanged != null)
+                OnStatusChanged(this, status);
         }
 
         /// <summary>
@@ -93,7 +95,7 @@ namespace BribeRia.SenseSDK
         protected override void Render(Graphics g, Rectangle rect)
         {
             int margin = Resolution.LRMargin;
-            var toggle = new Rectangle(rect.Right - ButtonWidth, rect.Top + rect.Height / 4, ButtonWidth - margin, rect.Height / 2);
+            Rectangle toggle = new Rectangle(rect.Right - ButtonWidth, rect.Top + rect.Height / 4, ButtonWidth - margin, rect.Height / 2);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, toggle.Left, rect.Bottom), PrimaryText, SecondaryText, null, null);
             bool on = Status == ItemStatus.On;
             SenseAPIs.SenseImage.Control.Draw.OnOffImage(g, toggle, on, Pressed, Enabled);
@@ -127,43 +129,21 @@ namespace BribeRia.SenseSDK
 
         public string Text { get { return text; } set { Set(ref text, value); } }
 
-        /// <summary>
-        /// Unless read-only, a tap lets the user type the text in place.
-        /// </summary>
         public bool ReadOnly { get; set; }
         public bool Multiline { get { return multiline; } set { Set(ref multiline, value); } }
         public bool WordWrap { get { return wordWrap; } set { Set(ref wordWrap, value); } }
 
-        /// <summary>
-        /// Where the text goes, right of the label.
-        /// </summary>
-        internal Rectangle TextArea
-        {
-            get
-            {
-                int margin = Resolution.LRMargin;
-                var area = Rectangle.Inflate(ClientRectangle, -margin, -margin / 2);
-                return Rectangle.FromLTRB(area.Left + area.Width * labelWidth / 100 + margin, area.Top, area.Right, area.Bottom);
-            }
-        }
-
-        protected override void OnTap(int x, int y)
-        {
-            if (!ReadOnly)
-                RequestEdit();
-        }
-
         protected override void Render(Graphics g, Rectangle rect)
         {
             int margin = Resolution.LRMargin;
-            var area = Rectangle.Inflate(rect, -margin, -margin / 2);
+            Rectangle area = Rectangle.Inflate(rect, -margin, -margin / 2);
             int labelRight = area.Left + area.Width * labelWidth / 100;
-            var label = Rectangle.FromLTRB(area.Left, area.Top, labelRight, multiline ? area.Top + Resolution.Scale(20) : area.Bottom);
+            Rectangle label = Rectangle.FromLTRB(area.Left, area.Top, labelRight, multiline ? area.Top + Resolution.Scale(20) : area.Bottom);
             SenseAPIs.SenseFont.Panel.Draw.LabelText(g, labelText, StringAlignment.Near, label, Enabled);
-            Rectangle textArea = TextArea;
+            Rectangle textArea = Rectangle.FromLTRB(labelRight + margin, area.Top, area.Right, area.Bottom);
             StringFormatFlags flags = multiline ? (wordWrap ? 0 : StringFormatFlags.NoWrap) : StringFormatFlags.NoWrap;
-            using (var brush = new SolidBrush(Enabled ? Color.Black : Color.DarkGray))
-            using (var format = new StringFormat(flags) { LineAlignment = multiline ? StringAlignment.Near : StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
+            using (SolidBrush brush = new SolidBrush(Enabled ? Color.Black : Color.DarkGray))
+            using (StringFormat format = new StringFormat(flags) { LineAlignment = multiline ? StringAlignment.Near : StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
                 g.DrawString(multiline ? text ?? "" : FirstLine(text), SenseAPIs.SenseFont.Control.DefaultFont, brush, textArea, format);
         }
 

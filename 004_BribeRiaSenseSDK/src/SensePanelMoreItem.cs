@@ -44,23 +44,24 @@ namespace BribeRia.SenseSDK
         {
             bool onArrow = OnButton(x);
             if (ProcessEntireButton || !onArrow)
-                OnClick?.Invoke(this);
+                if (OnClick != null)
+                    OnClick(this);
             if (onArrow)
                 RequestShowChildren();
         }
 
         protected override void Render(Graphics g, Rectangle rect)
         {
-            var arrow = new Rectangle(rect.Right - ButtonWidth, rect.Top, ButtonWidth, rect.Height);
+            Rectangle arrow = new Rectangle(rect.Right - ButtonWidth, rect.Top, ButtonWidth, rect.Height);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, arrow.Left, rect.Bottom), primaryText, secondaryText, thumbnail, iThumbnail);
             int side = Resolution.Scale(16);
-            var icon = new Rectangle(arrow.Left + (arrow.Width - side) / 2, arrow.Top + (arrow.Height - side) / 2, side, side);
+            Rectangle icon = new Rectangle(arrow.Left + (arrow.Width - side) / 2, arrow.Top + (arrow.Height - side) / 2, side, side);
             if (moreImage != null)
                 g.DrawImageTransparent(moreImage, icon);
             else if (moreIImage != null)
                 g.DrawImageAlphaChannel(moreIImage, icon);
             else
-                using (var pen = new Pen(Enabled ? Color.DimGray : Color.LightGray, Resolution.Scale(3)))
+                using (Pen pen = new Pen(Enabled ? Color.DimGray : Color.LightGray, Resolution.Scale(3)))
                     g.DrawLines(pen, new[] { new Point(icon.Left + side / 3, icon.Top), new Point(icon.Right - side / 3, icon.Top + side / 2), new Point(icon.Left + side / 3, icon.Bottom) });
         }
     }

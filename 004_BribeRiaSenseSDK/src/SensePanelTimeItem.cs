@@ -41,7 +41,8 @@ namespace BribeRia.SenseSDK
                 if (value == null || value == time)
                     return;
                 Set(ref time, value);
-                OnTimeChanged?.Invoke(this, value);
+                if (OnTimeChanged != null)
+                    OnTimeChanged(this, value);
             }
         }
         public SensePanelTimeItem() : this(null) { }
@@ -55,16 +56,17 @@ namespace BribeRia.SenseSDK
         /// </summary>
         protected override void OnTap(int x, int y)
         {
-            OnClick?.Invoke(this);
+            if (OnClick != null)
+                OnClick(this);
             if (!AutoShowDialog)
                 return;
-            using (var dialog = new Form { Text = primaryText, FormBorderStyle = FormBorderStyle.None, WindowState = FormWindowState.Maximized, BackColor = SenseColors.List_Background })
+            using (Form dialog = new Form { Text = primaryText, FormBorderStyle = FormBorderStyle.None, WindowState = FormWindowState.Maximized, BackColor = SenseColors.List_Background })
             {
-                var picker = new SenseTimeFSControl { Value = time };
+                SenseTimeFSControl picker = new SenseTimeFSControl { Value = time };
                 picker.Dock = DockStyle.Fill;
-                var done = new SenseButtonControl { Text = "Done", Height = Resolution.Scale(DefaultHeight) };
+                SenseButtonControl done = new SenseButtonControl { Text = "Done", Height = Resolution.Scale(DefaultHeight) };
                 done.Dock = DockStyle.Bottom;
-                done.Click += (sender, e) => dialog.DialogResult = DialogResult.OK;
+                done.Click += delegate(object sender, EventArgs e) { dialog.DialogResult = DialogResult.OK; };
                 dialog.Controls.Add(picker);
                 dialog.Controls.Add(done);
                 if (dialog.ShowDialog() == DialogResult.OK)
@@ -75,7 +77,7 @@ namespace BribeRia.SenseSDK
         protected override void Render(Graphics g, Rectangle rect)
         {
             int width = Resolution.Scale(90);
-            var shown = Rectangle.FromLTRB(rect.Right - width, rect.Top, rect.Right - Resolution.LRMargin, rect.Bottom);
+            Rectangle shown = Rectangle.FromLTRB(rect.Right - width, rect.Top, rect.Right - Resolution.LRMargin, rect.Bottom);
             RenderPanelText(g, Rectangle.FromLTRB(rect.Left, rect.Top, shown.Left, rect.Bottom), primaryText, secondaryText, thumbnail, iThumbnail);
             SenseAPIs.SenseFont.Panel.Draw.LabelText(g, time.Text, StringAlignment.Far, shown, Enabled);
         }

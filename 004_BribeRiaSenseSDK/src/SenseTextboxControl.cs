@@ -23,7 +23,7 @@ namespace BribeRia.SenseSDK
         /// The inner text box that carries the text; its events reach this control's events through
         /// the _tb_ handlers.
         /// </summary>
-        protected readonly TextBox _tb = new TextBox();
+        private readonly TextBox _tb = new TextBox();
 
         public SenseTextboxControl()
         {
@@ -51,7 +51,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(typeof(char), "")]
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Category("Behavior")]
-        public char PasswordChar { get { return _tb.PasswordChar; } set { _tb.PasswordChar = value; } }
+        public char PasswordChar { set { _tb.PasswordChar = value; } }
 
         /// <summary>
         /// These three are hidden from the grid but marked for content serialization, so they still
@@ -60,15 +60,15 @@ namespace BribeRia.SenseSDK
         /// </summary>
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Browsable(false)]
-        public string SelectedText { get { return _tb.SelectedText; } set { _tb.SelectedText = value; } }
+        public string SelectedText { set { _tb.SelectedText = value; } }
 
         [Browsable(false)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        public int SelectionLength { get { return _tb.SelectionLength; } set { _tb.SelectionLength = value; } }
+        public int SelectionLength { set { _tb.SelectionLength = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Browsable(false)]
-        public int SelectionStart { get { return _tb.SelectionStart; } set { _tb.SelectionStart = value; } }
+        public int SelectionStart { set { _tb.SelectionStart = value; } }
 
         /// <summary>
         /// Text overrides Control.Text so these designer attributes apply to it. DefaultValue
@@ -81,7 +81,7 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [AmbientValue("")]
         [Category("Appearance")]
-        public override string Text { get { return _tb.Text; } set { _tb.Text = value; } }
+        public override string Text { set { _tb.Text = value; } }
 
         [DefaultValue(false)]
         [EditorBrowsable(EditorBrowsableState.Always)]
@@ -90,7 +90,7 @@ namespace BribeRia.SenseSDK
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [AmbientValue(false)]
-        public bool AcceptsReturn { get { return _tb.AcceptsReturn; } set { _tb.AcceptsReturn = value; } }
+        public bool AcceptsReturn { set { _tb.AcceptsReturn = value; } }
 
         [EditorBrowsable(EditorBrowsableState.Always)]
         [Category("Appearance")]
@@ -99,7 +99,7 @@ namespace BribeRia.SenseSDK
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [AmbientValue(false)]
         [DefaultValue(false)]
-        public bool AcceptsTab { get { return _tb.AcceptsTab; } set { _tb.AcceptsTab = value; } }
+        public bool AcceptsTab { set { _tb.AcceptsTab = value; } }
 
         [DefaultValue(true)]
         [Category("Behavior")]
@@ -108,7 +108,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(true)]
         [Browsable(true)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public bool HideSelection { get { return _tb.HideSelection; } set { _tb.HideSelection = value; } }
+        public bool HideSelection { set { _tb.HideSelection = value; } }
 
         /// <summary>
         /// MaxLength has no DefaultValue, so the designer cannot tell a default from a set value
@@ -119,7 +119,7 @@ namespace BribeRia.SenseSDK
         [Category("Behavior")]
         [RefreshProperties(RefreshProperties.All)]
         [Browsable(true)]
-        public int MaxLength { get { return _tb.MaxLength; } set { _tb.MaxLength = value; } }
+        public int MaxLength { set { _tb.MaxLength = value; } }
 
         [Browsable(true)]
         [Category("Behavior")]
@@ -128,7 +128,7 @@ namespace BribeRia.SenseSDK
         [EditorBrowsable(EditorBrowsableState.Always)]
         [AmbientValue(false)]
         [DefaultValue(false)]
-        public bool Multiline { get { return _tb.Multiline; } set { _tb.Multiline = value; } }
+        public bool Multiline { set { _tb.Multiline = value; } }
 
         [Browsable(true)]
         [Category("Behavior")]
@@ -137,7 +137,7 @@ namespace BribeRia.SenseSDK
         [AmbientValue(false)]
         [DefaultValue(false)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public bool ReadOnly { get { return _tb.ReadOnly; } set { _tb.ReadOnly = value; } }
+        public bool ReadOnly { set { _tb.ReadOnly = value; } }
 
         /// <summary>
         /// ScrollBars and TextAlign have no DefaultValue either, so the designer always serializes
@@ -148,14 +148,14 @@ namespace BribeRia.SenseSDK
         [Browsable(true)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
-        public ScrollBars ScrollBars { get { return _tb.ScrollBars; } set { _tb.ScrollBars = value; } }
+        public ScrollBars ScrollBars { set { _tb.ScrollBars = value; } }
 
         [Category("Appearance")]
         [Browsable(true)]
         [RefreshProperties(RefreshProperties.All)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
-        public HorizontalAlignment TextAlign { get { return _tb.TextAlign; } set { _tb.TextAlign = value; } }
+        public HorizontalAlignment TextAlign { set { _tb.TextAlign = value; } }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         [EditorBrowsable(EditorBrowsableState.Always)]
@@ -164,26 +164,26 @@ namespace BribeRia.SenseSDK
         [AmbientValue(false)]
         [Browsable(true)]
         [DefaultValue(false)]
-        public bool WordWrap { get { return _tb.WordWrap; } set { _tb.WordWrap = value; } }
+        public bool WordWrap { set { _tb.WordWrap = value; } }
 
         /// <summary>
         /// The inherited appearance and layout properties are hidden from the grid. They are
         /// virtual so subclasses can override them.
         /// </summary>
         [Browsable(false)]
-        public virtual Color BackColor { get { return _tb.BackColor; } set { _tb.BackColor = value; } }
+        public virtual Color BackColor { set { _tb.BackColor = value; } }
         [Browsable(false)]
-        public virtual DockStyle Dock { get { return base.Dock; } set { base.Dock = value; Invalidate(); } }
+        public virtual DockStyle Dock { set { base.Dock = value; Invalidate(); } }
         [Browsable(false)]
-        public virtual Font Font { get { return _tb.Font; } set { _tb.Font = value; } }
+        public virtual Font Font { set { _tb.Font = value; } }
         [Browsable(false)]
-        public virtual Color ForeColor { get { return _tb.ForeColor; } set { _tb.ForeColor = value; } }
+        public virtual Color ForeColor { set { _tb.ForeColor = value; } }
         /// <summary>
         /// Enabled and Tag share names with Control members. Code typed as SenseTextboxControl
         /// reaches these, while code typed as Control reaches the base ones.
         /// </summary>
-        public bool Enabled { get { return base.Enabled; } set { base.Enabled = value; Invalidate(); } }
-        public object Tag { get { return base.Tag; } set { base.Tag = value; Invalidate(); } }
+        public bool Enabled { set { base.Enabled = value; Invalidate(); } }
+        public object Tag { set { base.Tag = value; Invalidate(); } }
 
         /// <summary>
         /// These events share names with Control's events. Subscribers get this class's events only
@@ -213,13 +213,13 @@ namespace BribeRia.SenseSDK
         /// Protected, so subclasses can call or reuse them. Each takes the sender and argument
         /// types of the matching public event above.
         /// </summary>
-        protected void _tb_KeyPress(object sender, KeyPressEventArgs e) { KeyPress?.Invoke(this, e); }
-        protected void _tb_KeyDown(object sender, KeyEventArgs e) { KeyDown?.Invoke(this, e); }
-        protected void _tb_KeyUp(object sender, KeyEventArgs e) { KeyUp?.Invoke(this, e); }
-        protected void _tb_GotFocus(object sender, EventArgs e) { GotFocus?.Invoke(this, e); }
-        protected void _tb_LostFocus(object sender, EventArgs e) { LostFocus?.Invoke(this, e); }
-        protected void _tb_Validating(object sender, CancelEventArgs e) { Validating?.Invoke(this, e); }
-        protected void _tb_Validated(object sender, EventArgs e) { Validated?.Invoke(this, e); }
-        protected void _tb_TextChanged(object sender, EventArgs e) { TextChanged?.Invoke(this, e); }
+        protected void _tb_KeyPress(object sender, KeyPressEventArgs e) { if (KeyPress != null) KeyPress(this, e); }
+        protected void _tb_KeyDown(object sender, KeyEventArgs e) { if (KeyDown != null) KeyDown(this, e); }
+        protected void _tb_KeyUp(object sender, KeyEventArgs e) { if (KeyUp != null) KeyUp(this, e); }
+        protected void _tb_GotFocus(object sender, EventArgs e) { if (GotFocus != null) GotFocus(this, e); }
+        protected void _tb_LostFocus(object sender, EventArgs e) { if (LostFocus != null) LostFocus(this, e); }
+        protected void _tb_Validating(object sender, CancelEventArgs e) { if (Validating != null) Validating(this, e); }
+        protected void _tb_Validated(object sender, EventArgs e) { if (Validated != null) Validated(this, e); }
+        protected void _tb_TextChanged(object sender, EventArgs e) { if (TextChanged != null) TextChanged(this, e); }
     }
 }

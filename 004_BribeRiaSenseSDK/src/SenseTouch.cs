@@ -34,16 +34,17 @@ namespace BribeRia.SenseSDK
         }
 
         /// <summary>
-        /// The box or radio at the left, the pressed look under the finger, and the text after it.
+        /// The pressed look under the finger and the text after the place of the box or radio at
+        /// the left, which it returns for the caller to draw the mark in.
         /// </summary>
-        internal void PaintMarked(Graphics g, string text, Action<Rectangle> paintMark)
+        internal Rectangle PaintMarked(Graphics g, string text)
         {
             int side = Math.Min(control.Height - 2, Resolution.Scale(18));
-            var mark = new Rectangle(1, (control.Height - side) / 2, side, side);
+            Rectangle mark = new Rectangle(1, (control.Height - side) / 2, side, side);
             if (Pressed)
                 SenseAPIs.SenseImage.Panel.Draw.SelectedImage(g, control.ClientRectangle);
-            paintMark(mark);
             SenseAPIs.SenseFont.Control.Draw.LabelText(g, text, Rectangle.FromLTRB(mark.Right + Resolution.LRMargin, 0, control.Width, control.Height), HorizontalAlignment.Left, control.Enabled);
+            return mark;
         }
 
         /// <summary>

@@ -33,9 +33,7 @@ namespace BribeRia.SenseSDK
         /// <summary>The item's look changed: repaint it.</summary>
         Invalidate,
         /// <summary>Focus the item and show its Children.</summary>
-        ShowChildren,
-        /// <summary>Let the user type the text of a textbox item in place.</summary>
-        Edit
+        ShowChildren
     }
 
     public class RequestActionEventArgs : EventArgs
@@ -72,14 +70,17 @@ namespace BribeRia.SenseSDK.DrawingCE
     {
         static readonly bool screenIsVGA = ReadScreenIsVGA();
 
-        public static bool ScreenIsVGA => screenIsVGA;
+        public static bool ScreenIsVGA { get { return screenIsVGA; } }
 
         /// <summary>
         /// The left and right margin of text on a full-width surface, in pixels.
         /// </summary>
-        public static int LRMargin => Scale(6);
+        public static int LRMargin { get { return Scale(6); } }
 
-        internal static int Scale(int qvgaPixels) => screenIsVGA ? qvgaPixels * 2 : qvgaPixels;
+        internal static int Scale(int qvgaPixels)
+        {
+            return screenIsVGA ? qvgaPixels * 2 : qvgaPixels;
+        }
 
         static bool ReadScreenIsVGA()
         {

@@ -146,8 +146,8 @@ namespace UC_NET
 					Microsoft.Drawing.IImage img = GUI_Util.GetIImageFromFile(fileName);
                     if (img != null)
 					{
-						Size sz;
-						img.GetPhysicalDimension(out sz);
+						Size sz = Size.Empty;
+						img.GetPhysicalDimension(ref sz);
 
 						if (sz.Height <= iconSize && sz.Width <= iconSize) //no resize needed..
 						{

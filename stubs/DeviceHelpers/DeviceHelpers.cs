@@ -5,7 +5,6 @@
 // exists, else 1.
 using System;
 using System.IO;
-using System.Linq;
 using System.Reflection;
 using System.Text;
 using Microsoft.Win32;
@@ -19,18 +18,21 @@ static class DeviceHelpers
         {
             if (!name.Equals("FS_TaskMgr", StringComparison.OrdinalIgnoreCase))
             {
-                return args.Any(a => File.Exists(a.Trim('"'))) ? 0 : 1;
+                foreach (string arg in args)
+                    if (File.Exists(arg.Trim('"')))
+                        return 0;
+                return 1;
             }
             if (args.Length > 0 && args[0] == "/apps")
                 return 0;
             if (args.Length >= 3 && args[0] == "/regxpkey")
             {
-                Export(args[1], string.Join(" ", args.Skip(2)));
+                Export(args[1], string.Join(" ", args, 2, args.Length - 2));
                 return 0;
             }
-            if (args.Length >= 2 && args.Last() == "/silent")
+            if (args.Length >= 2 && args[args.Length - 1] == "/silent")
             {
-                Import(string.Join(" ", args.Take(args.Length - 1)).Trim('"'));
+                Import(string.Join(" ", args, 0, args.Length - 1).Trim('"'));
                 return 0;
             }
             Console.Error.WriteLine(name + ": unknown arguments " + string.Join(" ", args));
@@ -65,7 +67,7 @@ static class DeviceHelpers
     static void Import(string file)
     {
         RegistryKey key = null;
-        string pending = "";
+        string pending = "", sub;
         foreach (string raw in File.ReadAllLines(file))
         {
             string line = pending + raw.Trim();
@@ -77,19 +79,22 @@ static class DeviceHelpers
             }
             if (line.StartsWith("[-") && line.EndsWith("]"))
             {
-                key?.Close();
+                if (key != null)
+                    key.Close();
                 key = null;
-                Root(line.Substring(2, line.Length - 3), out string sub).DeleteSubKeyTree(sub, false);
+                Root(line.Substring(2, line.Length - 3), out sub).DeleteSubKeyTree(sub, false);
             }
             else if (line.StartsWith("[") && line.EndsWith("]"))
             {
-                key?.Close();
-                key = Root(line.Substring(1, line.Length - 2), out string sub).CreateSubKey(sub);
+                if (key != null)
+                    key.Close();
+                key = Root(line.Substring(1, line.Length - 2), out sub).CreateSubKey(sub);
             }
             else if (key != null && (line.StartsWith("\"") || line.StartsWith("@=")))
                 SetValue(key, line);
         }
-        key?.Close();
+        if (key != null)
+            key.Close();
     }
 
     static void SetValue(RegistryKey key, string line)
@@ -98,7 +103,7 @@ static class DeviceHelpers
         int at = 1;
         if (line[0] == '"')
         {
-            var builder = new StringBuilder();
+            StringBuilder builder = new StringBuilder();
             for (at = 1; line[at] != '"'; at++)
                 builder.Append(line[at] == '\\' ? line[++at] : line[at]);
             name = builder.ToString();
@@ -117,7 +122,10 @@ static class DeviceHelpers
         {
             int colon = data.IndexOf(':');
             string kind = data.Substring(0, colon);
-            byte[] bytes = data.Substring(colon + 1).Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries).Select(b => Convert.ToByte(b.Trim(), 16)).ToArray();
+            string[] hex = data.Substring(colon + 1).Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
+            byte[] bytes = new byte[hex.Length];
+            for (int i = 0; i < hex.Length; i++)
+                bytes[i] = Convert.ToByte(hex[i].Trim(), 16);
             if (kind == "hex(7)")
                 key.SetValue(name, Encoding.Unicode.GetString(bytes).TrimEnd('\0').Split('\0'), RegistryValueKind.MultiString);
             else if (kind == "hex(2)")
@@ -129,7 +137,7 @@ static class DeviceHelpers
 
     static string Unquote(string quoted)
     {
-        var builder = new StringBuilder();
+        StringBuilder builder = new StringBuilder();
         for (int i = 1; i < quoted.Length - 1; i++)
             builder.Append(quoted[i] == '\\' ? quoted[++i] : quoted[i]);
         return builder.ToString();
@@ -142,10 +150,11 @@ static class DeviceHelpers
 
     static void Export(string file, string path)
     {
-        RegistryKey key = Root(path, out string sub).OpenSubKey(sub);
+        string sub;
+        RegistryKey key = Root(path, out sub).OpenSubKey(sub);
         if (key == null)
             throw new ArgumentException("no registry key " + path);
-        var text = new StringBuilder("REGEDIT4\r\n");
+        StringBuilder text = new StringBuilder("REGEDIT4\r\n");
         Write(text, key, path);
         File.WriteAllText(file, text.ToString());
     }
@@ -174,6 +183,9 @@ static class DeviceHelpers
 
     static string Hex(byte[] bytes)
     {
-        return string.Join(",", bytes.Select(b => b.ToString("x2")));
+        string[] hex = new string[bytes.Length];
+        for (int i = 0; i < bytes.Length; i++)
+            hex[i] = bytes[i].ToString("x2");
+        return string.Join(",", hex);
     }
 }

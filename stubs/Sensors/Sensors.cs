@@ -27,7 +27,7 @@ namespace Sensors
     {
         public GVector GetGVector()
         {
-            var flat = new GVector { X = 0, Y = 0, Z = -9.8 };
+            GVector flat = new GVector { X = 0, Y = 0, Z = -9.8 };
             string text = Environment.GetEnvironmentVariable("GSENSOR_VECTOR");
             if (string.IsNullOrWhiteSpace(text))
                 return flat;

@@ -27,21 +27,22 @@ namespace Silvermoon.Controls
     {
         public Point Location { get; set; }
         public Size Size { get; set; }
-        public int Width => Size.Width;
-        public int Height => Size.Height;
+        public int Width { get { return Size.Width; } }
+        public int Height { get { return Size.Height; } }
         public ControlFlags Flags { get; set; }
         public Transformation[] Transformations { get; set; }
 
-        internal Rectangle Bounds => new Rectangle(Location, Size);
+        internal Rectangle Bounds { get { return new Rectangle(Location, Size); } }
 
         public void Invalidate(InvalidationFlag flag)
         {
-            Core.Screen.Current?.Redraw();
+            if (Core.Screen.Current != null)
+                Core.Screen.Current.Redraw();
         }
 
         internal void Render(Graphics g)
         {
-            var state = g.Save();
+            System.Drawing.Drawing2D.GraphicsState state = g.Save();
             if (Transformations != null)
                 foreach (Transformation transformation in Transformations)
                     transformation.Apply(g, Location);
@@ -55,7 +56,7 @@ namespace Silvermoon.Controls
 
         protected void DrawTexture(Graphics g, Texture texture)
         {
-            if (texture?.Bitmap != null)
+            if (texture != null && texture.Bitmap != null)
                 g.DrawImage(texture.Bitmap, Bounds);
         }
     }
@@ -95,8 +96,8 @@ namespace Silvermoon.Controls
 
         protected override void Draw(Graphics g)
         {
-            using (var brush = new SolidBrush(TextColor))
-            using (var format = new StringFormat { Alignment = StringAlignment.Center, LineAlignment = StringAlignment.Center })
+            using (SolidBrush brush = new SolidBrush(TextColor))
+            using (StringFormat format = new StringFormat { Alignment = StringAlignment.Center, LineAlignment = StringAlignment.Center })
                 g.DrawString(Text ?? "", font, brush, Bounds, format);
         }
     }
@@ -114,13 +115,14 @@ namespace Silvermoon.Controls
             if (IsPressed == pressed)
                 return;
             IsPressed = pressed;
-            PressedChanged?.Invoke(this, EventArgs.Empty);
+            if (PressedChanged != null)
+                PressedChanged(this, EventArgs.Empty);
             Invalidate(InvalidationFlag.Draw);
         }
 
         protected override void Draw(Graphics g)
         {
-            DrawTexture(g, IsPressed && PressedImage?.Bitmap != null ? PressedImage : Image);
+            DrawTexture(g, IsPressed && PressedImage != null && PressedImage.Bitmap != null ? PressedImage : Image);
         }
     }
 }

@@ -3,7 +3,6 @@
 // raises Tick on a timer while the form is up and hands presses to the image button under them.
 using System;
 using System.Drawing;
-using System.Linq;
 using System.Windows.Forms;
 using Silvermoon.Controls;
 using Silvermoon.OpenGL;
@@ -27,11 +26,27 @@ namespace Silvermoon.Core
         Screen(Form form)
         {
             this.form = form;
-            timer.Tick += (s, e) => Tick?.Invoke(this, EventArgs.Empty);
-            form.Load += (s, e) => timer.Start();
-            form.FormClosed += (s, e) => timer.Stop();
-            form.MouseDown += OnMouseDown;
-            form.MouseUp += OnMouseUp;
+            timer.Tick += new EventHandler(OnTimerTick);
+            form.Load += new EventHandler(OnFormLoad);
+            form.FormClosed += new FormClosedEventHandler(OnFormClosed);
+            form.MouseDown += new MouseEventHandler(OnMouseDown);
+            form.MouseUp += new MouseEventHandler(OnMouseUp);
+        }
+
+        void OnTimerTick(object sender, EventArgs e)
+        {
+            if (Tick != null)
+                Tick(this, EventArgs.Empty);
+        }
+
+        void OnFormLoad(object sender, EventArgs e)
+        {
+            timer.Start();
+        }
+
+        void OnFormClosed(object sender, FormClosedEventArgs e)
+        {
+            timer.Stop();
         }
 
         public static Screen Initialize(Form form)
@@ -63,7 +78,7 @@ namespace Silvermoon.Core
             Size size = form.ClientSize;
             if (size.Width <= 0 || size.Height <= 0)
                 return;
-            using (var buffer = new Bitmap(size.Width, size.Height))
+            using (Bitmap buffer = new Bitmap(size.Width, size.Height))
             {
                 using (Graphics g = Graphics.FromImage(buffer))
                 {
@@ -81,15 +96,23 @@ namespace Silvermoon.Core
         {
             if (Window == null)
                 return;
-            pressed = Window.Controls.OfType<ImageButton>().LastOrDefault(b => b.Bounds.Contains(e.Location));
-            pressed?.SetPressed(true);
+            pressed = null;
+            foreach (Controls.Control control in Window.Controls)
+            {
+                ImageButton button = control as ImageButton;
+                if (button != null && button.Bounds.Contains(e.Location))
+                    pressed = button;
+            }
+            if (pressed != null)
+                pressed.SetPressed(true);
         }
 
         void OnMouseUp(object sender, MouseEventArgs e)
         {
             ImageButton button = pressed;
             pressed = null;
-            button?.SetPressed(false);
+            if (button != null)
+                button.SetPressed(false);
         }
     }
 }

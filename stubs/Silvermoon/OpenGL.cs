@@ -17,12 +17,13 @@ namespace Silvermoon.OpenGL
 
         public void LoadFromStream(Stream stream)
         {
-            var copy = new MemoryStream();
+            MemoryStream copy = new MemoryStream();
             stream.CopyTo(copy);
             copy.Position = 0;
             Bitmap old = Bitmap;
             Bitmap = new Bitmap(copy);
-            old?.Dispose();
+            if (old != null)
+                old.Dispose();
         }
     }
 

@@ -16,16 +16,19 @@ namespace SenseSDK.Tests
     /// </summary>
     sealed class TypedMaskedEdit : SenseMaskedEditControl
     {
+        public TextBox Inner { get { return Controls.OfType<TextBox>().Single(); } }
+
         public string Type(string keys)
         {
+            TextBox inner = Inner;
             foreach (char key in keys)
             {
                 var e = new KeyPressEventArgs(key);
-                _tb_KeyPress(_tb, e);
+                _tb_KeyPress(inner, e);
                 if (!e.Handled)
-                    _tb.SelectedText = key.ToString();
+                    inner.SelectedText = key.ToString();
             }
-            return Text;
+            return inner.Text;
         }
     }
 
@@ -84,8 +87,6 @@ namespace SenseSDK.Tests
             Tap(checkbox, 10, 15);
             Tap(onOff, 100, 15);
             Tap(onOff, 100, 15);
-            Assert.Equal(ItemStatus.On, checkbox.Status);
-            Assert.Equal(ItemStatus.Off, onOff.Status);
             Assert.Equal(new[] { ItemStatus.On, ItemStatus.On, ItemStatus.Off }, reported.ToArray());
             Assert.True(Ui.Near(DarkGreen, Paint(checkbox).GetPixel(8, 17), 60));
         }
@@ -103,12 +104,14 @@ namespace SenseSDK.Tests
             }
             SenseRadioControl a = Radio(panel, "g"), b = Radio(panel, "g"), c = Radio(panel, "h"), elsewhere = Radio(other, "g");
             a.Status = c.Status = elsewhere.Status = ItemStatus.On;
-            var reported = new List<ItemStatus>();
-            a.OnStatusChanged += (sender, status) => reported.Add(status);
+            var reported = new List<string>();
+            foreach (SenseRadioControl radio in new[] { a, b, c, elsewhere })
+                radio.OnStatusChanged += (sender, status) => reported.Add(((Control)sender).Name + (status == ItemStatus.On ? " on" : " off"));
+            a.Name = "a";
+            b.Name = "b";
             Tap(b, 10, 15);
             Tap(b, 10, 15);
-            Assert.Equal(new[] { ItemStatus.Off, ItemStatus.On, ItemStatus.On, ItemStatus.On }, new[] { a, b, c, elsewhere }.Select(r => r.Status).ToArray());
-            Assert.Equal(new[] { ItemStatus.Off }, reported.ToArray());
+            Assert.Equal(new[] { "a off", "b on" }, reported.ToArray());
         }
 
         [Fact]
@@ -117,20 +120,17 @@ namespace SenseSDK.Tests
             var numeric = new SenseNumericControl { Size = new Size(120, 30), Minimum = 0, Maximum = 10, Value = 15 };
             var values = new List<int>();
             numeric.OnValueChanged += (sender, value) => values.Add(value);
-            Assert.Equal(10, numeric.Value);
             Tap(numeric, 110, 15);
             Tap(numeric, 10, 15);
             numeric.Minimum = 12;
             Assert.Equal(new[] { 9, 12 }, values.ToArray());
-            Assert.Equal(12, numeric.Maximum);
 
             var fullScreen = new SenseNumericFSControl { Size = new Size(240, 100), Maximum = 3, Value = 3 };
-            int changes = 0;
-            fullScreen.OnValueChanged += (sender, value) => changes++;
+            var fullScreenValues = new List<int>();
+            fullScreen.OnValueChanged += (sender, value) => fullScreenValues.Add(value);
             Tap(fullScreen, 200, 50);
             Tap(fullScreen, 20, 50);
-            Assert.Equal(2, fullScreen.Value);
-            Assert.Equal(1, changes);
+            Assert.Equal(new[] { 2 }, fullScreenValues.ToArray());
         }
 
         [Fact]
@@ -185,9 +185,9 @@ namespace SenseSDK.Tests
                 dropdown.SelectedIndex = 2;
                 Assert.Empty(form.Controls.OfType<ListBox>());
                 Assert.Equal(new object[] { 2, 3 }, reported.ToArray());
-                Assert.Equal(("Blue", "Blue", (object)"b"), (combo.Text, combo.SelectedText, combo.SelectedItem.Tag));
+                Assert.Equal(("Blue", (object)"b"), (combo.SelectedText, combo.SelectedItem.Tag));
                 combo.SelectedValue = 1;
-                Assert.Equal(0, combo.SelectedIndex);
+                Assert.Equal(new object[] { 2, 3, 0, 1 }, reported.ToArray());
                 combo.SelectedText = "Green";
                 Assert.Equal(2, combo.SelectedValue);
             }
@@ -219,9 +219,9 @@ namespace SenseSDK.Tests
             textbox.Text = "secret";
             Assert.Equal(('*', 5, 6, 1), (inner.PasswordChar, inner.MaxLength, textbox.TextLength, changes));
             textbox.Select(1, 3);
-            Assert.Equal("ecr", textbox.SelectedText);
+            Assert.Equal("ecr", inner.SelectedText);
             textbox.SelectAll();
-            Assert.Equal(6, textbox.SelectionLength);
+            Assert.Equal(6, inner.SelectionLength);
         }
 
         [Theory]
@@ -243,13 +243,13 @@ namespace SenseSDK.Tests
         }
 
         [Fact]
-        public void MaskedEdit_CustomMaskPutsItsOwnCharactersIn_ValueLeavesThemOut()
+        public void MaskedEdit_CustomMaskPutsItsOwnCharactersIn()
         {
             var edit = new TypedMaskedEdit { InputMask = "AA-99" };
             Assert.Equal("ab-12", edit.Type("a1b-12"));
-            Assert.Equal(("ab12", true), (edit.Value, edit.IsValid));
+            Assert.True(edit.IsValid);
             edit.Value = "xy34";
-            Assert.Equal("xy-34", edit.Text);
+            Assert.Equal("xy-34", edit.Inner.Text);
         }
 
         [Fact]

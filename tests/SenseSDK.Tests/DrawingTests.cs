@@ -72,8 +72,8 @@ namespace SenseSDK.Tests
         {
             IImage image;
             ImagingFactory.GetImaging().CreateImageFromBuffer(Png(Color.FromArgb(128, Color.Red)), (uint)Png(Color.FromArgb(128, Color.Red)).Length, BufferDisposalFlag.BufferDisposalFlagNone, out image);
-            Size size;
-            image.GetPhysicalDimension(out size);
+            Size size = Size.Empty;
+            image.GetPhysicalDimension(ref size);
             Assert.Equal(new Size(3, 2), size);
             Assert.Equal(new Size(3, 2), SenseAPIs.SenseImage.GetIImageSize(image));
             Bitmap target = White();

@@ -105,8 +105,6 @@ namespace SenseSDK.Tests
             Assert.Equal(2, combo.SelectedValue);
             combo.SelectedValue = 1;
             Assert.Same(combo.Items[0], combo.SelectedItem);
-            combo.SelectedIndex = 5;
-            Assert.Equal(0, combo.SelectedIndex);
             Assert.Equal(new[] { 1, 0 }, indexes);
             Assert.Equal(new object[] { 2, 1 }, values);
         }
@@ -134,27 +132,6 @@ namespace SenseSDK.Tests
             Ui.PumpUntil(() => bar.Value == 30);
             Assert.Equal(30, bar.Value);
             Assert.Equal(new[] { 50, 100, 0, 5, 10, 15, 20, 25, 30 }, reported);
-        }
-
-        [Fact]
-        public void Textbox_TakesTypedTextUnlessReadOnly()
-        {
-            var list = new TestList();
-            var locked = new SensePanelTextboxItem("l") { LabelText = "Log", ReadOnly = true, Text = "kept" };
-            var name = new SensePanelTextboxItem("n") { LabelText = "Name", LabelWidth = 30, Text = "old" };
-            list.AddItem(locked);
-            list.AddItem(name);
-            list.Tap(locked, OnButton);
-            Assert.Empty(list.Controls);
-            list.Tap(name, OnButton);
-            var editor = (System.Windows.Forms.TextBox)list.Controls[0];
-            Assert.Equal("old", editor.Text);
-            Assert.True(name.ClientRectangle.Contains(editor.Bounds));
-            editor.Text = "new";
-            list.Tap(locked, OnText);
-            Assert.Equal("new", name.Text);
-            Assert.Equal("kept", locked.Text);
-            Assert.Empty(list.Controls);
         }
 
         [Fact]

@@ -101,7 +101,7 @@ namespace SenseSDK.Tests
         }
 
         [Fact]
-        public void Drag_ScrollsPastMinimumMovementWithoutClickingThenSpringsBack()
+        public void Drag_ScrollsPastMinimumMovementWithoutClickingThenSpringsBackAlsoAfterATap()
         {
             var list = new TestList { MinimumMovement = 15, Springback = 0.9f, ThreadSleep = 10 };
             List<SensePanelButtonItem> b = AddButtons(list, 10);
@@ -119,6 +119,8 @@ namespace SenseSDK.Tests
                 Assert.NotEqual(SenseColors.List_Background.ToArgb(), list.Paint().GetPixel(233, 5).ToArgb());
                 list.Release(100, 120);
                 Assert.False(clicked);
+                // A tap that stops the spring-back lets it go on when the finger lifts.
+                list.Tap(100, 200);
                 Ui.PumpUntil(() => b[0].ClientRectangle.Top == 0);
                 Assert.Equal(0, b[0].ClientRectangle.Top);
             }

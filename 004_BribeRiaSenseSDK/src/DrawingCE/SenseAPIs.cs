@@ -1,6 +1,5 @@
 using System;
 using System.Drawing;
-using System.Linq;
 using System.Windows.Forms;
 
 using Microsoft.Drawing;
@@ -45,7 +44,8 @@ namespace BribeRia.SenseSDK.DrawingCE
 
             public void Dispose()
             {
-                menu?.Dispose();
+                if (menu != null)
+                    menu.Dispose();
                 menu = null;
             }   
 
@@ -59,13 +59,23 @@ namespace BribeRia.SenseSDK.DrawingCE
                 menu = new ContextMenuStrip();
                 foreach (MenuItem item in items)
                 {
-                    string name = item.Item;
-                    var entry = new ToolStripMenuItem(item.Text, null, (sender, e) => onClick?.Invoke(name)) { Checked = item.Selected, Enabled = item.Enabled };
+                    ToolStripMenuItem entry = new ToolStripMenuItem(item.Text, null, new EventHandler(OnItemClick));
+                    entry.Tag = item.Item;
+                    entry.Checked = item.Selected;
+                    entry.Enabled = item.Enabled;
                     menu.Items.Add(entry);
                 }
-                Form owner = Form.ActiveForm ?? Application.OpenForms.Cast<Form>().FirstOrDefault();
+                Form owner = Form.ActiveForm;
+                if (owner == null && Application.OpenForms.Count > 0)
+                    owner = Application.OpenForms[0];
                 if (owner != null)
                     menu.Show(owner, new Point(0, owner.ClientSize.Height));
+            }
+
+            void OnItemClick(object sender, EventArgs e)
+            {
+                if (onClick != null)
+                    onClick((String)((ToolStripMenuItem)sender).Tag);
             }
 
             public struct MenuItem
@@ -103,8 +113,8 @@ namespace BribeRia.SenseSDK.DrawingCE
             /// </summary>
             static void DrawText(Graphics g, string text, Font font, Color color, Rectangle rect, StringAlignment alignment)
             {
-                using (var brush = new SolidBrush(color))
-                using (var format = new StringFormat(StringFormatFlags.NoWrap) { Alignment = alignment, LineAlignment = StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
+                using (SolidBrush brush = new SolidBrush(color))
+                using (StringFormat format = new StringFormat(StringFormatFlags.NoWrap) { Alignment = alignment, LineAlignment = StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
                     g.DrawString(text ?? "", font, brush, rect, format);
             }
 
@@ -193,7 +203,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void LabelText(Graphics g, string text, Rectangle rect, HorizontalAlignment textAlign, bool enabled)
                     {
-                        var alignment = textAlign == HorizontalAlignment.Center ? StringAlignment.Center : textAlign == HorizontalAlignment.Right ? StringAlignment.Far : StringAlignment.Near;
+                        StringAlignment alignment = textAlign == HorizontalAlignment.Center ? StringAlignment.Center : textAlign == HorizontalAlignment.Right ? StringAlignment.Far : StringAlignment.Near;
                         DrawText(g, text, LabelFont, enabled ? Color.Black : DisabledText, rect, alignment);
                     }
 
@@ -345,7 +355,9 @@ namespace BribeRia.SenseSDK.DrawingCE
 			/// </summary>
 			public static void ReleaseIImage(IImage image)
 			{
-				(image as IDisposable)?.Dispose();
+				IDisposable disposable = image as IDisposable;
+				if (disposable != null)
+					disposable.Dispose();
 			}
 
 			/// <summary>
@@ -353,13 +365,13 @@ namespace BribeRia.SenseSDK.DrawingCE
 			/// </summary>
 			public static IImage GetIImageFromResource(string name)
 			{
-				using (var stream = typeof(SenseAPIs).Assembly.GetManifestResourceStream("BribeRia.SenseSDK.Resources." + name + ".png"))
+				using (System.IO.Stream stream = typeof(SenseAPIs).Assembly.GetManifestResourceStream("BribeRia.SenseSDK.Resources." + name + ".png"))
 					return ImagingFactory.CreateImageFromStream(stream);
 			}
 
 			public static Size GetIImageSize(IImage image)
 			{
-				var info = new ImageInfo();
+				ImageInfo info = new ImageInfo();
 				image.GetImageInfo(ref info);
 				return new Size((int)info.Width, (int)info.Height);
 			}
@@ -398,7 +410,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 						ButtonImage(g, rect, highlighted, enabled, false);
 						int arm = Math.Min(rect.Width, rect.Height) / 4;
 						int cx = rect.Left + rect.Width / 2, cy = rect.Top + rect.Height / 2;
-						using (var pen = new Pen(enabled ? Color.Black : Color.Gray, Math.Max(2, arm / 3)))
+						using (Pen pen = new Pen(enabled ? Color.Black : Color.Gray, Math.Max(2, arm / 3)))
 						{
 							g.DrawLine(pen, cx - arm, cy, cx + arm, cy);
 							if (!left)
@@ -445,19 +457,19 @@ namespace BribeRia.SenseSDK.DrawingCE
 						int side = box.Width;
 						g.DrawRoundedRectangle(enabled ? Color.DimGray : Color.LightGray, Color.White, box, new Size(side / 4, side / 4));
 						if (on)
-							using (var pen = new Pen(enabled ? SenseColors.Selection_Dark : Color.Gray, Math.Max(2, side / 6)))
+							using (Pen pen = new Pen(enabled ? SenseColors.Selection_Dark : Color.Gray, Math.Max(2, side / 6)))
 								g.DrawLines(pen, new[] { new Point(box.Left + side / 5, box.Top + side / 2), new Point(box.Left + side * 2 / 5, box.Bottom - side / 4), new Point(box.Right - side / 5, box.Top + side / 5) });
 					}
 
 					internal static void RadioImage(Graphics g, Rectangle circle, bool on, bool enabled)
 					{
-						using (var pen = new Pen(enabled ? Color.DimGray : Color.LightGray))
+						using (Pen pen = new Pen(enabled ? Color.DimGray : Color.LightGray))
 						{
 							g.FillEllipse(Brushes.White, circle);
 							g.DrawEllipse(pen, circle);
 						}
 						if (on)
-							using (var brush = new SolidBrush(enabled ? SenseColors.Selection_Dark : Color.Gray))
+							using (SolidBrush brush = new SolidBrush(enabled ? SenseColors.Selection_Dark : Color.Gray))
 								g.FillEllipse(brush, Rectangle.Inflate(circle, -circle.Width / 4, -circle.Height / 4));
 					}
 
@@ -594,7 +606,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
 					{
 						int h = Math.Max(2, rect.Height / 4);
-						var track = new Rectangle(rect.Left, rect.Top + (rect.Height - h) / 2, rect.Width, h);
+						Rectangle track = new Rectangle(rect.Left, rect.Top + (rect.Height - h) / 2, rect.Width, h);
 						g.DrawRoundedRectangle(highlighted ? SenseColors.Selection_Dark : Color.Gray, Color.Gainsboro, track, new Size(h, h));
 					}
 

@@ -5,10 +5,9 @@ using System.Drawing;
 namespace Microsoft.Drawing
 {
     /// <summary>
-    /// For ComImport interfaces, member order must match the native vtable. Reordering or inserting
-    /// members calls the wrong native slots.
+    /// The imaging engine's bitmap interface. There is no COM here, so it is a plain interface, not
+    /// a ComImport bound to a native vtable.
     /// </summary>
-    // No COM here, so not a ComImport.
     public interface IBitmapImage
     {
         UInt32 GetSize(ref Size size);
@@ -20,12 +19,12 @@ namespace Microsoft.Drawing
     }
 
     /// <summary>
-    /// Member order here is bound to the native vtable in the same way.
+    /// The imaging engine's picture interface, a plain interface as well; the imaging stand-in
+    /// (ImagingFactory) hands out its one implementation.
     /// </summary>
-    // No COM here: implemented by the library itself (ImagingFactory), so not a ComImport.
     public interface IImage
     {
-        UInt32 GetPhysicalDimension(out Size size);
+        UInt32 GetPhysicalDimension(ref Size size);
         UInt32 GetImageInfo(ref ImageInfo imageInfo);
         UInt32 SetImageFlags(UInt32 flags);
         UInt32 Draw(IntPtr hdc, ref Rectangle bounds, IntPtr imgAttributes);

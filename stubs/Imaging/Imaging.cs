@@ -1,3 +1,7 @@
+// Stand-in for the device's imaging engine (the Windows Mobile COM imaging factory, which cannot
+// be had here: there is no COM): the types its interfaces and the library's calls name, and a
+// factory that decodes pictures with System.Drawing into IImages that draw themselves with GDI+.
+// Compiled into the Sense SDK library from here.
 using System;
 using System.Drawing;
 using System.IO;
@@ -87,32 +91,33 @@ namespace Microsoft.Drawing
         /// </summary>
         public uint CreateImageFromBuffer(byte[] buffer, uint size, BufferDisposalFlag disposalFlag, out IImage image)
         {
-            using (var stream = new MemoryStream(buffer, 0, (int)size))
+            using (MemoryStream stream = new MemoryStream(buffer, 0, (int)size))
                 image = CreateImageFromStream(stream);
             return 0;
         }
 
         internal static IImage CreateImageFromStream(Stream stream)
         {
-            using (var decoded = new Bitmap(stream))
+            using (Bitmap decoded = new Bitmap(stream))
                 return new BitmapImage(new Bitmap(decoded));
         }
     }
 
     /// <summary>
-    /// An IImage over a decoded bitmap. Sizes are reported in pixels.
+    /// An IImage over a decoded bitmap: it answers what the callers read (its size in pixels) and
+    /// draws itself; the members nothing calls report that they are not implemented.
     /// </summary>
     internal sealed class BitmapImage : IImage, IDisposable
     {
+        const uint NotImplemented = 0x80004001;
         readonly Bitmap bitmap;
-        uint flags;
 
         internal BitmapImage(Bitmap bitmap)
         {
             this.bitmap = bitmap;
         }
 
-        public uint GetPhysicalDimension(out Size size)
+        public uint GetPhysicalDimension(ref Size size)
         {
             size = bitmap.Size;
             return 0;
@@ -120,22 +125,14 @@ namespace Microsoft.Drawing
 
         public uint GetImageInfo(ref ImageInfo imageInfo)
         {
-            imageInfo.RawDataFormat = bitmap.RawFormat.Guid;
-            imageInfo.PixelFormat = (PixelFormatID)(int)bitmap.PixelFormat;
             imageInfo.Width = (uint)bitmap.Width;
             imageInfo.Height = (uint)bitmap.Height;
-            imageInfo.TileWidth = imageInfo.Width;
-            imageInfo.TileHeight = 1;
-            imageInfo.Xdpi = bitmap.HorizontalResolution;
-            imageInfo.Ydpi = bitmap.VerticalResolution;
-            imageInfo.Flags = flags;
             return 0;
         }
 
         public uint SetImageFlags(uint flags)
         {
-            this.flags = flags;
-            return 0;
+            return NotImplemented;
         }
 
         /// <summary>
@@ -148,16 +145,14 @@ namespace Microsoft.Drawing
             return 0;
         }
 
-        // Image sinks are not supported: E_NOTIMPL.
         public uint PushIntoSink()
         {
-            return 0x80004001;
+            return NotImplemented;
         }
 
         public uint GetThumbnail(uint width, uint height, ref IImage thumbnail)
         {
-            thumbnail = new BitmapImage(new Bitmap(bitmap, (int)width, (int)height));
-            return 0;
+            return NotImplemented;
         }
 
         public void Dispose()
