@@ -130,7 +130,18 @@ namespace BribeRia.SenseSDK.DrawingCE
                 /// </summary>
                 public PanelTextLayout(string primaryText, string secondaryText) : this()
                 {
+                    PrimaryText = primaryText;
+                    SecondaryText = secondaryText;
+                    HasPrimaryText = !string.IsNullOrEmpty(primaryText);
+                    HasSecondaryText = !string.IsNullOrEmpty(secondaryText);
+                    PanelTextLeft = Resolution.LRMargin;
+                    PanelTextWidth = Math.Max(TextRenderer.MeasureText(primaryText ?? "", Panel.PrimaryFont).Width, TextRenderer.MeasureText(secondaryText ?? "", Panel.SecondaryFont).Width);
+                    PrimaryTextTop = Resolution.LRMargin;
+                    SecondaryTextTop = PrimaryTextTop + (HasPrimaryText ? Panel.PrimaryFont.Height : 0);
+                    SecondaryTextHeight = HasSecondaryText ? Panel.SecondaryFont.Height : 0;
                 }
+
+                internal readonly string PrimaryText, SecondaryText;
 
                 public bool HasPrimaryText { get; }
                 public bool HasSecondaryText { get; }
@@ -147,11 +158,12 @@ namespace BribeRia.SenseSDK.DrawingCE
             /// </summary>
             public sealed class Calendar
             {
-                static public Font DayFont { get; }
+                static public Font DayFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
                 public sealed class Draw
                 {
                     public static void DayText(Graphics g, string text, Rectangle rect, bool highlighted, bool enabled)
                     {
+                        DrawText(g, text, DayFont, !enabled ? DisabledText : highlighted ? Color.White : Color.Black, rect, StringAlignment.Center);
                     }
                 }
             }
@@ -182,10 +194,12 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void ComboDropdownText(Graphics g, string text, Rectangle rect, bool highlighted)
                     {
+                        DrawText(g, text, DefaultFont, highlighted ? Color.White : Color.Black, rect, StringAlignment.Near);
                     }
 
                     public static void DefaultText(Graphics g, string text, Rectangle rect, bool enabled)
                     {
+                        DrawText(g, text, DefaultFont, enabled ? Color.Black : DisabledText, rect, StringAlignment.Near);
                     }
 
                     /// <summary>
@@ -194,6 +208,8 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// </summary>
                     public static void MultilinedText(Graphics g, string text, Rectangle availRect, bool enabled)
                     {
+                        using (SolidBrush brush = new SolidBrush(enabled ? Color.Black : DisabledText))
+                            g.DrawString(text ?? "", DefaultFont, brush, availRect);
                     }
 
                     public static void HeaderText(Graphics g, string text, Rectangle rect)
@@ -228,6 +244,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                     {
                         public static void OnOffText(Graphics g, Rectangle availRect, bool on)
                         {
+                            Draw.OnOffText(g, availRect, on, true);
                         }
                     }
                 }
@@ -237,8 +254,8 @@ namespace BribeRia.SenseSDK.DrawingCE
             {
                 static public Font NumericFont { get; } = new Font(FontFamily.GenericSansSerif, 24f, FontStyle.Bold);
                 static public Font TimeFont { get; } = new Font(FontFamily.GenericSansSerif, 24f, FontStyle.Bold);
-                static public Font TimeColonFont { get; }
-                static public Font TimeAmPmFont { get; }
+                static public Font TimeColonFont { get; } = new Font(FontFamily.GenericSansSerif, 24f, FontStyle.Bold);
+                static public Font TimeAmPmFont { get; } = new Font(FontFamily.GenericSansSerif, 12f, FontStyle.Bold);
 
                 public sealed class Draw
                 {
@@ -263,16 +280,18 @@ namespace BribeRia.SenseSDK.DrawingCE
 
             public sealed class MessageBox
             {
-                static public Font ButtonFont { get; }
+                static public Font ButtonFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Regular);
 
                 public sealed class Draw
                 {
                     public static void ButtonText(Graphics g, string text, Rectangle rect, bool enabled, bool highlighted)
                     {
+                        DrawText(g, text, ButtonFont, !enabled ? DisabledText : highlighted ? Color.White : Color.Black, rect, StringAlignment.Center);
                     }
 
                     public static void CaptionText(Graphics g, string text, Rectangle rect)
                     {
+                        DrawText(g, text, Control.HeaderFont, Color.White, rect, StringAlignment.Near);
                     }
                 }
             }
@@ -280,10 +299,10 @@ namespace BribeRia.SenseSDK.DrawingCE
             public sealed class Panel
             {
                 static public Font DividerFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Bold);
-                static public Font MenuFont { get; }
+                static public Font MenuFont { get; } = new Font(FontFamily.GenericSansSerif, 10f, FontStyle.Regular);
                 static public Font PrimaryFont { get; } = new Font(FontFamily.GenericSansSerif, 10f, FontStyle.Regular);
-                static public Font ScrollFont { get; }
-                static public Font ScrollFontLarge { get; }
+                static public Font ScrollFont { get; } = new Font(FontFamily.GenericSansSerif, 9f, FontStyle.Bold);
+                static public Font ScrollFontLarge { get; } = new Font(FontFamily.GenericSansSerif, 14f, FontStyle.Bold);
                 static public Font SecondaryFont { get; } = new Font(FontFamily.GenericSansSerif, 7f, FontStyle.Regular);
 
                 public sealed class Draw
@@ -310,6 +329,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void NumericText(Graphics g, string text, Rectangle rect, bool highlighted)
                     {
+                        DrawText(g, text, PrimaryFont, highlighted ? Color.White : Color.Black, rect, StringAlignment.Center);
                     }
 
                     public static void OnOffText(Graphics g, Rectangle availRect, bool on, bool enabled)
@@ -327,14 +347,29 @@ namespace BribeRia.SenseSDK.DrawingCE
 
                     public static void MenuText(Graphics g, PanelTextLayout layout)
                     {
+                        LayoutText(g, layout, MenuFont);
                     }
 
                     public static void PanelText(Graphics g, PanelTextLayout layout)
                     {
+                        LayoutText(g, layout, PrimaryFont);
+                    }
+
+                    /// <summary>
+                    /// The layout's primary line in the given font and its secondary line under it,
+                    /// at the places the layout worked out.
+                    /// </summary>
+                    static void LayoutText(Graphics g, PanelTextLayout layout, Font primaryFont)
+                    {
+                        if (layout.HasPrimaryText)
+                            DrawText(g, layout.PrimaryText, primaryFont, Color.Black, new Rectangle(layout.PanelTextLeft, layout.PrimaryTextTop, layout.PanelTextWidth, layout.SecondaryTextTop - layout.PrimaryTextTop), StringAlignment.Near);
+                        if (layout.HasSecondaryText)
+                            SecondaryText(g, layout.SecondaryText, new Rectangle(layout.PanelTextLeft, layout.SecondaryTextTop, layout.PanelTextWidth, layout.SecondaryTextHeight));
                     }
 
                     public static void ScrollText(Graphics g, string text, Rectangle rect, bool enabled)
                     {
+                        DrawText(g, text, ScrollFont, enabled ? Color.Black : DisabledText, rect, StringAlignment.Center);
                     }
 
                     /// <summary>
@@ -343,6 +378,7 @@ namespace BribeRia.SenseSDK.DrawingCE
                     /// </summary>
                     public static void TimeDesignator(Graphics g, string timeDesignator, int yPos, int panelWidth)
                     {
+                        DrawText(g, timeDesignator, SecondaryFont, Color.Gray, Rectangle.FromLTRB(Resolution.LRMargin, yPos, panelWidth - Resolution.LRMargin, yPos + SecondaryFont.Height), StringAlignment.Far);
                     }
                 }
             }
@@ -381,6 +417,14 @@ namespace BribeRia.SenseSDK.DrawingCE
 				g.DrawImageTransparent(image, rect);
 			}
 
+			/// <summary>
+			/// What the Graphics draws on, for the members that take no rectangle.
+			/// </summary>
+			static Rectangle Whole(Graphics g)
+			{
+				return Rectangle.Round(g.VisibleClipBounds);
+			}
+
 			public sealed class Control
 			{
 				public sealed class Draw
@@ -398,7 +442,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// </summary>
 					public static void HeaderImage(Graphics g, int screenWidth, int screenHeight)
 					{
-						g.FillGradientRectangle(new Rectangle(0, 0, screenWidth, screenHeight), Color.FromArgb(80, 80, 80), Color.Black, FillDirection.TopToBottom);
+						Designer.HeaderImage(g, new Rectangle(0, 0, screenWidth, screenHeight));
 					}
 
 					/// <summary>
@@ -427,10 +471,16 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void ScrollImage(Graphics g)
 					{
+						Panel.Draw.ScrollImage(g, Whole(g));
 					}
 
+					/// <summary>
+					/// A shadow falling from the top edge onto the scrolled content.
+					/// </summary>
 					public static void ScrollImageShadow(Graphics g)
 					{
+						Rectangle whole = Whole(g);
+						g.FillGradientRectangle(new Rectangle(whole.Left, whole.Top, whole.Width, Resolution.Scale(6)), Color.DimGray, SenseColors.List_Background, FillDirection.TopToBottom);
 					}
 
 					public static void ScrollIndicator(Graphics g, Rectangle rect)
@@ -440,6 +490,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void TrackbarImageBase(Graphics g, Rectangle rect, bool highlighted)
 					{
+						Panel.Draw.TrackbarImageBase(g, rect, highlighted);
 					}
 
 					/// <summary>
@@ -477,42 +528,52 @@ namespace BribeRia.SenseSDK.DrawingCE
 					{
 						public static void ButtonImage(Graphics g, Rectangle rect)
 						{
+							Draw.ButtonImage(g, rect, false, true, false);
 						}
 
 						public static void CheckboxImage(Graphics g, bool highlighted, bool value)
 						{
+							Draw.CheckboxImage(g, Whole(g), value, true);
 						}
 
 						public static void ComboImage(Graphics g, Rectangle rect)
 						{
+							Draw.ComboDropdownImage(g, rect);
 						}
 
 						public static void HeaderImage(Graphics g, Rectangle rect)
 						{
+							g.FillGradientRectangle(rect, Color.FromArgb(80, 80, 80), Color.Black, FillDirection.TopToBottom);
 						}
 
 						public static void NumericImage(Graphics g, Rectangle rect, bool left)
 						{
+							Draw.NumericImage(g, rect, true, false, left);
 						}
 
 						public static void OnOffImage(Graphics g, Rectangle rect, bool on, bool left)
 						{
+							Draw.OnOffImage(g, rect, on, false, true);
 						}
 
 						public static void RadioImage(Graphics g, bool highlighted, bool selected)
 						{
+							Draw.RadioImage(g, Whole(g), selected, true);
 						}
 
 						public static void ScrollImage(Graphics g)
 						{
+							Draw.ScrollImage(g);
 						}
 
 						public static void ScrollImageShadow(Graphics g)
 						{
+							Draw.ScrollImageShadow(g);
 						}
 
 						public static void TextboxImage(Graphics g, Rectangle rect)
 						{
+							g.DrawRoundedRectangle(Color.DimGray, Color.White, rect, new Size(rect.Height / 4, rect.Height / 4));
 						}
 
 						/// <summary>
@@ -520,6 +581,8 @@ namespace BribeRia.SenseSDK.DrawingCE
 						/// </summary>
 						public static void TrackbarImage(Graphics g, Rectangle rect, bool left, int currValue)
 						{
+							Draw.TrackbarImageBase(g, rect, false);
+							g.FillGradientRectangle(new Rectangle(rect.Left, rect.Top + rect.Height * 3 / 8, rect.Width * currValue / 100, rect.Height / 4), SenseColors.Selection_Light, SenseColors.Selection_Dark, FillDirection.TopToBottom);
 						}
 					}
 				}
@@ -540,16 +603,21 @@ namespace BribeRia.SenseSDK.DrawingCE
 					/// </summary>
 					public static void TimeImage(Graphics g, Rectangle rect, bool firstHighlighted, bool firstHot, bool secondHighlighted, bool secondHot, bool enabled, bool left, Meridiem amPm)
 					{
+						int half = rect.Width / 2;
+						Control.Draw.ButtonImage(g, new Rectangle(rect.Left, rect.Top, half, rect.Height), firstHighlighted, enabled, firstHot);
+						Control.Draw.ButtonImage(g, new Rectangle(rect.Left + half, rect.Top, rect.Width - half, rect.Height), secondHighlighted, enabled, secondHot);
 					}
 
 					public sealed class Designer
 					{
 						public static void NumericImage(Graphics g, Rectangle rect, bool left)
 						{
+							Draw.NumericImage(g, rect, false, true, left);
 						}
 
 						public static void TimeImage(Graphics g, Rectangle rect, bool firstHot, bool secondHot, Meridiem amPm)
 						{
+							Draw.TimeImage(g, rect, false, firstHot, false, secondHot, true, false, amPm);
 						}
 					}
 				}
@@ -566,14 +634,17 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void NumericImageState(Graphics g, Rectangle rect, bool left, bool enabled)
 					{
+						Control.Draw.NumericImage(g, rect, enabled, false, left);
 					}
 
 					public static void ScrollImage(Graphics g, Rectangle rect)
 					{
+						g.FillGradientRectangle(rect, Color.White, Color.Gainsboro, FillDirection.TopToBottom);
 					}
 
 					public static void TimePanelNumbers(Graphics g, Rectangle rect, Time time)
 					{
+						SenseFont.Panel.Draw.NumericText(g, time.Text, rect, false);
 					}
 
 					public static void SelectedImage(Graphics g, Rectangle rect)
@@ -583,6 +654,7 @@ namespace BribeRia.SenseSDK.DrawingCE
 
 					public static void SeparatorImage(Graphics g, int y, int panelWidth)
 					{
+						SeparatorImage(g, new Rectangle(0, y, panelWidth, 1));
 					}
 
 					public static void SeparatorImage(Graphics g, Rectangle rect)
