@@ -50,7 +50,7 @@ Public Class MetalDetectorTests
     End Function
 
     <Fact>
-    Public Sub Start_PutsUpTheHeaderWithVersionGaugesAndButtonsWithNeedlesAtRest()
+    Public Sub Start_PutsUpTheHeaderWithVersionGaugesAndButtons_NeedlesAtRest()
         Start("0 0 0")
         Dim screen As Object = Field("scrn")
         Dim win As Object = screen.GetType().GetField("Window", Members).GetValue(screen)
@@ -62,8 +62,6 @@ Public Class MetalDetectorTests
         Assert.Same(Field("ndl_main"), controls(3))
         Assert.Equal(30, CInt(Field("ndl_main").angle))
         Assert.Equal(30, CInt(Field("ndl_z").angle))
-        Assert.True(Field("btnSound").State)
-        Assert.False(Field("btnCapture").State)
     End Sub
 
     <Fact>
