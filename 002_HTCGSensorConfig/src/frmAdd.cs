@@ -180,7 +180,7 @@ namespace HTCGSensorConfig
 			{
 				if (runningApp.ContainsKey(Item.Tag.ToString()))
 				{
-					newKeys.Add(Item.Tag.ToString(),runningApp[Item.Tag.ToString()]);
+					newKeys[Item.Tag.ToString()] = runningApp[Item.Tag.ToString()];
 				}
 			}
 			else

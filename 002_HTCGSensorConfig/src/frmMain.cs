@@ -48,7 +48,7 @@ namespace HTCGSensorConfig {
 
 		/// <summary>
 		/// Registry path of the whitelist, taken from the first line of Config.txt in the program's
-		/// folder. If that file can't be opened or read, the built-in path is kept. The file is
+		/// folder. If that file can't be opened or read, or is empty, the built-in path is kept. The file is
 		/// read again on every access.
 		/// </summary>
 		static String WhitelistRegKey
@@ -58,8 +58,10 @@ namespace HTCGSensorConfig {
 				string ret = @"Software\HTC\HTCSENSOR\GSensor\Whitelist";
 				try
 				{
-					TextReader tr = File.OpenText(String.Format(@"{0}\Config.txt", System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)));
-					ret = tr.ReadLine();
+					using (TextReader tr = File.OpenText(String.Format(@"{0}\Config.txt", System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location))))
+					{
+						ret = tr.ReadLine() ?? ret;
+					}
 				}
 				catch{}
 				return ret;
@@ -294,7 +296,7 @@ namespace HTCGSensorConfig {
 		}
 
 		/// <summary>
-		/// Deletions run first, then new entries are written with their data.
+		/// Deletions run first, then new entries that are still checked are written with their data.
 		/// </summary>
 		private void miApply_Click(object sender, System.EventArgs e)
 		{
@@ -308,7 +310,8 @@ namespace HTCGSensorConfig {
 				}
 				foreach (DictionaryEntry key in newKeys)
 				{
-					WhitelistKey.SetValue(key.Key.ToString(), key.Value.ToString());
+					if (!removedKeys.ContainsKey(key.Key))
+						WhitelistKey.SetValue(key.Key.ToString(), key.Value.ToString());
 				}
 			}
 			catch (Exception e3)

@@ -128,7 +128,7 @@ namespace HTCGSensorConfig.Tests
         }
 
         [Fact]
-        public void Add_MergesNewPicksOnly_ApplyWritesThem_BackHandsNothingBack()
+        public void Add_MergesNewPicksOnly_ApplyWritesTheChecked_BackHandsNothingBack()
         {
             Seed("Camera");
             frmMain form = Start();
@@ -136,19 +136,22 @@ namespace HTCGSensorConfig.Tests
             {
                 ((frmAdd)add).newKeys.Add("Camera", "Other");
                 ((frmAdd)add).newKeys.Add("Notes", "NotesClass");
+                ((frmAdd)add).newKeys.Add("Mail", "MailClass");
                 Menu(add, "Add Selected").PerformClick();
             }, () => Menu(form, "Add From Run Applications").PerformClick());
-            Assert.Equal(new[] { "Notes" }, Hidden<Hashtable>(form, "newKeys").Keys.Cast<string>());
+            Assert.Equal(new[] { "Mail", "Notes" }, Hidden<Hashtable>(form, "newKeys").Keys.Cast<string>().OrderBy(n => n));
             var rows = Hidden<System.Collections.Generic.List<IItem>>(Hidden<DalbeRex.PPC.SliderList.SliderList>(form, "sliderList"), "items");
-            Assert.Equal(new[] { "Camera", "Notes" }, rows.Select(row => (string)row.Tag));
+            Assert.Equal(new[] { "Camera", "Mail", "Notes" }, rows.Select(row => (string)row.Tag).OrderBy(n => n));
+            Paint(form);
+            Assert.Equal("Mail", Tap(form, 214, 25 + 50 * rows.FindIndex(row => (string)row.Tag == "Mail")));
 
             OpenWindows.When("frmAdd", add =>
             {
-                ((frmAdd)add).newKeys.Add("Mail", "MailClass");
+                ((frmAdd)add).newKeys.Add("Other", "OtherClass");
                 Menu(add, "Back").PerformClick();
                 Assert.Empty(((frmAdd)add).newKeys);
             }, () => Menu(form, "Add From Run Applications").PerformClick());
-            Assert.Single(Hidden<Hashtable>(form, "newKeys"));
+            Assert.Equal(2, Hidden<Hashtable>(form, "newKeys").Count);
 
             Answer("Yes", () => Menu(form, "Apply Changes").PerformClick());
             Assert.Equal(new[] { "Camera", "Notes" }, Whitelist());
