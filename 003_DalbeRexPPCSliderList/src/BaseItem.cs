@@ -23,8 +23,9 @@ namespace DalbeRex.PPC.SliderList
             set
             {
                 background = value;
-                // The row height follows the picture, so a new picture changes the row's height.
-                height = Background.Height;
+                // The row height follows the picture, so a new picture changes the row's height;
+                // removing the picture keeps the height.
+                if (Background != null) height = Background.Height;
                 // Repaint only when the entry belongs to a list.
                 if (sliderList != null) sliderList.Invalidate();
             }
@@ -79,7 +80,7 @@ namespace DalbeRex.PPC.SliderList
                 if (isSelected != value)
                 {
                     isSelected = value;
-                    sliderList.Invalidate();
+                    if (sliderList != null) sliderList.Invalidate();
                 }
             }
         }
@@ -92,7 +93,7 @@ namespace DalbeRex.PPC.SliderList
                 if (isVisible != value)
                 {
                     isVisible = value;
-                    sliderList.Invalidate();
+                    if (sliderList != null) sliderList.Invalidate();
                     // Raised after the new value is stored and a repaint requested, and only on a
                     // real change.
                     if (OnVisibleChanged != null) OnVisibleChanged(this);
@@ -108,7 +109,7 @@ namespace DalbeRex.PPC.SliderList
                 if (isEnabled != value)
                 {
                     isEnabled = value;
-                    sliderList.Invalidate();
+                    if (sliderList != null) sliderList.Invalidate();
                 }
             }
         }

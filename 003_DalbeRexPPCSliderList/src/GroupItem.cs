@@ -40,8 +40,10 @@ namespace DalbeRex.PPC.SliderList
 				visibleSubItemsCount++;
 
 			// The new sub-item goes right after the existing ones: with the group at index 5 and
-			// two sub-items already added, Count is now 3 and it lands at 8.
-			sliderList.InsertItem(sliderList.IndexOf(this) + subItems.Count, SubItem);
+			// two sub-items already added, Count is now 3 and it lands at 8. A collapsed group
+			// inserts it when it expands.
+			if (expanded)
+				sliderList.InsertItem(sliderList.IndexOf(this) + subItems.Count, SubItem);
 		}
 
 		public virtual void RemoveSubItem(IItem SubItem)

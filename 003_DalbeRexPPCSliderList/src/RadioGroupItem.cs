@@ -10,7 +10,6 @@ namespace DalbeRex.PPC.SliderList
 		{
 		}
 
-		RadioItem oldChecked = null;
 		object lockObject = new object();
 		public override void AddSubItem(IItem SubItem)
 		{
@@ -21,6 +20,15 @@ namespace DalbeRex.PPC.SliderList
 			}
 		}
 
+		public override void RemoveSubItem(IItem SubItem)
+		{
+			base.RemoveSubItem(SubItem);
+			if (SubItem is RadioItem)
+			{
+				((RadioItem)SubItem).OnItemChecked -= new ItemChecked(RadioGroupItem_OnItemChecked);
+			}
+		}
+
 		protected void RadioGroupItem_OnItemChecked(IItem Item, bool Checked)
 		{
 			lock (lockObject)
@@ -28,11 +36,11 @@ namespace DalbeRex.PPC.SliderList
 				// New item is checked
 				if (Checked)
 				{
-					// Uncheck the old radio button
-					if ((oldChecked != null) && (oldChecked != Item))
-						oldChecked.Checked = false;
+					// Uncheck the old radio button, also one that was checked in code
+					foreach (IItem subItem in subItems)
+						if ((subItem != Item) && (subItem is RadioItem))
+							((RadioItem)subItem).Checked = false;
 
-					oldChecked = (RadioItem)Item;
 					sliderList.Invalidate();
 				}
 			}

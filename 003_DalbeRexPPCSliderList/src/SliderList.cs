@@ -25,6 +25,8 @@ namespace DalbeRex.PPC.SliderList
 			{
 				components.Dispose();
 			}
+			if( disposing )
+				DisposeGraphicObjects();
 			base.Dispose( disposing );
 		}
 
@@ -168,6 +170,9 @@ namespace DalbeRex.PPC.SliderList
 			set
 			{
 				this.indicatorColor = value;
+				if(indicatorBrush != null)
+					indicatorBrush.Dispose();
+				indicatorBrush = new SolidBrush(value);
 			}
 		}
 
@@ -439,7 +444,6 @@ namespace DalbeRex.PPC.SliderList
 				{
 					items[j].Paint(gBmp, this.bottom, this.Width - k - 1);
 					this.bottom += items[ j].Height;
-					this.visibleCount++;
 				}
 				j +=1;
 				more = bottom < this.Height && j < items.Count;
@@ -452,7 +456,7 @@ namespace DalbeRex.PPC.SliderList
 				{
 					// The thumb height is Height/visibleCount with a minimum of Height/10; with
 					// Height 300 and 50 items, 6 is raised to 30.
-					l = this.Height / visibleCount;
+					l = this.Height / Math.Max(visibleCount, 1);
 					if(l < this.Height / 10)
 						l = this.Height / 10;
 					// The thumb position is proportional to topIndex out of items.Count, not to
@@ -793,11 +797,11 @@ namespace DalbeRex.PPC.SliderList
 				// ein zuweit vorgewandertes Element im Stack wieder abtragen
 				while(this.topIndex > 0 && this.top > 0)
 				{
-					this.top -= this.items[this.topIndex - 1].Height;
 					this.topIndex -= 1;
 
 					while(this.items[this.topIndex].Visible == false && this.topIndex > 0 )
 						this.topIndex -= 1;
+					this.top -= this.items[this.topIndex].Height;
 				}
 			}
 			this.Invalidate();
@@ -815,6 +819,8 @@ namespace DalbeRex.PPC.SliderList
 		private void ItemClicked(int X, int Y)
 		{
 			// Gibt es was zu klickern?
+			if (this.items.Count == 0)
+				return;
 			int Index = this.topIndex;
 			int max = this.top + this.items[Index].Height;
 			
@@ -850,9 +856,8 @@ namespace DalbeRex.PPC.SliderList
 
 		public void ScrollInView(IItem Item)
 		{
-			// Returns -1 for an item that is not in the current list, which leaves topIndex
-			// invalid.
-			this.topIndex = this.items.IndexOf(Item);
+			// An item that is not in the current list, or none, scrolls to the top.
+			this.topIndex = Math.Max(this.items.IndexOf(Item), 0);
 			this.top = 0;
 			this.accell = 0;
 			this.Invalidate();

@@ -98,6 +98,11 @@ namespace SliderList.Tests
 
                 IItem focused = null;
                 list.OnItemFocused += item => focused = item;
+                list.FocusedItem = null;
+                Assert.Equal(0, list.TopIndex);
+                list.Picture();
+                rows[0].Background = null;
+                Assert.Equal(60, rows[0].Height);
                 int top = list.TopIndex;
                 list.Tap(100, 70);
                 Assert.Same(rows[top + 1], focused);
@@ -106,16 +111,34 @@ namespace SliderList.Tests
         }
 
         [Fact]
-        public void Taps_SkipHiddenRows()
+        public void HiddenRows_TapsAndBackwardScrollSkipThem_IndicatorKeepsItsSize()
         {
             using (var list = new TestList())
             {
+                list.Tap(100, 70);
+                Assert.Null(list.FocusedItem);
                 var rows = Rows(list, 4);
                 rows[1].Visible = false;
                 list.Tap(100, 70);
                 Assert.Same(rows[2], list.FocusedItem);
                 list.Tap(100, 290);
                 Assert.Same(rows[3], list.FocusedItem);
+                Assert.Equal(Color.Yellow.ToArgb(), list.Picture().GetPixel(235, 70).ToArgb());
+                Assert.Equal(Color.Yellow.ToArgb(), list.Picture().GetPixel(235, 70).ToArgb());
+
+                rows[0].Background = TestList.Square(Color.Navy, 60);
+                rows[1].Background = TestList.Square(Color.Navy, 20);
+                rows[2].Background = TestList.Square(Color.Maroon, 60);
+                list.TopIndex = 2;
+                list.Press(100, 100);
+                list.Move(100, 130);
+                Assert.Equal(0, list.TopIndex);
+                Assert.Equal(Color.Maroon.ToArgb(), list.Picture().GetPixel(100, 50).ToArgb());
+            }
+            using (var list = new TestList())
+            {
+                list.AddItem(new TextItem(list) { Visible = false });
+                list.Picture();
             }
         }
 
@@ -146,13 +169,14 @@ namespace SliderList.Tests
         }
 
         [Fact]
-        public void RadioGroup_KeepsOneChecked()
+        public void RadioGroup_KeepsOneChecked_AlsoOneCheckedInCode()
         {
             using (var list = new TestList())
             {
                 var group = list.Add(new RadioGroupItem(list), "Choose");
                 var radios = Enumerable.Range(0, 3).Select(i => new RadioItem(list) { Text = "Radio " + i, Font = SystemFonts.DefaultFont }).ToList();
                 radios.ForEach(group.AddSubItem);
+                radios[2].Checked = true;
                 list.Tap(100, 90);
                 list.Tap(100, 150);
                 list.Tap(100, 150);
@@ -161,7 +185,7 @@ namespace SliderList.Tests
         }
 
         [Fact]
-        public void Group_CollapsesAndExpands_HidesWhenNoSubItemIsVisible()
+        public void Group_CollapsesAndExpands_KeepsSubItemsAddedWhileCollapsed_HidesWhenNoSubItemIsVisible()
         {
             using (var list = new TestList())
             {
@@ -176,10 +200,19 @@ namespace SliderList.Tests
                 Assert.False(group.Expanded);
                 list.Tap(100, 90);
                 Assert.Same(after, list.FocusedItem);
+                var late = new TextItem(list) { Text = "Late", Font = SystemFonts.DefaultFont };
+                group.AddSubItem(late);
+                list.Tap(100, 90);
+                Assert.Same(after, list.FocusedItem);
                 list.Tap(100, 30);
                 list.Tap(100, 90);
                 Assert.Same(subItems[0], list.FocusedItem);
+                list.Tap(100, 210);
+                Assert.Same(late, list.FocusedItem);
+                list.Tap(100, 270);
+                Assert.Same(after, list.FocusedItem);
 
+                late.Visible = false;
                 subItems[0].Visible = false;
                 Assert.True(group.Visible);
                 subItems[1].Visible = false;
