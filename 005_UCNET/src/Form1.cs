@@ -282,6 +282,7 @@ namespace UC_NET
                 // This is read even if ShowDialog threw. The log menu is enabled only for a
                 // non-empty name.
                 logFileName_ = frmProgress.logFileName_;
+                frmProgress.Dispose();
                 menuItem_ShowLog.Enabled = logFileName_.Length > 0;
            }
 

@@ -249,7 +249,10 @@ namespace UC_NET
 					msg0.SetResultERROR(Properties.Resources.String_LOG_Set_Root_Error);
 					GUI_ShowError(msg0);
 				}
-				msg0.SetResultSUCCSEEDED();
+				else
+				{
+					msg0.SetResultSUCCSEEDED();
+				}
 			}
 			finally
 			{
@@ -305,7 +308,6 @@ namespace UC_NET
 				// The finally block runs even if the thread is aborted or a step throws. The log
 				// is therefore always saved and the UI is switched to its completed state.
 				StopLogAndSaveIt();
-				completed_ = true;
 
 				//UpdateNotUpdated
 				Invoke(new EventHandler(delegate(object b, EventArgs e)
@@ -337,6 +339,9 @@ namespace UC_NET
 				//Text = "Completed"
 				Invoke(new EventHandler(delegate(object b, EventArgs e)
 				{
+					// Set on the UI thread after the last Invoke, so OK never closes the form while
+					// the worker still waits on one.
+					completed_ = true;
 					// While a child panel is open, the soft key must keep saying Back.
 					// OnHideItemChildren and mnuCancel_Click set OK later, based on completed_.
 					if (!bChildShown_) { mnuCancel.Text = Properties.Resources.String_SoftButton_OK; }
@@ -1133,10 +1138,10 @@ namespace UC_NET
 										{
 											msg5.SetResultERROR(String.Format(Properties.Resources.String_LOG_Create_Directory_Error, dstDir, ex.Message));
 											GUI_ShowError(msg5);
-											// This continue skips StepProgressBar for this task
-											// and leaves errorCount unchanged, so the final
-											// summary can report success even though this entry
-											// failed.
+											// The task counts as failed; continue skips the
+											// StepProgressBar call below, so it steps here.
+											errorCount = errorCount + 1;
+											StepProgressBar();
 											continue;
 										}
 									}
@@ -1512,11 +1517,12 @@ namespace UC_NET
 				string.Format(Properties.Resources.String_LOG_Run_Application,appName,appParams),
 				bLogInGUI);
 			
+			Process proc = null;
 			try
 			{
 				// Mono splits the arguments as a shell does, where a backslash escapes the next
 				// character: doubled, the device's separators reach the program.
-				Process proc = Process.Start(appName, appParams.Replace("\\", "\\\\"));
+				proc = Process.Start(appName, appParams.Replace("\\", "\\\\"));
 
 				bool bWarningShown = false;
 				// Polls every 500 ms while pumping messages. A warning is raised each time the
@@ -1558,6 +1564,10 @@ namespace UC_NET
 			{
 				msg.SetResultERROR(ex.Message);
 				GUI_ShowError(msg);
+			}
+			finally
+			{
+				if (proc != null) proc.Dispose();
 			}
 			return -1;
 		}

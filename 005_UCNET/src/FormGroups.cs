@@ -158,8 +158,8 @@ namespace UC_NET
 							Size newSize = sz;
 							newSize.Height = newSize.Width = iconSize;
 
-							Bitmap bmp = new Bitmap(fileName);
-							itm.Thumbnail = GUI_Util.ResizePicture(bmp, newSize);
+							using (Bitmap bmp = new Bitmap(fileName))
+								itm.Thumbnail = GUI_Util.ResizePicture(bmp, newSize);
 						}
 					}
 				}

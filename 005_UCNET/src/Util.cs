@@ -292,15 +292,16 @@ namespace UC_NET
 
             try
             {
-                TextReader reader = new StreamReader(fileName);
-
-                string strTmp = string.Empty;
-                while ((strTmp = reader.ReadLine()) != null)
+                using (TextReader reader = new StreamReader(fileName))
                 {
-                    lines.Add(strTmp);
+                    string strTmp = string.Empty;
+                    while ((strTmp = reader.ReadLine()) != null)
+                    {
+                        lines.Add(strTmp);
+                    }
+                    // read file and add each line as a separate array item
+                    reader.Close();
                 }
-                // read file and add each line as a separate array item
-                reader.Close();
             }
             catch (Exception)
             {
@@ -320,14 +321,15 @@ namespace UC_NET
 
             try
             {
-                TextReader reader = new StreamReader(fileName);
-
-                string strTmp = string.Empty;
-                while ((strTmp = reader.ReadLine()) != null)
+                using (TextReader reader = new StreamReader(fileName))
                 {
-                    result += strTmp + "\r\n";
+                    string strTmp = string.Empty;
+                    while ((strTmp = reader.ReadLine()) != null)
+                    {
+                        result += strTmp + "\r\n";
+                    }
+                    reader.Close();
                 }
-                reader.Close();
             }
             catch (Exception)
             {

@@ -192,6 +192,7 @@ namespace UC_NET {
 
         internal static DialogResult Show()
         {
+            _dr = DialogResult.None;
             using (ITranslucentForm form = new ITranslucentForm())
             {
                 form.SuspendLayout();

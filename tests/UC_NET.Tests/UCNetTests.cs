@@ -88,7 +88,8 @@ namespace UC_NET.Tests
             Write("out/old.txt", "old");
             Write("card/xda_uc/settings.reg", "REGEDIT4\r\n\r\n[HKEY_LOCAL_MACHINE\\" + TestKey + "]\r\n\"FromReg\"=\"yes\"\r\n");
             Write("card/xda_uc/config.xml", "<wap-provisioningdoc><characteristic type=\"Registry\"><characteristic type=\"HKLM\\" + TestKey + "\"><parm name=\"FromXml\" value=\"7\" datatype=\"integer\"/></characteristic></characteristic></wap-provisioningdoc>");
-            Write("card/xda_uc/UC_NET_CopyFiles.txt", "# copies\r\n" + output + "/copied=" + root + "/card/xda_uc/data/*.txt\r\n");
+            Write("out/blocked", "a file where a folder is asked for");
+            Write("card/xda_uc/UC_NET_CopyFiles.txt", "# copies\r\n" + output + "/copied=" + root + "/card/xda_uc/data/*.txt\r\n" + output + "/blocked/one.txt=" + root + "/card/xda_uc/data/one.txt\r\n");
             Write("card/xda_uc/UC_NET_Delete.txt", output + "/old.txt\r\n");
             Write("card/xda_uc/UC_NET_CreateShortcuts.txt", output + "/Notes.lnk=\\Windows\\notes.exe\r\n");
             Write("card/xda_uc/UC_NET_BackupReg.txt", output + "/backup.reg=HKEY_LOCAL_MACHINE\\" + TestKey + "\r\n");
@@ -244,6 +245,7 @@ namespace UC_NET.Tests
             Assert.Contains("[OK]" + folder + "/contacts.pib", log);
             Assert.Contains("[WARNING]" + folder + "/script.mscr", log);
             Assert.Contains("[ERROR]" + folder + "/app.cab", log);
+            Assert.Contains(string.Format(Properties.Resources.String_LOG_Copy_Files_ALL_Error, 1), log);
             Assert.EndsWith(string.Format(Properties.Resources.String_MoreItem_Errors, errors), log.TrimEnd());
             Assert.True(warnings >= 1);
             Assert.Equal(Path.Combine(folder, "UC_NET_LOG.txt"), progress.logFileName_);
@@ -354,9 +356,9 @@ namespace UC_NET.Tests
             Write("card/xda_uc/c.pib", "");
             Write("card/xda_uc/7/x.rgu", "");
             Write("card/xda_uc/07/y.rgu", "");
-            // script, backup, reg, rgu, xml, Execute and Run entries, cab, shortcut, two copies,
+            // script, backup, reg, rgu, xml, Execute and Run entries, cab, shortcut, three copies,
             // move, delete, and the two .pib files as one step.
-            Assert.Equal(1 + 1 + 1 + 1 + 1 + 2 + 1 + 1 + 2 + 1 + 1 + 1, TaskList.GetTaskList(new DirectoryInfo(folder)).GetStepsCount());
+            Assert.Equal(1 + 1 + 1 + 1 + 1 + 2 + 1 + 1 + 3 + 1 + 1 + 1, TaskList.GetTaskList(new DirectoryInfo(folder)).GetStepsCount());
             Assert.Equal(new[] { Util.PathWithBackslash(folder) + "7/", Util.PathWithBackslash(folder) }, Util.GetFolderAnd100Subfolders(folder));
             Assert.False(Util.IsEmptyXDAUC(folder));
         }
