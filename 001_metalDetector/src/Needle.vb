@@ -11,12 +11,12 @@ Public Class Needle
 	Public Sub New(ByVal imgname As String, ByVal StartAngle As Single, ByVal MaxAngle As Single, ByVal loc As drawing.Point)
 		' Bitmap is opened only to size the control to the image; the texture is loaded
 		' separately.
-		Dim bmp As New System.Drawing.Bitmap(New System.IO.StreamReader(imgname).BaseStream)
+		Dim bmp As New System.Drawing.Bitmap(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(imgname)))
 		Me.Size = bmp.Size
 		bmp.Dispose()
 
 		Me.Image = New Texture()
-		Me.Image.LoadFromStream(New System.IO.StreamReader(imgname).BaseStream)
+		Me.Image.LoadFromStream(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(imgname)))
 
 		Me.Flags = ControlFlags.Visible
 
@@ -62,8 +62,8 @@ Public Class Needle
 			Else
 				gValue = value
 			End If
-			' Value maps linearly onto the arc: start 0, max 180, value 50 gives 90 degrees.
-			Me.angle = gStartAngle + (((gMaxAngle - gStartAngle) * gValue) / 100)
+			' Value maps linearly onto the arc: start 0, max 180, value 50 of 100 gives 90 degrees.
+			Me.angle = gStartAngle + (((gMaxAngle - gStartAngle) * gValue) / gMaxValue)
 		End Set
 	End Property
 	Dim gMaxValue As Integer

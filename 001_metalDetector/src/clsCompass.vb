@@ -31,6 +31,7 @@ Public Class clsCompass
 	Public Declare Unicode Function RegisterService Lib "coredll.dll" (ByVal lpszType As String, ByVal dwIndex As Integer, ByVal lpszLib As String, ByVal dwInfo As Integer) As Integer
 	Public Declare Unicode Function LocalAlloc Lib "coredll.dll" (ByVal uFlags As Int32, ByVal uBytes As Int32) As IntPtr
 	Public Declare Unicode Function LocalFree Lib "coredll.dll" (ByVal hMem As IntPtr) As IntPtr
+	Public Declare Function CloseHandle Lib "coredll.dll" (ByVal hObject As IntPtr) As Integer
 	Public Declare Function DeviceIoControl Lib "coredll.dll" Alias "DeviceIoControl" (ByVal hDevice As IntPtr, ByVal dwIoControlCode As Integer, ByVal lpInputBuffer As IntPtr, ByVal nInBufferSize As Integer, ByVal lpOutBuffer As IntPtr, ByVal nOutBufferSize As Integer, ByRef lpBytesReturned As Integer, ByVal lpOverlapped As IntPtr) As Integer
 
 	Public Overrides Function ToString() As String
@@ -56,13 +57,15 @@ Public Class clsCompass
 		End If
 		' Reads need the driver initialised first.
 		If DeviceIoControl(hDev, DIO_INIT, IntPtr.Zero, 0, IntPtr.Zero, 0, 0, IntPtr.Zero) = 0 Then
+			CloseHandle(hDev)
+			hDev = IntPtr.Zero
 			Return False
 		End If
 		Return True
 	End Function
 
 	Public Sub updateData()
-		' Without an open handle compassData keeps its previous reading.
+		' Without an open handle, or when the read fails, compassData keeps its previous reading.
 		If hDev = 0 Or hDev = IntPtr.Zero Then Exit Sub
 		Dim lnReturn As Integer = 0
 
@@ -74,7 +77,7 @@ Public Class clsCompass
 
 		Dim ioResult As Integer = DeviceIoControl(hDev, DIO_READ, Nothing, 0, lpBuffer, 0, lnReturn, IntPtr.Zero)
 
-		compassData = DirectCast(pin.Target, compass_data)
+		If ioResult <> 0 Then compassData = DirectCast(pin.Target, compass_data)
 
 		If pin.IsAllocated Then
 			pin.Free()
@@ -82,9 +85,12 @@ Public Class clsCompass
 	End Sub
 
 	Public Function shutdownCompass()
-		' Without a handle this reports success and sends nothing.
+		' Without a handle this reports success and sends nothing. The handle is closed either way.
 		If Not hDev = IntPtr.Zero Then
-			If DeviceIoControl(hDev, DIO_QUIT, IntPtr.Zero, 0, IntPtr.Zero, 0, 0, IntPtr.Zero) = 0 Then
+			Dim quit As Integer = DeviceIoControl(hDev, DIO_QUIT, IntPtr.Zero, 0, IntPtr.Zero, 0, 0, IntPtr.Zero)
+			CloseHandle(hDev)
+			hDev = IntPtr.Zero
+			If quit = 0 Then
 				Return False
 			End If
 		End If

@@ -135,7 +135,7 @@ Public Class metalDetector
         Dim bg As New PictureBox
         With bg
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\background.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\background.png")))
             .Flags = Silvermoon.Controls.Classes.ControlFlags.DrawBorder
             .Location = New Point(4, 4)
             .Size = New Size(476, 694)
@@ -161,7 +161,7 @@ Public Class metalDetector
         Dim pic As New PictureBox
         With pic
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\center_main.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\center_main.png")))
             .Flags = Silvermoon.Controls.Classes.ControlFlags.DrawBorder
             .Location = New Point(205, 230)
             .Size = New Size(78, 79)
@@ -175,7 +175,7 @@ Public Class metalDetector
         pic = New PictureBox
         With pic
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\center_aux.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\center_aux.png")))
             .Flags = Silvermoon.Controls.Classes.ControlFlags.DrawBorder
             .Location = New Point(78, 391)
             .Size = New Size(22, 22)
@@ -188,7 +188,7 @@ Public Class metalDetector
         pic = New PictureBox
         With pic
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\center_aux.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\center_aux.png")))
             .Flags = Silvermoon.Controls.Classes.ControlFlags.DrawBorder
             .Location = New Point(227, 391)
             .Size = New Size(22, 22)
@@ -203,7 +203,7 @@ Public Class metalDetector
         pic = New PictureBox
         With pic
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\center_aux.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\center_aux.png")))
             .Flags = Silvermoon.Controls.Classes.ControlFlags.DrawBorder
             .Location = New Point(376, 391)
             .Size = New Size(22, 22)
@@ -219,8 +219,8 @@ Public Class metalDetector
         With btnSound
             .Image = New Texture
             .PressedImage = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\sound_on.png").BaseStream)
-            .PressedImage.LoadFromStream(New IO.StreamReader(app_path & "\sound_pressed.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\sound_on.png")))
+            .PressedImage.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\sound_pressed.png")))
             .Size = New Size(55, 55)
             .Location = New Point(10, 545)
             .Name = "sound"
@@ -233,8 +233,8 @@ Public Class metalDetector
         With btn
             .Image = New Texture
             .PressedImage = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\reset_off.png").BaseStream)
-            .PressedImage.LoadFromStream(New IO.StreamReader(app_path & "\reset_on.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\reset_off.png")))
+            .PressedImage.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\reset_on.png")))
             .Size = New Size(55, 55)
             .Location = New Point(420, 609)
         End With
@@ -247,8 +247,8 @@ Public Class metalDetector
         With btnVibrate
             .Image = New Texture
             .PressedImage = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\vibrate_on.png").BaseStream)
-            .PressedImage.LoadFromStream(New IO.StreamReader(app_path & "\vibrate_pressed.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\vibrate_on.png")))
+            .PressedImage.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\vibrate_pressed.png")))
             .Size = New Size(55, 55)
             .Location = New Point(10, 609)
             .Name = "vibrate"
@@ -260,8 +260,8 @@ Public Class metalDetector
         With btnCapture
             .Image = New Texture
             .PressedImage = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\capture_off.png").BaseStream)
-            .PressedImage.LoadFromStream(New IO.StreamReader(app_path & "\capture_pressed.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\capture_off.png")))
+            .PressedImage.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\capture_pressed.png")))
             .Size = New Size(55, 55)
             .Location = New Point(420, 545)
             .Name = "capture"
@@ -276,7 +276,7 @@ Public Class metalDetector
         sliderblue = New GButton
         With sliderblue
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\slider_blue.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\slider_blue.png")))
             .Size = New Size(55, 45)
             .Location = New Point(78, 553)
             .Name = "slider_blue"
@@ -286,7 +286,7 @@ Public Class metalDetector
         sliderred = New GButton
         With sliderred
             .Image = New Texture
-            .Image.LoadFromStream(New IO.StreamReader(app_path & "\slider_red.png").BaseStream)
+            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\slider_red.png")))
             .Size = New Size(55, 45)
             .Location = New Point(78, 614)
             .Name = "slider_red"
@@ -304,6 +304,7 @@ Public Class metalDetector
         ' 0.
         ReDim soundArr(soundfile.BaseStream.Length)
         soundfile.BaseStream.Read(soundArr, 0, soundfile.BaseStream.Length)
+        soundfile.Close()
 
         AddHandler scrn.Tick, AddressOf scrn_tick
 
@@ -357,25 +358,25 @@ Public Class metalDetector
                     Case "sound"
                         .State = Not .State
                         If .State Then
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\sound_on.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\sound_on.png")))
                         Else
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\sound_off.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\sound_off.png")))
                         End If
                     Case "reset"
                         Close()
                     Case "vibrate"
                         .State = Not .State
                         If .State Then
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\vibrate_on.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\vibrate_on.png")))
                         Else
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\vibrate_off.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\vibrate_off.png")))
                         End If
                     Case "capture"
                         .State = Not .State
                         If .State Then
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\capture_on.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\capture_on.png")))
                         Else
-                            .Image.LoadFromStream(New IO.StreamReader(app_path & "\capture_off.png").BaseStream)
+                            .Image.LoadFromStream(New IO.MemoryStream(IO.File.ReadAllBytes(app_path & "\capture_off.png")))
                         End If
                 End Select
             End If

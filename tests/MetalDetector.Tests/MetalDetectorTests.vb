@@ -170,12 +170,15 @@ Public Class MetalDetectorTests
     End Sub
 
     <Fact>
-    Public Sub Needle_ClampsItsValueAndMapsItOntoTheArc()
+    Public Sub Needle_ClampsItsValueAndMapsItOntoTheArcUpToItsMaximum()
         Dim needle As New Global.metalDetector.Needle(Global.metalDetector.metalDetector.app_path & "\hand_aux.png", 30, 330, New Point(0, 0))
         needle.gaugeval = 50
         Assert.Equal(180, CInt(needle.angle))
         needle.gaugeval = 150
         Assert.Equal(100, CInt(needle.gaugeval))
         Assert.Equal(330, CInt(needle.angle))
+        needle.gaugemaxval = 200
+        needle.gaugeval = 100
+        Assert.Equal(180, CInt(needle.angle))
     End Sub
 End Class
