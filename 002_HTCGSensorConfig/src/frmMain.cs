@@ -48,8 +48,8 @@ namespace HTCGSensorConfig {
 
 		/// <summary>
 		/// Registry path of the whitelist, taken from the first line of Config.txt in the program's
-		/// folder. If that file can't be opened or read, or is empty, the built-in path is kept. The file is
-		/// read again on every access.
+		/// folder. If that file can't be opened or read, or is empty, the built-in path is kept. The
+		/// file is read again on every access.
 		/// </summary>
 		static String WhitelistRegKey
 		{

@@ -294,13 +294,12 @@ namespace UC_NET
             {
                 using (TextReader reader = new StreamReader(fileName))
                 {
+                    // read file and add each line as a separate array item
                     string strTmp = string.Empty;
                     while ((strTmp = reader.ReadLine()) != null)
                     {
                         lines.Add(strTmp);
                     }
-                    // read file and add each line as a separate array item
-                    reader.Close();
                 }
             }
             catch (Exception)
@@ -328,7 +327,6 @@ namespace UC_NET
                     {
                         result += strTmp + "\r\n";
                     }
-                    reader.Close();
                 }
             }
             catch (Exception)
