@@ -1,205 +1,313 @@
 using System;
+using System.Collections.Generic;
+using System.IO;
 
 namespace UC_NET
 {
-	/// <summary>
-	/// Common base for the task entries. It carries no data.
-	/// </summary>
-	public class UC_NET_Task
-	{
-		public  UC_NET_Task()
-		{
-		}
-	}
+    class UC_NET_Portable
+    {
+        // ###############################################################
+        /// <summary>
+        /// Create params for CreateShortcut() functions WITHOUT magic targets
+        /// </summary>
+        /// <param name="dirXDAUC"></param>
+        /// <returns></returns>
+        public static List<CreateShortcutTask> GetCreateShortcutParams(DirectoryInfo dirXDAUC)
+        {
+            List<CreateShortcutTask> li = new List<CreateShortcutTask>();
 
-	public class CreateShortcutTask : UC_NET_Task
-	{
-		public CreateShortcutTask()
-		{
-			Created = false;
-		}
-		public string LnkPath { get; set; }
-		public string TargetPath { get; set; }
-		public bool Created { get; set; }
-		public string LnkPathOriginal { get; set; }
-		public string TargetPathOriginal { get; set; }
-
-		// for debug only
-		public override string ToString()
-		{
-            return "\r\n" + LnkPath + "\r\n" + Properties.Resources.String_Target_is + "\r\n" + TargetPath;
-		}
-
-		/// <summary>
-		/// The Original values are set only while null or empty, so later calls keep the first raw
-		/// path while the working paths are expanded again.
-		/// </summary>
-		public void FixEnvironmentSpecialFolders()
-		{
-            if ((LnkPathOriginal == null) || (LnkPathOriginal.Length == 0))
-			{
-				LnkPathOriginal = LnkPath;
-			}
-
-            if ((TargetPathOriginal == null) || (TargetPathOriginal.Length == 0))
+            string[] shortcutFiles = Util.ConvertArray(dirXDAUC.GetFiles("*UC_NET_CreateShortcuts*"));
+            // Array.Sort uses the culture-aware string comparison, so command files are read, and
+            // their tasks added, in file-name order.
+            Array.Sort(shortcutFiles);    // Alphabetical order...
+            foreach (string item in shortcutFiles)
             {
-                TargetPathOriginal = TargetPath;
+                string[] paramsArgs = Util.ReadTextFile(item);
+                foreach (string line in paramsArgs)
+                {
+                    if (Util.IsComment(line)) continue;
+
+                    int iEqualPos = line.IndexOf('=');
+                    // A line is used only if it has an '=' that is not its last character, so "a="
+                    // (empty target) is skipped. "=b" is still accepted with an empty link path.
+                    // For "a=b", iEqualPos is 1 and Length is 3.
+                    if ((iEqualPos != -1) && (iEqualPos < (line.Length - 1)))
+                    {
+                        // Only the first '=' splits the line, so a target path may itself contain
+                        // '='.
+                        string lnkPath = line.Substring(0, iEqualPos);
+                        string targetPath = line.Substring(iEqualPos + 1);
+
+                        CreateShortcutTask t = new CreateShortcutTask();
+                        t.LnkPath = lnkPath;
+                        t.TargetPath = targetPath;
+                        // Runs after both paths are set, so special-folder names in either side
+                        // get replaced.
+                        t.FixEnvironmentSpecialFolders();
+                        li.Add(t);
+                    }
+                }
             }
 
+            return li;
+        }
 
-            LnkPath = Variables.ReplaceEnvironmentSpecialFolders(LnkPath);
-            TargetPath = Variables.ReplaceEnvironmentSpecialFolders(TargetPath);
-		}
-	}
-    
-	public class TaskWith2Params : UC_NET_Task
-	{
-		public TaskWith2Params(string logString)
-		{
-			LogString = logString;
-		}
+        // ###############################################################
+        /// <summary>
+        /// Create params for CreateShortcut() functions WITH magic targets
+        /// -> expect files with name *magic*CreateShortcut*
+        /// -> expect file content with lines like: [shortcut root]=[target folder to scan for binaries to create shortcuts]
+        /// </summary>
+        /// <param name="dirXDAUC"></param>
+        /// <returns></returns>
+        public static List<CreateShortcutTask> GetMagicCreateShortcutParams (DirectoryInfo dirXDAUC)
+        {
+            List<CreateShortcutTask> li = new List<CreateShortcutTask>();
 
-		public string LogString { get; set; }
-        public string SrcPath { get; set; }
-        public string DstPath { get; set; }
-
-        public string SrcPathOriginal { get; set; }
-        public string DstPathOriginal { get; set; }
-
-
-		// for debug only
-		public override string ToString()
-		{
-			return LogString + "\r\n" + SrcPath + "\r\n>>>\r\n" + DstPath;
-		}
-
-		/// <summary>
-		/// The Original values are kept from the first call, and later calls expand SrcPath and
-		/// DstPath again.
-		/// </summary>
-		public void FixEnvironmentSpecialFolders()
-		{
-            if ((SrcPathOriginal == null) || (SrcPathOriginal.Length == 0))
+            string[] shortcutFiles = Util.ConvertArray(dirXDAUC.GetFiles("*UC_NET_Magic_CreateShortcuts*"));
+            Array.Sort(shortcutFiles);    // Alphabetical order...
+            foreach (string item in shortcutFiles)
             {
-                SrcPathOriginal = SrcPath;
+                string[] paramsArgs = Util.ReadTextFile(item);
+                foreach (string line in paramsArgs)
+                {
+                    if (Util.IsComment(line)) continue;
+
+                    int iEqualPos = line.IndexOf('=');
+                    if ((iEqualPos != -1) && (iEqualPos < (line.Length - 1)))
+                    {
+                        // First handle params...
+                        // This is the root folder:
+                        string dstPath = line.Substring(0, iEqualPos);
+                        // This is a folder for which all contents (e.g. all executables) should be included into shortcuts:
+                        string srcPath = Variables.ReplaceEnvironmentSpecialFolders(line.Substring(iEqualPos + 1));
+
+                        // (and then a folder...)
+                        if (!dstPath.EndsWith(Path.DirectorySeparatorChar.ToString()))
+                        {
+                            dstPath += Path.DirectorySeparatorChar.ToString();
+                        }
+
+                        // Find all the exes (can be more than one in each folder!)
+                        string[] allExes = Util.FindAllFiles(srcPath, "*.exe", true, false, true);
+                        foreach (string curExe in allExes)
+                        {
+                            // and now build a task:
+                            CreateShortcutTask t = new CreateShortcutTask();
+                            // The link name comes only from the file name, so "root\" with
+                            // "...\app.exe" gives "root\app.lnk". Two exes with the same name in
+                            // different folders give the same link path, and both tasks are added.
+                            t.LnkPath = dstPath + Path.GetFileNameWithoutExtension(curExe) + ".lnk";
+                            t.TargetPath = curExe;
+                            t.FixEnvironmentSpecialFolders();
+                            li.Add(t);
+                        }
+                    }
+                }
             }
 
-            if ((DstPathOriginal == null) || (DstPathOriginal.Length == 0))
+            return li;
+        }
+
+        // ###############################################################
+        public static List<TaskWith2Params> GetCopyParams(DirectoryInfo dirXDAUC, bool bMove)
+        {
+            List<TaskWith2Params> li = new List<TaskWith2Params>();
+
+            string baseCmdName = bMove ? "UC_NET_Move" : "UC_NET_Copy";
+            string logStringFile = bMove ? UC_NET.Properties.Resources.String_Move_file : UC_NET.Properties.Resources.String_Copy_file;
+            string logStringDirectory = bMove ? UC_NET.Properties.Resources.String_Move_folder : UC_NET.Properties.Resources.String_Copy_all_files_from;
+
+            // This mask also matches the "Files" and "Directories" variants checked below, so all
+            // three kinds of file go through this loop.
+            string[] copyFiles = Util.ConvertArray(dirXDAUC.GetFiles("*" + baseCmdName + "*"));
+            Array.Sort(copyFiles);    // Alphabetical order...
+            foreach (string item in copyFiles)
             {
-                DstPathOriginal = DstPath;
+                string srcFolderParamText = Path.GetFileName(item);
+                bool bCopyFiles = false;
+                bool bCopyDirectories = false;
+                // The file name, not the file content, picks what a wildcard may match. For
+                // example, "UC_NET_CopyFiles_1" selects files only. A name with neither marker
+                // selects both.
+                if (srcFolderParamText.IndexOf(baseCmdName + "Files") != -1)
+                {
+                    bCopyFiles = true;
+                }
+                if (srcFolderParamText.IndexOf(baseCmdName + "Directories") != -1)
+                {
+                    bCopyDirectories = true;
+                }
+                if ((bCopyFiles == false) && (bCopyDirectories == false))
+                {
+                    bCopyFiles = true;
+                    bCopyDirectories = true;
+                }
+
+                string[] paramsArgs = Util.ReadTextFile(item);
+                foreach (string line in paramsArgs)
+                {
+                    if (Util.IsComment(line)) continue;
+
+                    int iEqualPos = line.IndexOf('=');
+                    if ((iEqualPos != -1) && (iEqualPos < (line.Length - 1)))
+                    {
+                        string dir = line.Substring(iEqualPos + 1);
+                        // This first choice of log text uses the raw, unexpanded path. It is
+                        // chosen again after FixEnvironmentSpecialFolders.
+                        bool bIsDir = Directory.Exists(dir);
+                        TaskWith2Params t = new TaskWith2Params(bIsDir ? logStringDirectory : logStringFile);
+                        t.SrcPath = dir;
+                        t.DstPath = line.Substring(0, iEqualPos);
+                        t.FixEnvironmentSpecialFolders();
+
+                        // Re-tested after expansion, because the folder check is only meaningful
+                        // on the real path.
+                        t.LogString = (Directory.Exists(t.SrcPath) == true) ? (logStringDirectory) : (logStringFile);
+
+                        // Here, handle wildcard masks in source
+                        bool bRecursionInfiniteComplete = false;
+                        if (t.SrcPath.IndexOfAny(new char[] { '*', '?' }) != -1)
+                        {
+                            // The wildcard is expanded unless the destination is an existing file.
+                            // In that case the task falls through below and is added with the mask
+                            // still in its source path.
+                            if (Directory.Exists(t.DstPath) || !File.Exists(t.DstPath))
+                            {
+                                // In cases, like "C:\Windows\inf\*.HZ" if (Directory.Exists(t.DstPath) == false), we do not 
+                                // generate a folder-based command here, save the work with calling this function, which again 
+                                // will generate a folder-based command for the found files here...
+                                // But, the "not Files" case, like "C:\Windows\inf\*.hz" with (File.Exists(t.DstPath) == false) 
+                                // must also be checked to avoid doing nothing in such things :)
+                                bRecursionInfiniteComplete = true;
+                                string path2 = Util.PathWithBackslash(t.DstPath);
+                                string fromDir = System.IO.Path.GetDirectoryName(t.SrcPath);
+                                string mask = System.IO.Path.GetFileName(t.SrcPath);
+                                // The mask applies to a single folder only (recursion argument
+                                // false). Each match becomes its own task, targeting the
+                                // destination folder plus the match's name.
+                                string[] filesOrDirs = Util.FindAllFiles(fromDir, mask, false, bCopyDirectories, bCopyFiles);
+                                foreach (string curDir in filesOrDirs)
+                                {
+                                    TaskWith2Params t2 = new TaskWith2Params(Directory.Exists(curDir) ? logStringDirectory : logStringFile);
+                                    t2.SrcPath = curDir;
+                                    // path2 already ends in a separator, so plain concatenation
+                                    // gives "dst\name".
+                                    t2.DstPath = path2 + Path.GetFileName(curDir);
+                                    t2.FixEnvironmentSpecialFolders();
+                                    t2.LogString = (Directory.Exists(t2.SrcPath) == true) ? (logStringDirectory) : (logStringFile);
+                                    li.Add(t2);
+                                }
+                            }
+                        }  
+
+                        // Set only when the wildcard branch has already added the per-match tasks,
+                        // so the pattern task itself is not added twice.
+                        if (bRecursionInfiniteComplete == false)
+                        {
+                            if (Directory.Exists(t.DstPath))
+                            {
+                                // Source path is "c:\xyz.abc" and Dest path is "F:\Anywhere\" -> we 
+                                // must convert the destination to "F:\Anywhere\xyz.abc"!
+                                t.DstPath = Util.PathWithBackslash(t.DstPath) + Path.GetFileName(t.SrcPath);
+                            }
+                            li.Add(t);
+                        }
+
+                    }
+                }
             }
 
-			SrcPath = Variables.ReplaceEnvironmentSpecialFolders(SrcPath);
-			DstPath = Variables.ReplaceEnvironmentSpecialFolders(DstPath);
-		}
-	}
+            return li;
+        }
 
-	public class DeleteFileTask : UC_NET_Task
-	{
-		public string SrcPath { get; set; }
-		public string SrcPathOriginal { get; set; }
-		public string LogString { get; set; }
+        // ###############################################################
+        public static List<TaskWith2Params> GetBackupRegParams(DirectoryInfo dirXDAUC)
+        {
+            return Get2ParamsArgs(dirXDAUC, "UC_NET_BackupReg", UC_NET.Properties.Resources.String_Backup_RegKey);
+        }
 
-		// for debug only
-		public override string ToString()
-		{
-			return LogString + "\r\n" + SrcPath;
-		}
+        // ###############################################################
+        /// <summary>
+        /// Generic command to provide a list of source and destination. Generic helper function.
+        /// </summary>
+        /// <param name="dirXDAUC"></param>
+        /// <param name="baseCmdName">e.g. UC_NET_BackupReg</param>
+        /// <param name="logString">e.g. Properties.Resources.String_Backup_RegKey [Defined as 'Copying registry tree to']</param>
+        /// <returns></returns>
+        public static List<TaskWith2Params> Get2ParamsArgs(DirectoryInfo dirXDAUC, string baseCmdName, string logString)
+        {
+            List<TaskWith2Params> li = new List<TaskWith2Params>();
 
-		public void FixEnvironmentSpecialFolders()
-		{
-            if ((SrcPathOriginal == null) || (SrcPathOriginal.Length == 0))
+            // The name is wrapped only when it does not start with '*'. A caller passing "*X" gets
+            // that mask unchanged, with no trailing '*' added.
+            if (baseCmdName.IndexOf('*') != 0) 
             {
-                SrcPathOriginal = SrcPath;
+                baseCmdName = "*" + baseCmdName + "*";
+            }
+            string[] copyFiles = Util.ConvertArray(dirXDAUC.GetFiles(baseCmdName));
+            Array.Sort(copyFiles);    // Alphabetical order...
+            foreach (string item in copyFiles)
+            {
+                string[] paramsArgs = Util.ReadTextFile(item);
+                foreach (string line in paramsArgs)
+                {
+                    if (Util.IsComment(line)) continue;
+
+                    int iEqualPos = line.IndexOf('=');
+                    if ((iEqualPos != -1) && (iEqualPos < (line.Length - 1)))
+                    {
+                        TaskWith2Params t = new TaskWith2Params(logString);
+                        // The right side of '=' is the source and the left side the destination,
+                        // the same order as the copy files.
+                        t.SrcPath = line.Substring(iEqualPos + 1);
+                        t.DstPath = line.Substring(0, iEqualPos);
+                        t.FixEnvironmentSpecialFolders();
+                        li.Add(t);
+                    }
+                }
             }
 
-			SrcPath = Variables.ReplaceEnvironmentSpecialFolders(SrcPath);
-			// Decided after expansion, by whether a directory exists at that moment. A missing
-			// path gets the file text.
-			LogString = System.IO.Directory.Exists(SrcPath) ? Properties.Resources.String_Delete_Folder : Properties.Resources.String_Delete_File;
-		}
+            return li;
+        }
 
-		/// <summary>
-		/// A name containing "UC_NET_DeleteFiles" matches files only, and one containing
-		/// "UC_NET_DeleteDirectories" matches folders only. Both or neither match both. An empty or
-		/// unreadable file gives an empty list.
-		/// </summary>
-		static public System.Collections.Generic.List<DeleteFileTask> fromCmdFile(string strCmdFile)
-		{
-			string[]  lines = Util.ReadTextFile(strCmdFile);
-			if (lines.Length > 0)
-			{
-				string strShortFileName = System.IO.Path.GetFileName(strCmdFile);
+        // ###############################################################
+        public static List<DeleteFileTask> GetDeleteFilesParams(DirectoryInfo dirXDAUC)
+        {
+            List<DeleteFileTask> li = new List<DeleteFileTask>();
 
-				bool bCheckForFiles = false;
-				bool bCheckForFolders = false;
+            string[] copyFiles = Util.ConvertArray(dirXDAUC.GetFiles("*UC_NET_Delete*"));
+            Array.Sort(copyFiles);    // Alphabetical order...
+            foreach (string item in copyFiles)
+            {
+                // Parsing of delete files is left to DeleteFileTask; this only sets the order in
+                // which the files are read.
+                li.AddRange(DeleteFileTask.fromCmdFile(item));
+            }
 
-				if (strShortFileName.IndexOf("UC_NET_DeleteFiles") != -1)
-				{
-					bCheckForFiles = true;
-				}
+            return li;
+        }
 
-				if (strShortFileName.IndexOf("UC_NET_DeleteDirectories") != -1)
-				{
-					bCheckForFolders = true;
-				}
+        // ###############################################################
+        public static string[] GetParamsFromFiles(DirectoryInfo dirXDAUC, string mask)
+        {
+            // Lines are returned raw except for comments. No '=' split and no special-folder
+            // expansion is done here.
+            List<string> li = new List<string>();
 
-				if ((bCheckForFiles == false) && (bCheckForFolders == false))
-				{
-					bCheckForFiles = true;
-					bCheckForFolders = true;
-				}
+            string[] copyFiles = Util.ConvertArray(dirXDAUC.GetFiles(mask));
+            Array.Sort(copyFiles);    // Alphabetical order...
+            foreach (string item in copyFiles)
+            {
+                string[] paramsArgs = Util.ReadTextFile(item);
+                foreach (string line in paramsArgs)
+                {
+                    if (Util.IsComment(line)) continue;
+                    li.Add(line);
+                }
+            }
 
-				return DeleteFileTask.fromArray(lines, bCheckForFiles, bCheckForFolders);
-			}
-			return new System.Collections.Generic.List<DeleteFileTask>();
-
-		}
-
-		/// <summary>
-		/// bFiles and bFolders apply only to wildcard lines; plain paths are always added. Blank
-		/// lines are not comments, so they become entries too.
-		/// </summary>
-		static public System.Collections.Generic.List<DeleteFileTask> fromArray(string[] strArray, bool bFiles, bool bFolders)
-		{
-			System.Collections.Generic.List<DeleteFileTask> result = new System.Collections.Generic.List<DeleteFileTask>();
-
-			foreach (string str in strArray)
-			{
-				if (!Util.IsComment(str))
-				{
-					DeleteFileTask newItem = new DeleteFileTask();
-					newItem.SrcPath = str;
-					newItem.FixEnvironmentSpecialFolders();
-					// Checked after expansion, so wildcards that come from variables count too.
-					if (newItem.SrcPath.IndexOfAny(new char[] { '*', '?' }) == -1)
-					{
-						// no * or ? symbol
-						result.Add(newItem);
-					}
-					else
-					{
-						// has mask - look through all matching files
-						string path = System.IO.Path.GetDirectoryName(newItem.SrcPath);
-						// Only the last path segment may be a mask, and the search does not
-						// recurse. The directory part is used literally.
-						string mask = System.IO.Path.GetFileName(newItem.SrcPath);
-
-						string[] matchingFiles = Util.FindAllFiles(path, mask, false, bFolders, bFiles);
-						foreach (string matchingFileOrFolder in matchingFiles)
-						{
-							DeleteFileTask newItem2 = new DeleteFileTask();
-							newItem2.SrcPath = matchingFileOrFolder;
-							// For a matched item, SrcPathOriginal is the matched path, not the
-							// mask line.
-							newItem2.FixEnvironmentSpecialFolders();
-							result.Add(newItem2);
-						}
-					}
-				}
-			}
-
-			return result;
-		}
-	}
+            return li.ToArray();
+        }
+    }
 }
