@@ -17,9 +17,8 @@ Public Class LED
 		Dim i As Integer
 		For i = 0 To _ledCount - 1
 			settings.LedNum = CUInt(i)
-			' ID 2 selects the settings request; every LED gets the same mode, only LedNum
-			' differs.
-			NLedSetDevice(2, settings)
+			' Every LED gets the same mode, only LedNum differs.
+			NLedSetDevice(NLED_SETTINGS_INFO_ID, settings)
 		Next
 	End Sub
 
@@ -35,7 +34,7 @@ Public Class LED
 		Dim numLeds As Integer = 0 'Default Value
 
 		Dim cinfo As NLED_COUNT_INFO = New NLED_COUNT_INFO()
-		If NLedGetDeviceInfo(0, cinfo) Then
+		If NLedGetDeviceInfo(NLED_COUNT_INFO_ID, cinfo) Then
 			numLeds = cinfo.cLeds
 		End If
 		Return numLeds

@@ -14,7 +14,7 @@ Imports Sensors
 Public Class metalDetector
 
     ''' <summary>
-    ''' Needle sweep angles. The Needle constructors below repeat these values as literals.
+    ''' Needle sweep angles.
     ''' </summary>
     Public Const STARTANGLE_MAIN As Integer = 30
     Public Const MAXANGLE_MAIN As Integer = 150
@@ -146,7 +146,7 @@ Public Class metalDetector
 
         Dim hdr As New Silvermoon.Controls.Label
         With hdr
-            .Size = New Size(460, MAXANGLE_MAIN)
+            .Size = New Size(460, 150)
             .Location = New Point(20, 90)
             .Alignment = Silvermoon.OpenGL.Alignment.docenter
             .LineMode = Silvermoon.OpenGL.LineMode.SolidLine
@@ -168,7 +168,7 @@ Public Class metalDetector
         End With
         win.Controls.Add(pic)
 
-        ndl_main = New Needle(app_path & "\hand_main.png", 30, 150, New Point(2, 260))
+        ndl_main = New Needle(app_path & "\hand_main.png", STARTANGLE_MAIN, MAXANGLE_MAIN, New Point(2, 260))
         win.Controls.Add(ndl_main)
 
 
@@ -182,7 +182,7 @@ Public Class metalDetector
         End With
         win.Controls.Add(pic)
 
-        ndl_x = New Needle(app_path & "\hand_aux.png", 30, 330, New Point(22, 398))
+        ndl_x = New Needle(app_path & "\hand_aux.png", STARTANGLE_AUX, MAXANGLE_AUX, New Point(22, 398))
         win.Controls.Add(ndl_x)
 
         pic = New PictureBox
@@ -195,7 +195,7 @@ Public Class metalDetector
         End With
         win.Controls.Add(pic)
 
-        ndl_y = New Needle(app_path & "\hand_aux.png", 30, 330, New Point(172, 398))
+        ndl_y = New Needle(app_path & "\hand_aux.png", STARTANGLE_AUX, MAXANGLE_AUX, New Point(172, 398))
         win.Controls.Add(ndl_y)
 
         AddHandler scrn.Tick, AddressOf scrn_tick
@@ -210,7 +210,7 @@ Public Class metalDetector
         End With
         win.Controls.Add(pic)
 
-        ndl_z = New Needle(app_path & "\hand_aux.png", 30, 330, New Point(320, 398))
+        ndl_z = New Needle(app_path & "\hand_aux.png", STARTANGLE_AUX, MAXANGLE_AUX, New Point(320, 398))
         win.Controls.Add(ndl_z)
 #End Region
 
@@ -464,11 +464,11 @@ Public Class metalDetector
                 Stop
             End If
 
-            Trace.WriteLine("X=" & f(compass.compassData.x) & " Y=" & f(compass.compassData.y) & " Z=" & f(compass.compassData.z) _
-                             & " diff=" & f(val) & _
-              "   GX=" & f2((Math.Asin(GVector.X / (9.81))) * 180 / Math.PI) & " GY=" & f2((Math.Asin(GVector.Y / (9.81))) * 180 / Math.PI) & " GZ=" & f2((Math.Asin(GVector.Z / (9.81))) * 180 / Math.PI) & _
-              "   Xh" & f(Xh) & " Yh" & f(Yh) & _
-              "   angleX=" & f2(ax) & " angleY=" & f2(ay))
+            Trace.WriteLine("X=" & FormatTenths(compass.compassData.x) & " Y=" & FormatTenths(compass.compassData.y) & " Z=" & FormatTenths(compass.compassData.z) _
+                             & " diff=" & FormatTenths(val) & _
+              "   GX=" & FormatOneDecimal((Math.Asin(GVector.X / (9.81))) * 180 / Math.PI) & " GY=" & FormatOneDecimal((Math.Asin(GVector.Y / (9.81))) * 180 / Math.PI) & " GZ=" & FormatOneDecimal((Math.Asin(GVector.Z / (9.81))) * 180 / Math.PI) & _
+              "   Xh" & FormatTenths(Xh) & " Yh" & FormatTenths(Yh) & _
+              "   angleX=" & FormatOneDecimal(ax) & " angleY=" & FormatOneDecimal(ay))
 
             ' Subtracts a fixed baseline of 500 from the summed magnitude.
             val = val - 500
@@ -499,14 +499,14 @@ Public Class metalDetector
     ''' <summary>
     ''' Integer-divides by 10 and right-aligns in 4 characters for the trace column.
     ''' </summary>
-    Function f(ByVal nr)
-        f = Strings.Right("    " & nr \ 10, 4)
+    Function FormatTenths(ByVal nr)
+        FormatTenths = Strings.Right("    " & nr \ 10, 4)
     End Function
     ''' <summary>
     ''' Truncates to one decimal and right-aligns in 4 characters.
     ''' </summary>
-    Function f2(ByVal nr)
-        f2 = Strings.Right("    " & Int(nr * 10) / 10, 4)
+    Function FormatOneDecimal(ByVal nr)
+        FormatOneDecimal = Strings.Right("    " & Int(nr * 10) / 10, 4)
     End Function
 
     ''' <summary>
