@@ -19,7 +19,7 @@ namespace HTCGSensorConfig
 		private System.Windows.Forms.MainMenu mainMenu1;
 		private DalbeRex.PPC.SliderList.SliderList sliderList;
 		private System.Windows.Forms.MenuItem miBack;
-		private System.Windows.Forms.MenuItem mtAdd;
+		private System.Windows.Forms.MenuItem miAdd;
 		/// <summary>
 		/// Window title to window class name. The main form reads this after the dialog returns OK.
 		/// </summary>
@@ -59,24 +59,24 @@ namespace HTCGSensorConfig
 		{
 			this.mainMenu1 = new System.Windows.Forms.MainMenu();
 			this.miBack = new System.Windows.Forms.MenuItem();
-			this.mtAdd = new System.Windows.Forms.MenuItem();
+			this.miAdd = new System.Windows.Forms.MenuItem();
 			this.sliderList = new DalbeRex.PPC.SliderList.SliderList();
 			this.SuspendLayout();
 			// 
 			// mainMenu1
 			// 
 			this.mainMenu1.MenuItems.Add(this.miBack);
-			this.mainMenu1.MenuItems.Add(this.mtAdd);
+			this.mainMenu1.MenuItems.Add(this.miAdd);
 			// 
 			// miBack
 			// 
 			this.miBack.Text = "Back";
 			this.miBack.Click += new System.EventHandler(this.miBack_Click);
 			// 
-			// mtAdd
+			// miAdd
 			// 
-			this.mtAdd.Text = "Add Selected";
-			this.mtAdd.Click += new System.EventHandler(this.mtAdd_Click);
+			this.miAdd.Text = "Add Selected";
+			this.miAdd.Click += new System.EventHandler(this.miAdd_Click);
 			// 
 			// sliderList
 			// 
@@ -145,27 +145,27 @@ namespace HTCGSensorConfig
 				{
 					// Class names longer than the buffer capacity of 100 characters are cut short.
 					System.Text.StringBuilder buffer = new System.Text.StringBuilder(100);
-					GetClassName((IntPtr)p1.MainWindowHandle, buffer, buffer.Capacity);
-					string proccesstitle = OpenNETCF.Win32.Win32Window.GetWindowText((IntPtr)p1.MainWindowHandle);
-					if (!runningApp.ContainsKey(proccesstitle))
+					GetClassName(p1.MainWindowHandle, buffer, buffer.Capacity);
+					string processTitle = OpenNETCF.Win32.Win32Window.GetWindowText(p1.MainWindowHandle);
+					if (!runningApp.ContainsKey(processTitle))
 					{
-						runningApp.Add(proccesstitle, buffer.ToString());
+						runningApp.Add(processTitle, buffer.ToString());
 					}
-					DalbeRex.PPC.SliderList.CheckItem ci3 = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
+					DalbeRex.PPC.SliderList.CheckItem checkItem = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
 					
-					ci3.Background = bmpItemBackground; // Background of user selected
-					ci3.Font = this.Font;
-					ci3.Text =  string.Format("{0} ({1})\r\n {2}",proccesstitle, pes.ExeFile, buffer.ToString()); // item caption
-					ci3.Tag = proccesstitle; // store additional data
-					ci3.TextColor = Color.Black;
+					checkItem.Background = bmpItemBackground; // Background of user selected
+					checkItem.Font = this.Font;
+					checkItem.Text =  string.Format("{0} ({1})\r\n {2}",processTitle, pes.ExeFile, buffer.ToString()); // item caption
+					checkItem.Tag = processTitle; // store additional data
+					checkItem.TextColor = Color.Black;
 					// Set bitmaps
-					ci3.IconChecked = bmpIconChecked;
-					ci3.IconUnchecked = bmpIconUnchecked;
-					ci3.Checked = false;
+					checkItem.IconChecked = bmpIconChecked;
+					checkItem.IconUnchecked = bmpIconUnchecked;
+					checkItem.Checked = false;
 					// When user has checked/unchecked item
-					ci3.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(ci3_OnItemChecked);
+					checkItem.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(checkItem_OnItemChecked);
 					// Add item to list
-					sliderList.AddItem(ci3);
+					sliderList.AddItem(checkItem);
 				}
 			}
 			sliderList.EndUpdate();
@@ -174,7 +174,7 @@ namespace HTCGSensorConfig
 		/// <summary>
 		/// Checking an item copies its title and class name into newKeys; unchecking removes them.
 		/// </summary>
-		private void ci3_OnItemChecked(DalbeRex.PPC.SliderList.IItem Item, bool Checked)
+		private void checkItem_OnItemChecked(DalbeRex.PPC.SliderList.IItem Item, bool Checked)
 		{
 			if (Checked)
 			{
@@ -192,7 +192,7 @@ namespace HTCGSensorConfig
 			}
 		}
 
-		private void mtAdd_Click(object sender, System.EventArgs e)
+		private void miAdd_Click(object sender, System.EventArgs e)
 		{
 			// Closes the modal form with OK so the caller merges newKeys.
 			this.DialogResult = DialogResult.OK;

@@ -238,37 +238,37 @@ namespace HTCGSensorConfig {
 			sliderList.BeginUpdate();
 			foreach (DictionaryEntry key in currentKeys)
 			{
-				DalbeRex.PPC.SliderList.CheckItem ci3 = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
-				ci3.Background = bmpItemBackground; // Background of user selected
-				ci3.Font = this.Font;
-				ci3.Text =  String.Format("{0}\r\n({1})",key.Key, key.Value); // item caption
-				ci3.Tag = key.Key; // store additional data
-				ci3.TextColor = Color.Black; 
+				DalbeRex.PPC.SliderList.CheckItem checkItem = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
+				checkItem.Background = bmpItemBackground; // Background of user selected
+				checkItem.Font = this.Font;
+				checkItem.Text =  String.Format("{0}\r\n({1})",key.Key, key.Value); // item caption
+				checkItem.Tag = key.Key; // store additional data
+				checkItem.TextColor = Color.Black; 
 				// Set bitmaps
-				ci3.IconChecked = bmpIconChecked;
-				ci3.IconUnchecked = bmpIconUnchecked;
-				ci3.Checked = true;
+				checkItem.IconChecked = bmpIconChecked;
+				checkItem.IconUnchecked = bmpIconUnchecked;
+				checkItem.Checked = true;
 				// When user has checked/unchecked item
-				ci3.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(ci3_OnItemChecked);
+				checkItem.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(checkItem_OnItemChecked);
 				// Add item to list
-				sliderList.AddItem(ci3);
+				sliderList.AddItem(checkItem);
 			}
 			foreach (DictionaryEntry key in newKeys)
 			{
-				DalbeRex.PPC.SliderList.CheckItem ci3 = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
-				ci3.Background = bmpItemBackground; // Background of user selected
-				ci3.Font = this.Font;
-				ci3.Text =  String.Format("{0}\r\n({1})",key.Key, key.Value); // item caption
-				ci3.Tag = key.Key; // store additional data
-				ci3.TextColor = Color.Black;
+				DalbeRex.PPC.SliderList.CheckItem checkItem = new DalbeRex.PPC.SliderList.CheckItem(sliderList);
+				checkItem.Background = bmpItemBackground; // Background of user selected
+				checkItem.Font = this.Font;
+				checkItem.Text =  String.Format("{0}\r\n({1})",key.Key, key.Value); // item caption
+				checkItem.Tag = key.Key; // store additional data
+				checkItem.TextColor = Color.Black;
 				// Set bitmaps
-				ci3.IconChecked = bmpIconChecked;
-				ci3.IconUnchecked = bmpIconUnchecked;
-				ci3.Checked = true;
+				checkItem.IconChecked = bmpIconChecked;
+				checkItem.IconUnchecked = bmpIconUnchecked;
+				checkItem.Checked = true;
 				// When user has checked/unchecked item
-				ci3.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(ci3_OnItemChecked);
+				checkItem.OnItemChecked += new DalbeRex.PPC.SliderList.ItemChecked(checkItem_OnItemChecked);
 				// Add item to list
-				sliderList.AddItem(ci3);
+				sliderList.AddItem(checkItem);
 			}
 			sliderList.EndUpdate();
 		}
@@ -277,7 +277,7 @@ namespace HTCGSensorConfig {
 		/// Unchecking marks the value name for deletion, and checking again unmarks it. The
 		/// ContainsKey guards keep Hashtable.Add from throwing on a duplicate key.
 		/// </summary>
-		private void ci3_OnItemChecked(DalbeRex.PPC.SliderList.IItem Item, bool Checked)
+		private void checkItem_OnItemChecked(DalbeRex.PPC.SliderList.IItem Item, bool Checked)
 		{
 			if (Checked)
 			{
