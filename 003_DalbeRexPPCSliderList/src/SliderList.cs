@@ -484,7 +484,7 @@ namespace DalbeRex.PPC.SliderList
 			this.sliding = false;
 			this.scrolling = false;
 
-			if((int)(e.Button) == (int)(MouseButtons.Left))
+			if(e.Button == MouseButtons.Left)
 			{
 				this.oldY = e.Y;
 				this.oldX = e.X;
@@ -502,7 +502,7 @@ namespace DalbeRex.PPC.SliderList
 		protected override void OnMouseMove(MouseEventArgs e)
 		{
 			int y;
-			if((int)(e.Button) == (int)(MouseButtons.Left))
+			if(e.Button == MouseButtons.Left)
 			{
 				if(this.scrolling)
 				{
@@ -528,7 +528,7 @@ namespace DalbeRex.PPC.SliderList
 
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
-			if((int)(e.Button) == (int)(MouseButtons.Left))
+			if(e.Button == MouseButtons.Left)
 			{
 				if(this.scrolling)
 				{
