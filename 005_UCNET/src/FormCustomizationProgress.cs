@@ -833,7 +833,7 @@ namespace UC_NET
 
 		public void XDAUC_DeleteFiles()
 		{
-			Feature_DeleteFiles(XDA_UC_Registry.GetDeleteFiesParams());
+			Feature_DeleteFiles(XDA_UC_Registry.GetDeleteFilesParams());
 		}
 		#endregion
 
@@ -1819,9 +1819,9 @@ namespace UC_NET
 			InstallRGUs(t.rguFiles);
 
 			Feature_CopyDirectories(t.copyDirectoriesParams);
-			Feature_CopyFiles(t.copyFiesParams, false);
-			Feature_CopyFiles(t.moveFiesParams, true);
-			Feature_DeleteFiles(t.deleteFiesParams);
+			Feature_CopyFiles(t.copyFilesParams, false);
+			Feature_CopyFiles(t.moveFilesParams, true);
+			Feature_DeleteFiles(t.deleteFilesParams);
 			Feature_CreateShortcuts(t.createShortcutsParams);
 			
 			// Only the first PIB file in a folder is restored. Any further ones are ignored.

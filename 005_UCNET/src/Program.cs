@@ -23,7 +23,7 @@ namespace UC_NET
 
             if (args.Length != 0)
             {
-                FormCustomizationProgress ETest = new FormCustomizationProgress();
+                FormCustomizationProgress customization = new FormCustomizationProgress();
                 // One FormCustomizationProgress instance is shared by every step, so all of them
                 // write to the same log.
                 foreach (string arg in args)
@@ -33,31 +33,31 @@ namespace UC_NET
                     string tmpString = arg.ToLower();
                     if (tmpString == "/createshortcuts")
                     {
-                        ETest.XDAUC_CreateShortcuts();
+                        customization.XDAUC_CreateShortcuts();
                         Exit = true;
                         XDAUC_TYPE = true;
                     }
                     else if (tmpString == "/copydirectories")
                     {
-                        ETest.XDAUC_CopyDirectories();
+                        customization.XDAUC_CopyDirectories();
                         Exit = true;
                         XDAUC_TYPE = true;
                     }
                     else if (tmpString == "/copyfiles")
                     {
-                        ETest.XDAUC_CopyFiles();
+                        customization.XDAUC_CopyFiles();
                         Exit = true;
                         XDAUC_TYPE = true;
                     }
                     else if (tmpString == "/deletefiles")
                     {
-                        ETest.XDAUC_DeleteFiles();
+                        customization.XDAUC_DeleteFiles();
                         Exit = true;
                         XDAUC_TYPE = true;
                     }
                     else if (tmpString == "/chefcustomization")
                     {
-                        ChefBoot = ETest.XDAUC_ChefCustomization();
+                        ChefBoot = customization.XDAUC_ChefCustomization();
                         Exit = true;
                         XDAUC_TYPE = true;
                     }
@@ -78,7 +78,7 @@ namespace UC_NET
                 // The log is saved once, after all switches have run, and only if at least one
                 // step ran.
                 if (Exit)
-                    ETest.StopLogAndSaveIt();
+                    customization.StopLogAndSaveIt();
             }
 
             if (ChefBoot)

@@ -82,9 +82,9 @@ namespace UC_NET
         public List<TaskWith2Params> copyDirectoriesParams = new List<TaskWith2Params>();
         // list of registry keys to backup
         public List<TaskWith2Params> backupRegKeysParams = new List<TaskWith2Params>();
-        public List<TaskWith2Params> copyFiesParams = new List<TaskWith2Params>();
-        public List<TaskWith2Params> moveFiesParams = new List<TaskWith2Params>();
-        public List<DeleteFileTask> deleteFiesParams = new List<DeleteFileTask>();
+        public List<TaskWith2Params> copyFilesParams = new List<TaskWith2Params>();
+        public List<TaskWith2Params> moveFilesParams = new List<TaskWith2Params>();
+        public List<DeleteFileTask> deleteFilesParams = new List<DeleteFileTask>();
 
         public string[] pibFiles = new string[0];
 
@@ -129,7 +129,7 @@ namespace UC_NET
         /// </summary>
         public int GetStepsCount()
         {
-            int iRet = mscrFiles.Length + backupRegKeysParams.Count + regFiles.Length + rguFiles.Length + xmlFiles.Length + cerFiles.Length + runFiles.Length + runWaitFiles.Length + cabFiles.Length + cabFilesManual.Length + createShortcutsParams.Count + copyDirectoriesParams.Count + copyFiesParams.Count + moveFiesParams.Count + deleteFiesParams.Count;
+            int iRet = mscrFiles.Length + backupRegKeysParams.Count + regFiles.Length + rguFiles.Length + xmlFiles.Length + cerFiles.Length + runFiles.Length + runWaitFiles.Length + cabFiles.Length + cabFilesManual.Length + createShortcutsParams.Count + copyDirectoriesParams.Count + copyFilesParams.Count + moveFilesParams.Count + deleteFilesParams.Count;
 
             if (pibFiles.Length > 0) iRet++;
 
@@ -155,9 +155,9 @@ namespace UC_NET
             createShortcutsParams.AddRange(UC_NET_Portable.GetMagicCreateShortcutParams(dirXDAUC));
 
             backupRegKeysParams = UC_NET_Portable.GetBackupRegParams(dirXDAUC);
-            copyFiesParams = UC_NET_Portable.GetCopyParams(dirXDAUC, false);
-            moveFiesParams = UC_NET_Portable.GetCopyParams(dirXDAUC, true);
-            deleteFiesParams = UC_NET_Portable.GetDeleteFilesParams(dirXDAUC);
+            copyFilesParams = UC_NET_Portable.GetCopyParams(dirXDAUC, false);
+            moveFilesParams = UC_NET_Portable.GetCopyParams(dirXDAUC, true);
+            deleteFilesParams = UC_NET_Portable.GetDeleteFilesParams(dirXDAUC);
 
             // For "Storage Card\XDAUC" this gives "\Storage Card\XDAUC\Copy2Root". A missing or
             // empty folder adds no step.
@@ -199,7 +199,7 @@ namespace UC_NET
                 pimVolCopyParams.DstPath = "\\pim.vol";
                 pimVolCopyParams.SrcPath = pimVolFiles[0];
                 pimVolCopyParams.FixEnvironmentSpecialFolders();
-                copyFiesParams.Add(pimVolCopyParams);
+                copyFilesParams.Add(pimVolCopyParams);
             }
 
 

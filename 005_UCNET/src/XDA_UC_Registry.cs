@@ -119,7 +119,7 @@ namespace UC_NET
         }
 
         // ###############################################################
-        public static List<DeleteFileTask> GetDeleteFiesParams()
+        public static List<DeleteFileTask> GetDeleteFilesParams()
         {
             List<DeleteFileTask> li = new List<DeleteFileTask>();
 

@@ -239,8 +239,8 @@ namespace UC_NET {
                 LogoSize.Height /= 2;
             }
 
-            int x = (int)Math.Round((double)(screenWidth / 2d - LogoSize.Width / 2d));
-            int y = (int)Math.Round((double)(halfScreenHeight / 2d - LogoSize.Height / 2d));
+            int x = (int)Math.Round(screenWidth / 2d - LogoSize.Width / 2d);
+            int y = (int)Math.Round(halfScreenHeight / 2d - LogoSize.Height / 2d);
 
             g.DrawImageAlphaChannel(logo, new Rectangle(x, y, LogoSize.Width, LogoSize.Height));
             SenseAPIs.SenseImage.ReleaseIImage(logo);
@@ -310,7 +310,7 @@ namespace UC_NET {
 
                 // Center the wrapped text vertically in the lower half of the screen
                 System.Drawing.SizeF sizeF = g.MeasureString(sLine, font);
-                int lineCount = (int)Math.Ceiling((double)((sizeF.Width + 1f) / (screenWidth - Resolution.LRMargin * 2)));
+                int lineCount = (int)Math.Ceiling((sizeF.Width + 1f) / (screenWidth - Resolution.LRMargin * 2));
                 int topMargin = (int)((screenHeight / 2 - lineCount * sizeF.Height) / 2f);
                 System.Drawing.Rectangle rc = new System.Drawing.Rectangle(Resolution.LRMargin, screenHeight / 2 + topMargin, screenWidth - Resolution.LRMargin * 2 - 1, screenHeight / 2 - 1 - 2 * topMargin);
                 using (System.Drawing.Brush fntBrush = new System.Drawing.SolidBrush(Color.White))
