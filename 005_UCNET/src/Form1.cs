@@ -348,7 +348,7 @@ namespace UC_NET
             // The executable path is quoted, followed by /base="folder" with no trailing
             // backslash, so paths with spaces survive.
             string parameters = "\"" + System.Reflection.Assembly.GetExecutingAssembly().GetModules()[0].FullyQualifiedName + "\" /base=\"" + pathFolder + "\"";
-            FormCustomizationProgress.CreateShortcutTask( lnkFile, parameters);
+            FormCustomizationProgress.CreateShortcut( lnkFile, parameters);
         }
 	}
 }

@@ -1362,7 +1362,7 @@ namespace UC_NET
 			}
 		}
 
-		public static void CreateShortcutTask(string lnkPath, string targetPath)
+		public static void CreateShortcut(string lnkPath, string targetPath)
 		{
 
 			// The throwaway form is only used for its task methods. Its constructor runs Init

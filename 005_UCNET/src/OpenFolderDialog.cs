@@ -124,7 +124,7 @@ namespace UC_NET
 			}
 		}
 
-		private void mnuExit_Click(object sender, EventArgs e)
+		private void mnuBack_Click(object sender, EventArgs e)
 		{
 			if (prevFolders_.Count == 0)
 			{
@@ -209,23 +209,23 @@ namespace UC_NET
 		private MainMenu mainMenu1;
         private BribeRia.SenseSDK.SenseListControl senseListCtrl;
         private BribeRia.SenseSDK.SenseHeaderControl senseHeaderCtrl;
-		private MenuItem mnuExit;
+		private MenuItem mnuBack;
         private MenuItem mnuCancel;
 
   		private void InitializeComponent()
 		{
 			this.components = new System.ComponentModel.Container();
 			this.mainMenu1 = new System.Windows.Forms.MainMenu();
-			this.mnuExit = new System.Windows.Forms.MenuItem();
+			this.mnuBack = new System.Windows.Forms.MenuItem();
 			this.mnuCancel = new System.Windows.Forms.MenuItem();
 
 			this.SuspendLayout();
 
-			this.mainMenu1.MenuItems.Add(this.mnuExit);
+			this.mainMenu1.MenuItems.Add(this.mnuBack);
 			this.mainMenu1.MenuItems.Add(this.mnuCancel);
 			
-			this.mnuExit.Text = Properties.Resources.String_Menu_Back;
-			this.mnuExit.Click += new EventHandler(this.mnuExit_Click);
+			this.mnuBack.Text = Properties.Resources.String_Menu_Back;
+			this.mnuBack.Click += new EventHandler(this.mnuBack_Click);
 
 			this.mnuCancel.Text = Properties.Resources.String_Menu_Cancel;
 			this.mnuCancel.Click += new EventHandler(this.mnuCancel_Click);
